@@ -1,0 +1,14 @@
+Imports Rhino.Commands
+
+Namespace drabeTia
+Module go_MOps3xParallelFinishing
+
+  Friend Function cmd_MOps3xParallelFinishing() As Rhino.Commands.Result
+    ' DeclaringType is the enclosing module, so the message names go_MOps3xParallelFinishing.
+    Rhino.RhinoApp.WriteLine(String.Format("The command {0} is under development", System.Reflection.MethodBase.GetCurrentMethod().DeclaringType.Name))
+    Return Rhino.Commands.Result.Success
+
+  End Function
+
+End Module
+End Namespace

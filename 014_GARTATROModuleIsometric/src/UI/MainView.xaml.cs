@@ -1,0 +1,13 @@
+using System.Windows.Controls;
+
+namespace GARTATRO.Module.Isometric.UI
+{
+    public partial class MainView : UserControl
+    {
+        public MainView()
+        {
+            // Loads the XAML markup; the grid holds no controls yet.
+            InitializeComponent();
+        }
+    }
+}
