@@ -33,7 +33,7 @@ namespace GARTATRO.Module.Dimension
                 case "BF": instance.SplitDimension(); break;
                 case "BQ": instance.DeleteOnlyDims(); break;
                 case "BJ": instance.SmartJoinDimensions(); break;
-                case "BX": new SmartDragDimension().RunSmartDragDim(); break;
+                case "BX": new BPDimension().RunBPDim(); break;
             }
         }
 

@@ -153,6 +153,8 @@ namespace GARTATRO.Module.WoodenDoor.Drawings
     public static class CommandData
     {
         public static string PendingFileName { get; set; } = "";
+        // 所选木门风格 (子文件夹名)，与文件名一同交给 INMM
+        public static string PendingStyle { get; set; } = "简约木门";
     }
 
     // --- AutoCAD 命令入口类 ---
@@ -172,6 +174,7 @@ namespace GARTATRO.Module.WoodenDoor.Drawings
             try
             {
                 string selectedFile = CommandData.PendingFileName;
+                string selectedStyle = CommandData.PendingStyle;
                 if (string.IsNullOrEmpty(selectedFile))
                 {
                     ed.WriteMessage("\n[提示] 请先从界面选择门文件后再执行 INMM 命令");
@@ -193,7 +196,7 @@ namespace GARTATRO.Module.WoodenDoor.Drawings
                 }
 
                 var pt = getPointResult.Value;
-                WoodenDoorCmds.InsertByParams("简约木门", selectedFile, pt);
+                WoodenDoorCmds.InsertByParams(selectedStyle, selectedFile, pt);
             }
             catch (System.Exception ex)
             {

@@ -119,6 +119,7 @@ namespace GARTATRO.Module.WoodenDoor.UI
                     // 前置数据，供 [CommandMethod] 使用
                     string selectedFile = btn.Tag.ToString();
                     Drawings.CommandData.PendingFileName = selectedFile;
+                    Drawings.CommandData.PendingStyle = System.IO.Path.GetFileName(folderName);
 
                     // 隐藏 WPF 窗口（不可见但可用）
                     Hide();
