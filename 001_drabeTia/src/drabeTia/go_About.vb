@@ -6,7 +6,7 @@ Friend Module go_About
     Friend Function cmd_About() As Rhino.Commands.Result
 
         cmd_About = Rhino.Commands.Result.Failure
-        Dim str_DefaultError As String = MyPlugin.d_Language_Text.Get("Failed to execute the command. Unable to proceed.")
+        Dim str_DefaultError As String = MyPlugin.d.Get("Failed to execute the command. Unable to proceed.")
 
         Try
             MyPlugin.LogEvent(Nothing, "cmd_About")

@@ -13,7 +13,7 @@ Module go_BottomUnroll
   Friend Function cmd_BottomUnroll(ByVal mode As RunMode) As Result
 
     Dim rc As Result = Result.Failure
-    Dim msg_0 As String = MyPlugin.i18n.Get("Failed to execute the command. Unable to proceed.")
+    Dim msg_0 As String = MyPlugin.d.Get("Failed to execute the command. Unable to proceed.")
 
     Try
 
@@ -25,7 +25,7 @@ Module go_BottomUnroll
       MyPlugin.LogEvent(Nothing, "cmd_BottomUnroll")
 
       'Update the plugin's license state
-      RhinoApp.SetCommandPrompt(MyPlugin.i18n.Get("Retrieving license. Please wait..."))
+      RhinoApp.SetCommandPrompt(MyPlugin.d.Get("Retrieving license. Please wait..."))
       MyPlugin.License.UpdateState()
       RhinoApp.SetCommandPrompt("")
       If MyPlugin.ShowAbout Then go_About.dialog_About(False)

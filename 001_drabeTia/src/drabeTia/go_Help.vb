@@ -6,7 +6,7 @@ Friend Module go_Help
     Friend Function cmd_Help() As Rhino.Commands.Result
 
         cmd_Help = Rhino.Commands.Result.Failure
-        Dim str_DefaultError As String = MyPlugin.d_Language_Text.Get("Failed to execute the command. Unable to proceed.")
+        Dim str_DefaultError As String = MyPlugin.d.Get("Failed to execute the command. Unable to proceed.")
 
         Try
             MyPlugin.LogEvent(Nothing, "cmd_Help")

@@ -10,7 +10,7 @@ Partial Module go_ROpsInsertHelicoids
   ''' </summary>
   Friend Function cmd_ROpsInsertHelicoids() As Rhino.Commands.Result
     Dim lc As Rhino.Commands.Result = Rhino.Commands.Result.Failure
-    Dim str As String = MyPlugin.limi_strings.Get("Failed to execute the command. Unable to proceed.")
+    Dim str As String = MyPlugin.d.Get("Failed to execute the command. Unable to proceed.")
     Dim dir As IO.DirectoryInfo
 
     Try
@@ -20,7 +20,7 @@ Partial Module go_ROpsInsertHelicoids
 
       dir = MyPlugin.AppData()
       If dir Is Nothing OrElse Not dir.Exists Then
-        str = MyPlugin.limi_strings.Get("Unable to locate the data directory.")
+        str = MyPlugin.d.Get("Unable to locate the data directory.")
         ' str is set before throwing so the Catch block prints the localized text, while the log
         ' gets the GUID-tagged message.
         Throw New Exception(String.Concat("b1d5e002-0433-4dca-900d-e3982a38a7ee; Unable to locate the data directory."))
@@ -39,7 +39,7 @@ Partial Module go_ROpsInsertHelicoids
       ' Device files that fail to parse or are invalid are skipped silently. Only an empty list
       ' stops the command.
       If lorScrewDevices.Count = 0 Then
-        str = MyPlugin.limi_strings.Get("No valid screw devices found.")
+        str = MyPlugin.d.Get("No valid screw devices found.")
         Throw New Exception(String.Concat("b1d5e002-0433-4dca-900d-e3982a38a7ee; No valid screw devices found."))
       End If
 
@@ -101,7 +101,7 @@ Partial Module go_ROpsInsertHelicoids
         Throw New Exception(str)
       End If
 
-      Rhino.RhinoApp.WriteLine(String.Format(MyPlugin.limi_strings.Get("File successfully saved as {0}."), lorCP.OutputFile.FullName))
+      Rhino.RhinoApp.WriteLine(String.Format(MyPlugin.d.Get("File successfully saved as {0}."), lorCP.OutputFile.FullName))
       lc = Rhino.Commands.Result.Success
 
     Catch ex As Exception
@@ -155,7 +155,7 @@ Exit_Function:
                   Dim lorOI As List(Of Object) = dia.InputObject
                   If lorOI.Count <> 2 Then GoTo Modify_Again
                   If TypeOf lorOI.Item(1) Is obj_ScrewPositionItem Then
-                    CType(lorOI.Item(1), obj_ScrewPositionItem).Pick_Top(MyPlugin.limi_strings.Get("Pick location"))
+                    CType(lorOI.Item(1), obj_ScrewPositionItem).Pick_Top(MyPlugin.d.Get("Pick location"))
                   End If
                 End If
               Case "Measure_Head"
@@ -169,7 +169,7 @@ Exit_Function:
                     ' direction go_ScrewTask uses for the downward moves.
                     Dim lorPlnZAxis As Rhino.Geometry.Vector3d = dia.ScrewTask.WorkPlane.ZAxis
                     lorPlnZAxis.Reverse()
-                    lorSPI.Measure_Head(MyPlugin.limi_strings.Get("Select distance"), lorPlnZAxis, MyPlugin.ToleranceMillimeters)
+                    lorSPI.Measure_Head(MyPlugin.d.Get("Select distance"), lorPlnZAxis, MyPlugin.ToleranceMillimeters)
                   End If
                 End If
               Case "Measure_Thread"
@@ -181,7 +181,7 @@ Exit_Function:
                     Dim lorSPI As obj_ScrewPositionItem = lorOI.Item(1)
                     Dim lorPlnZAxis As Rhino.Geometry.Vector3d = dia.ScrewTask.WorkPlane.ZAxis
                     lorPlnZAxis.Reverse()
-                    lorSPI.Measure_Thread(MyPlugin.limi_strings.Get("Select distance"), lorPlnZAxis, MyPlugin.ToleranceMillimeters)
+                    lorSPI.Measure_Thread(MyPlugin.d.Get("Select distance"), lorPlnZAxis, MyPlugin.ToleranceMillimeters)
                   End If
                 End If
               Case Else

@@ -10,7 +10,7 @@ Partial Module go_RunTemplate
   Friend Function cmd_RunTemplate(doc As Rhino.RhinoDoc, mode As Rhino.Commands.RunMode) As Rhino.Commands.Result
 
     Dim lc As Rhino.Commands.Result = Rhino.Commands.Result.Failure
-    Dim str As String = MyPlugin.limi_strings.Get("Failed to execute the command. Unable to proceed.")
+    Dim str As String = MyPlugin.d.Get("Failed to execute the command. Unable to proceed.")
 
     Try
 
@@ -19,7 +19,7 @@ Partial Module go_RunTemplate
         .Views.Redraw()
       End With
 
-      Dim strPrompt As String = MyPlugin.limi_strings.Get("Select part root layer.")
+      Dim strPrompt As String = MyPlugin.d.Get("Select part root layer.")
       Dim blnInsertHeader As Boolean = False
       Dim blnInsertFooter As Boolean = False
       Dim blnRequireRootLayer As Boolean = False

@@ -101,7 +101,7 @@ lck_Continue:
       ' bc swallows its own exceptions and returns Nothing on any failure or cancellation, so this
       ' Nothing check is the only error signal. No cancellation token is passed because this is
       ' the final build, not the preview.
-      Dim oNewObject As Rhino.Geometry.Brep = bc(ivCP, ivCP.Tolerance, MyPlugin.AngleToleranceDegrees, Nothing)
+      Dim oNewObject As Rhino.Geometry.Brep = SurfaceFromBottom(ivCP, ivCP.Tolerance, MyPlugin.AngleToleranceDegrees, Nothing)
       If oNewObject Is Nothing Then Throw New Exception("d7f5a024-b129-463d-ac7b-55ba934c5177; go_SurfaceFromBottom = Nothing ")
 
       Rhino.RhinoDoc.ActiveDoc.Objects.AddBrep(oNewObject)
@@ -267,7 +267,7 @@ lck_ReshowDialog:
 
 #Region "Shared"
 
-  Friend Function bc(ByVal ivCP As obj_SurfaceFromBottom, ByVal ivToleranceMillimeters As Double, ByVal ivAngleToleranceDegrees As Double, Optional optCancellationToken As Threading.CancellationTokenSource = Nothing) As Rhino.Geometry.Brep
+  Friend Function SurfaceFromBottom(ByVal ivCP As obj_SurfaceFromBottom, ByVal ivToleranceMillimeters As Double, ByVal ivAngleToleranceDegrees As Double, Optional optCancellationToken As Threading.CancellationTokenSource = Nothing) As Rhino.Geometry.Brep
 
     bc = Nothing
 

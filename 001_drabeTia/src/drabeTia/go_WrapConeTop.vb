@@ -130,7 +130,7 @@ go_exit:
             My.Settings.obj_WrapConeTop = ivCP.ToXML(MyPlugin.ToleranceMillimetersResolution)
             My.Settings.Save()
 
-            Dim vBrep As Rhino.Geometry.Brep = be(ivCP,
+            Dim vBrep As Rhino.Geometry.Brep = BlendStart_Cone_End_Transform_Cylinder(ivCP,
                                              ivCP.Tolerance,
                                              MyPlugin.AngleToleranceDegrees,
                                              Nothing)
@@ -361,7 +361,7 @@ go_exit:
     ''' Objects are added to the document as the build goes. Any failure is swallowed and gives
     ''' Nothing, while objects added before the failure stay in the document.
     ''' </summary>
-    Friend Function be(ByVal ivCP As obj_WrapConeTop,
+    Friend Function BlendStart_Cone_End_Transform_Cylinder(ByVal ivCP As obj_WrapConeTop,
                                 ByVal ivToleranceMillimeters As Double,
                                 ByVal ivAngleToleranceDegrees As Double,
                                 Optional ByVal optCancellationToken As CancellationTokenSource = Nothing) As Rhino.Geometry.Brep
@@ -722,7 +722,7 @@ go_exit:
             Dim colLast As New List(Of Rhino.Geometry.Curve)
             ' Each row i takes the i-th point of every column, and the first column is repeated to
             ' close the ring. Rows 0 and Count-1, the rail ends, are skipped. All columns must be
-            ' as long as column 0, or indexing fails and be returns Nothing.
+            ' as long as column 0, or indexing fails and the function returns Nothing.
             For i As Integer = 1 To colVerticals(0).Count - 2
 
                 Dim colPts As New List(Of Rhino.Geometry.Point3d)
@@ -737,6 +737,7 @@ go_exit:
                 End If
                 objAttr.ObjectColor = Color.Violet
                 Rhino.RhinoDoc.ActiveDoc.Objects.AddCurve(crvInterp, objAttr)
+                colLast.Add(crvInterp)
 
                 ' The "/" here is floating division, rounded half to even when passed as the point
                 ' count. For example, 31 points give 15.5 and rebuild to 16, while 17 points give
@@ -762,6 +763,9 @@ go_exit:
                 Next
 
             Next
+
+            ' The surface is lofted through the ring curves, bottom row to top.
+            rBrep = Rhino.Geometry.Brep.CreateFromLoft(colLast, Rhino.Geometry.Point3d.Unset, Rhino.Geometry.Point3d.Unset, Rhino.Geometry.LoftType.Normal, False)?.FirstOrDefault
 
         Catch ex As Exception
         End Try

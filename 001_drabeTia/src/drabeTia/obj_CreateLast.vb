@@ -17,6 +17,11 @@ Namespace drabeTia
 Friend Class obj_CreateLast
     Inherits obj_lsLastItem
 
+    ''' <summary>
+    ''' The version the settings XML carries: the executing assembly's, as ToXElement writes it.
+    ''' </summary>
+    Friend ReadOnly Property Version As Version = System.Reflection.Assembly.GetExecutingAssembly.GetName.Version
+
 #Region "Constructors"
 
     Public Sub New(Optional optToDefault As Boolean = True)

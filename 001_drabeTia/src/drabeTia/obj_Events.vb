@@ -87,7 +87,7 @@ Class obj_Events
                 ' EndCommand again when it finishes; otherwise it would start itself over and
                 ' over.
                 _ContinueLastTemplate = False
-                RhinoApp.ExecuteCommand(RhinoDoc.ActiveDoc, "rlLastTemplateContinue")
+                RhinoApp.ExecuteCommand(RhinoDoc.ActiveDoc, "lsLastTemplateContinue")
             End If
         Catch ex As Exception
         End Try

@@ -269,7 +269,7 @@ Namespace drabeTia
 
                 With go
 
-                    .SetCommandPrompt($"{d.Get("Select")} {d.Get("Last object").ToLower}")
+                    .SetCommandPrompt($"{MyPlugin.d.Get("Select")} {MyPlugin.d.Get("Last object").ToLower}")
                     .SetCustomGeometryFilter(AddressOf Last_SelectionFilter)
                     .EnableClearObjectsOnEntry(False)
                     .EnableUnselectObjectsOnExit(False)
@@ -332,7 +332,7 @@ Namespace drabeTia
                 ' Rhino.Input / GetPoint / using Rhino.Input.Custom
 
                 gp = New GetPoint()
-                gp.SetCommandPrompt($"{d.Get("Select")} {d.Get("Origin").ToLower}")
+                gp.SetCommandPrompt($"{MyPlugin.d.Get("Select")} {MyPlugin.d.Get("Origin").ToLower}")
                 gp.ClearCommandOptions()
 
                 RhinoApp.SetFocusToMainWindow()

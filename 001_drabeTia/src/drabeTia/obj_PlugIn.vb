@@ -424,8 +424,8 @@ Fatal:      LoadCode = eLoadCode.Error
             Return False
         End Function
 
-        Friend Function RhinoWindow() As IntPtrToIWin32Window
-            Return New IntPtrToIWin32Window(RhinoApp.MainWindowHandle)
+        Friend Function RhinoWindow() As lib_Forms.IntPrtToIWin32Window
+            Return New lib_Forms.IntPrtToIWin32Window(RhinoApp.MainWindowHandle)
         End Function
 
 #Region "Telemetry"

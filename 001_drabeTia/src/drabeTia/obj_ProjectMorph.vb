@@ -286,7 +286,7 @@ Class obj_ProjectMorph : Implements IDisposable
         ' With Unset, Project and Pull the array holds two items: Project, Pull.
         ReDim _Direction_Values(iEnumItems.Length - 2)
         For i As Integer = 1 To iEnumItems.Length - 1
-            Dim iSPair As LocalizeStringPair = New LocalizeStringPair(iEnumItems(i), MyPlugin.Localization.Get(iEnumItems(i)))
+            Dim iSPair As LocalizeStringPair = New LocalizeStringPair(iEnumItems(i), MyPlugin.d.Get(iEnumItems(i)))
             _Direction_Values(i - 1) = iSPair
         Next
 
@@ -295,8 +295,8 @@ Class obj_ProjectMorph : Implements IDisposable
         _Tolerance_OptDouble = New Custom.OptionDouble(_Tolerance, _Tolerance_MinValue, Double.MaxValue)
 
         ReDim _Deformation_Values(1)
-        _Deformation_Values(0) = New LocalizeStringPair("Fast", MyPlugin.Localization.Get("Fast"))
-        _Deformation_Values(1) = New LocalizeStringPair("Accurate", MyPlugin.Localization.Get("Accurate"))
+        _Deformation_Values(0) = New LocalizeStringPair("Fast", MyPlugin.d.Get("Fast"))
+        _Deformation_Values(1) = New LocalizeStringPair("Accurate", MyPlugin.d.Get("Accurate"))
         ' Off shows "Fast" and on shows "Accurate", matching AccurateDeformation = True.
         _Deformation_OptToggle = New Custom.OptionToggle(_AccurateDeformation, _Deformation_Values(0), _Deformation_Values(1))
 
@@ -321,7 +321,7 @@ Class obj_ProjectMorph : Implements IDisposable
                 .SubObjectSelect = False,
                 .DeselectAllBeforePostSelect = False
             }
-            go.SetCommandPrompt($"{MyPlugin.Localization.Get("Select")} {MyPlugin.Localization.Get("Destination surfaces").ToLower}")
+            go.SetCommandPrompt($"{MyPlugin.d.Get("Select")} {MyPlugin.d.Get("Destination surfaces").ToLower}")
             go.SetCustomGeometryFilter(AddressOf Destination_SelectionFilter)
             go.EnableClearObjectsOnEntry(True)
             go.EnableUnselectObjectsOnExit(True)
@@ -339,16 +339,16 @@ Class obj_ProjectMorph : Implements IDisposable
 
                 If mode = RunMode.Scripted Then
                     Dim iOptionPair As LocalizeStringPair = Nothing
-                    iOptionPair = New LocalizeStringPair("Direction", MyPlugin.Localization.Get("Direction"))
+                    iOptionPair = New LocalizeStringPair("Direction", MyPlugin.d.Get("Direction"))
                     _Direction_OptIndex = go.AddOptionList(iOptionPair, _Direction_Values, IndexOfLocalizeString(_Direction_Values, _Direction.ToString))
 
-                    iOptionPair = New LocalizeStringPair("ControlStep", MyPlugin.Localization.Get("ControlStep"))
+                    iOptionPair = New LocalizeStringPair("ControlStep", MyPlugin.d.Get("ControlStep"))
                     _ControlStep_OptIndex = go.AddOptionDouble(iOptionPair, _ControlStep_OptDouble)
 
-                    iOptionPair = New LocalizeStringPair("Tolerance", MyPlugin.Localization.Get("Tolerance"))
+                    iOptionPair = New LocalizeStringPair("Tolerance", MyPlugin.d.Get("Tolerance"))
                     _Tolerance_OptIndex = go.AddOptionDouble(iOptionPair, _Tolerance_OptDouble)
 
-                    iOptionPair = New LocalizeStringPair("Deformation", MyPlugin.Localization.Get("Deformation"))
+                    iOptionPair = New LocalizeStringPair("Deformation", MyPlugin.d.Get("Deformation"))
                     _Deformation_OptIndex = go.AddOptionToggle(iOptionPair, _Deformation_OptToggle)
                 End If
 
@@ -380,7 +380,7 @@ Class obj_ProjectMorph : Implements IDisposable
                         _ControlStep = go.Number
 
                     Else
-                        RhinoApp.WriteLine(String.Format(MyPlugin.Localization.Get("Number must be bigger than or equal to {0}"), _ControlStep_MinValue))
+                        RhinoApp.WriteLine(String.Format(MyPlugin.d.Get("Number must be bigger than or equal to {0}"), _ControlStep_MinValue))
                     End If
                     Continue Do
                 End If
@@ -444,7 +444,7 @@ Class obj_ProjectMorph : Implements IDisposable
                 .SubObjectSelect = False,
                 .DeselectAllBeforePostSelect = False
             }
-            go.SetCommandPrompt($"{MyPlugin.Localization.Get("Select")} {MyPlugin.Localization.Get("Origin surfaces").ToLower}")
+            go.SetCommandPrompt($"{MyPlugin.d.Get("Select")} {MyPlugin.d.Get("Origin surfaces").ToLower}")
             go.SetCustomGeometryFilter(AddressOf Origin_SelectionFilter)
             go.EnableClearObjectsOnEntry(True)
             go.EnableUnselectObjectsOnExit(True)
@@ -460,16 +460,16 @@ Class obj_ProjectMorph : Implements IDisposable
 
                 If mode = RunMode.Scripted Then
                     Dim iOptionPair As LocalizeStringPair = Nothing
-                    iOptionPair = New LocalizeStringPair("Direction", MyPlugin.Localization.Get("Direction"))
+                    iOptionPair = New LocalizeStringPair("Direction", MyPlugin.d.Get("Direction"))
                     _Direction_OptIndex = go.AddOptionList(iOptionPair, _Direction_Values, IndexOfLocalizeString(_Direction_Values, _Direction.ToString))
 
-                    iOptionPair = New LocalizeStringPair("ControlStep", MyPlugin.Localization.Get("ControlStep"))
+                    iOptionPair = New LocalizeStringPair("ControlStep", MyPlugin.d.Get("ControlStep"))
                     _ControlStep_OptIndex = go.AddOptionDouble(iOptionPair, _ControlStep_OptDouble)
 
-                    iOptionPair = New LocalizeStringPair("Tolerance", MyPlugin.Localization.Get("Tolerance"))
+                    iOptionPair = New LocalizeStringPair("Tolerance", MyPlugin.d.Get("Tolerance"))
                     _Tolerance_OptIndex = go.AddOptionDouble(iOptionPair, _Tolerance_OptDouble)
 
-                    iOptionPair = New LocalizeStringPair("Deformation", MyPlugin.Localization.Get("Deformation"))
+                    iOptionPair = New LocalizeStringPair("Deformation", MyPlugin.d.Get("Deformation"))
                     _Deformation_OptIndex = go.AddOptionToggle(iOptionPair, _Deformation_OptToggle)
                 End If
 
@@ -498,7 +498,7 @@ Class obj_ProjectMorph : Implements IDisposable
                         _ControlStep = go.Number
 
                     Else
-                        RhinoApp.WriteLine(String.Format(MyPlugin.Localization.Get("Number must be bigger than or equal to {0}"), _ControlStep_MinValue))
+                        RhinoApp.WriteLine(String.Format(MyPlugin.d.Get("Number must be bigger than or equal to {0}"), _ControlStep_MinValue))
                     End If
                     Continue Do
                 End If
@@ -553,7 +553,7 @@ Class obj_ProjectMorph : Implements IDisposable
                 .SubObjectSelect = False,
                 .DeselectAllBeforePostSelect = False
             }
-            go.SetCommandPrompt($"{MyPlugin.Localization.Get("Select")} {MyPlugin.Localization.Get("Objects to morph").ToLower}")
+            go.SetCommandPrompt($"{MyPlugin.d.Get("Select")} {MyPlugin.d.Get("Objects to morph").ToLower}")
             go.SetCustomGeometryFilter(AddressOf ObjsToMorph_SelectionFilter)
             go.EnableClearObjectsOnEntry(True)
             go.EnableUnselectObjectsOnExit(True)
@@ -569,16 +569,16 @@ Class obj_ProjectMorph : Implements IDisposable
 
                 If mode = RunMode.Scripted Then
                     Dim iOptionPair As LocalizeStringPair = Nothing
-                    iOptionPair = New LocalizeStringPair("Direction", MyPlugin.Localization.Get("Direction"))
+                    iOptionPair = New LocalizeStringPair("Direction", MyPlugin.d.Get("Direction"))
                     _Direction_OptIndex = go.AddOptionList(iOptionPair, _Direction_Values, IndexOfLocalizeString(_Direction_Values, _Direction.ToString))
 
-                    iOptionPair = New LocalizeStringPair("ControlStep", MyPlugin.Localization.Get("ControlStep"))
+                    iOptionPair = New LocalizeStringPair("ControlStep", MyPlugin.d.Get("ControlStep"))
                     _ControlStep_OptIndex = go.AddOptionDouble(iOptionPair, _ControlStep_OptDouble)
 
-                    iOptionPair = New LocalizeStringPair("Tolerance", MyPlugin.Localization.Get("Tolerance"))
+                    iOptionPair = New LocalizeStringPair("Tolerance", MyPlugin.d.Get("Tolerance"))
                     _Tolerance_OptIndex = go.AddOptionDouble(iOptionPair, _Tolerance_OptDouble)
 
-                    iOptionPair = New LocalizeStringPair("Deformation", MyPlugin.Localization.Get("Deformation"))
+                    iOptionPair = New LocalizeStringPair("Deformation", MyPlugin.d.Get("Deformation"))
                     _Deformation_OptIndex = go.AddOptionToggle(iOptionPair, _Deformation_OptToggle)
                 End If
 
@@ -607,7 +607,7 @@ Class obj_ProjectMorph : Implements IDisposable
                         _ControlStep = go.Number
 
                     Else
-                        RhinoApp.WriteLine(String.Format(MyPlugin.Localization.Get("Number must be bigger than or equal to {0}"), _ControlStep_MinValue))
+                        RhinoApp.WriteLine(String.Format(MyPlugin.d.Get("Number must be bigger than or equal to {0}"), _ControlStep_MinValue))
                     End If
                     Continue Do
                 End If

@@ -356,7 +356,7 @@ Namespace drabeTia
             .DeselectAllBeforePostSelect = False
           }
 
-        go.SetCommandPrompt($"{Declares.MyPlugin.Translations.Get("Select")} {Declares.MyPlugin.Translations.Get("Cone top curve").ToLower}")
+        go.SetCommandPrompt($"{Declares.MyPlugin.d.Get("Select")} {Declares.MyPlugin.d.Get("Cone top curve").ToLower}")
         go.SetCustomGeometryFilter(AddressOf ConeTop_SelectionFilter)
         go.EnableClearObjectsOnEntry(True)
         go.EnableUnselectObjectsOnExit(True)
@@ -375,11 +375,11 @@ Namespace drabeTia
 
           ' Interactive runs show no numeric options; only scripted runs can change them here.
           If mode = Rhino.Commands.RunMode.Scripted Then
-            lsLocalOption = New Rhino.UI.LocalizeStringPair("BlendDistance", Declares.MyPlugin.Translations.Get("BlendDistance"))
+            lsLocalOption = New Rhino.UI.LocalizeStringPair("BlendDistance", Declares.MyPlugin.d.Get("BlendDistance"))
             _BlendDistance_OptIndex = go.AddOptionDouble(lsLocalOption, _BlendDistance_OptDouble)
-            lsLocalOption = New Rhino.UI.LocalizeStringPair("ControlStep", Declares.MyPlugin.Translations.Get("ControlStep"))
+            lsLocalOption = New Rhino.UI.LocalizeStringPair("ControlStep", Declares.MyPlugin.d.Get("ControlStep"))
             _ControlStep_OptIndex = go.AddOptionDouble(lsLocalOption, _ControlStep_OptDouble)
-            lsLocalOption = New Rhino.UI.LocalizeStringPair("Tolerance", Declares.MyPlugin.Translations.Get("Tolerance"))
+            lsLocalOption = New Rhino.UI.LocalizeStringPair("Tolerance", Declares.MyPlugin.d.Get("Tolerance"))
             _Tolerance_OptIndex = go.AddOptionDouble(lsLocalOption, _Tolerance_OptDouble)
           End If
 
@@ -405,7 +405,7 @@ Namespace drabeTia
               _BlendDistance_OptDouble.CurrentValue = go.Number()
               _BlendDistance = go.Number()
             Else
-              Rhino.RhinoApp.WriteLine(String.Format(Declares.MyPlugin.Translations.Get("Number must be bigger than or equal to {0}"), _BlendDistance_MinValue))
+              Rhino.RhinoApp.WriteLine(String.Format(Declares.MyPlugin.d.Get("Number must be bigger than or equal to {0}"), _BlendDistance_MinValue))
             End If
 
           Else
@@ -452,7 +452,7 @@ Namespace drabeTia
             .DeselectAllBeforePostSelect = False
           }
 
-        go.SetCommandPrompt($"{Declares.MyPlugin.Translations.Get("Select")} {Declares.MyPlugin.Translations.Get("Cone bottom curve").ToLower}")
+        go.SetCommandPrompt($"{Declares.MyPlugin.d.Get("Select")} {Declares.MyPlugin.d.Get("Cone bottom curve").ToLower}")
         go.SetCustomGeometryFilter(AddressOf ConeBottom_SelectionFilter)
         go.EnableClearObjectsOnEntry(True)
         go.EnableUnselectObjectsOnExit(True)
@@ -467,11 +467,11 @@ Namespace drabeTia
           Dim lsLocalOption As Rhino.UI.LocalizeStringPair
 
           If mode = Rhino.Commands.RunMode.Scripted Then
-            lsLocalOption = New Rhino.UI.LocalizeStringPair("BlendDistance", Declares.MyPlugin.Translations.Get("BlendDistance"))
+            lsLocalOption = New Rhino.UI.LocalizeStringPair("BlendDistance", Declares.MyPlugin.d.Get("BlendDistance"))
             _BlendDistance_OptIndex = go.AddOptionDouble(lsLocalOption, _BlendDistance_OptDouble)
-            lsLocalOption = New Rhino.UI.LocalizeStringPair("ControlStep", Declares.MyPlugin.Translations.Get("ControlStep"))
+            lsLocalOption = New Rhino.UI.LocalizeStringPair("ControlStep", Declares.MyPlugin.d.Get("ControlStep"))
             _ControlStep_OptIndex = go.AddOptionDouble(lsLocalOption, _ControlStep_OptDouble)
-            lsLocalOption = New Rhino.UI.LocalizeStringPair("Tolerance", Declares.MyPlugin.Translations.Get("Tolerance"))
+            lsLocalOption = New Rhino.UI.LocalizeStringPair("Tolerance", Declares.MyPlugin.d.Get("Tolerance"))
             _Tolerance_OptIndex = go.AddOptionDouble(lsLocalOption, _Tolerance_OptDouble)
           End If
 
@@ -494,7 +494,7 @@ Namespace drabeTia
               _BlendDistance_OptDouble.CurrentValue = go.Number()
               _BlendDistance = go.Number()
             Else
-              Rhino.RhinoApp.WriteLine(String.Format(Declares.MyPlugin.Translations.Get("Number must be bigger than or equal to {0}"), _BlendDistance_MinValue))
+              Rhino.RhinoApp.WriteLine(String.Format(Declares.MyPlugin.d.Get("Number must be bigger than or equal to {0}"), _BlendDistance_MinValue))
             End If
 
           Else
@@ -538,7 +538,7 @@ Namespace drabeTia
             .DeselectAllBeforePostSelect = False
           }
 
-        go.SetCommandPrompt($"{Declares.MyPlugin.Translations.Get("Select")} {Declares.MyPlugin.Translations.Get("Objects to enclosure").ToLower}")
+        go.SetCommandPrompt($"{Declares.MyPlugin.d.Get("Select")} {Declares.MyPlugin.d.Get("Objects to enclosure").ToLower}")
         go.SetCustomGeometryFilter(AddressOf ObjsToEnclosure_SelectionFilter)
         go.EnableClearObjectsOnEntry(True)
         go.EnableUnselectObjectsOnExit(True)
@@ -554,11 +554,11 @@ Namespace drabeTia
           Dim lsLocalOption As Rhino.UI.LocalizeStringPair
 
           If mode = Rhino.Commands.RunMode.Scripted Then
-            lsLocalOption = New Rhino.UI.LocalizeStringPair("BlendDistance", Declares.MyPlugin.Translations.Get("BlendDistance"))
+            lsLocalOption = New Rhino.UI.LocalizeStringPair("BlendDistance", Declares.MyPlugin.d.Get("BlendDistance"))
             _BlendDistance_OptIndex = go.AddOptionDouble(lsLocalOption, _BlendDistance_OptDouble)
-            lsLocalOption = New Rhino.UI.LocalizeStringPair("ControlStep", Declares.MyPlugin.Translations.Get("ControlStep"))
+            lsLocalOption = New Rhino.UI.LocalizeStringPair("ControlStep", Declares.MyPlugin.d.Get("ControlStep"))
             _ControlStep_OptIndex = go.AddOptionDouble(lsLocalOption, _ControlStep_OptDouble)
-            lsLocalOption = New Rhino.UI.LocalizeStringPair("Tolerance", Declares.MyPlugin.Translations.Get("Tolerance"))
+            lsLocalOption = New Rhino.UI.LocalizeStringPair("Tolerance", Declares.MyPlugin.d.Get("Tolerance"))
             _Tolerance_OptIndex = go.AddOptionDouble(lsLocalOption, _Tolerance_OptDouble)
           End If
 
@@ -582,7 +582,7 @@ Namespace drabeTia
               _BlendDistance_OptDouble.CurrentValue = go.Number()
               _BlendDistance = go.Number()
             Else
-              Rhino.RhinoApp.WriteLine(String.Format(Declares.MyPlugin.Translations.Get("Number must be bigger than or equal to {0}"), _BlendDistance_MinValue))
+              Rhino.RhinoApp.WriteLine(String.Format(Declares.MyPlugin.d.Get("Number must be bigger than or equal to {0}"), _BlendDistance_MinValue))
             End If
 
           Else

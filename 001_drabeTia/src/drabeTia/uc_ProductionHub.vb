@@ -615,7 +615,7 @@ Public Class uc_ProductionHub
     End Sub
 
     Private Sub tsProductionHub_ROps_InsertHelicoids_Click(sender As Object, e As EventArgs) Handles tsProductionHub_ROps_InsertHelicoids.Click
-        lib_Tabs.CommandFromTab(sender, New List(Of String)({"!_lsROpsInsertHelicoid"}))
+        lib_Tabs.CommandFromTab(sender, New List(Of String)({"!_lsROpsInsertHelicoids"}))
     End Sub
 
     Private Sub tsProductionHub_ROps_Fusion_Click(sender As Object, e As EventArgs) Handles tsProductionHub_ROps_Fusion.Click

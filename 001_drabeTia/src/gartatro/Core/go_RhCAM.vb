@@ -64,7 +64,7 @@ Friend Module go_RhCAM
 
 
       Catch ex As Exception
-         Declares.LogEvent(ex.Message)
+         Declares.MyPlugin.LogEvent(ex.Message)
          rc = ex.Message
       End Try
 
@@ -141,14 +141,14 @@ Friend Module go_RhCAM
                            ' inside the stock. Points on the stock boundary count as outside. A
                            ' second inside fragment is counted as an error and the first one is
                            ' kept.
-                           Dim fragments As Rhino.Geometry.Curve() = rhCrv.Split(ivStock, Declares.ToleranceMillimeters(), Declares.AngleToleranceRadians())
+                           Dim fragments As Rhino.Geometry.Curve() = rhCrv.Split(ivStock, Declares.MyPlugin.ToleranceMillimeters(), Declares.MyPlugin.AngleToleranceRadians())
                            If fragments Is Nothing OrElse fragments.Length = 0 Then
                               rc += 1
                            Else
                               Dim fragment As Rhino.Geometry.Curve = Nothing
                               For ii As Integer = 0 To fragments.Length - 1
                                  Dim ptTemp = fragments(ii).PointAtNormalizedLength(0.5)
-                                 If ivStock.IsPointInside(ptTemp, Declares.ToleranceMillimeters(), True) Then
+                                 If ivStock.IsPointInside(ptTemp, Declares.MyPlugin.ToleranceMillimeters(), True) Then
                                     If fragment IsNot Nothing Then
                                        rc += 1
                                     Else
@@ -220,8 +220,8 @@ Friend Module go_RhCAM
                      '-- curve side by a distance 10 times the objects tolerance
                      '-- (otherwise we coul run into tolerance issues)
                      Dim rhCrvOffset As Rhino.Geometry.Curve() = rhCrv.Offset(ptPlane,
-                                                                            Declares.ToleranceMillimeters() * 10,
-                                                                            Declares.ToleranceMillimeters(),
+                                                                            Declares.MyPlugin.ToleranceMillimeters() * 10,
+                                                                            Declares.MyPlugin.ToleranceMillimeters(),
                                                                             Rhino.Geometry.CurveOffsetCornerStyle.None)
                      ' The length test needs exactly one offset curve, so a failed or split offset
                      ' counts as an error and this attribute is skipped.
@@ -342,7 +342,7 @@ Friend Module go_RhCAM
                ' adds nothing.
                If Not Rhino.Geometry.Intersect.Intersection.BrepSurface(ivStock,
                                                                         extrudedSurf,
-                                                                        Declares.ToleranceMillimeters(),
+                                                                        Declares.MyPlugin.ToleranceMillimeters(),
                                                                         intersectCurves,
                                                                         intersectPoints) Then
                   GoTo Error_Handler

@@ -8,7 +8,7 @@ Imports Rhino.DocObjects
 Imports Rhino.Geometry
 Imports Rhino.UI
 
-Namespace gartatro.Core
+Namespace drabeTia
 Partial Friend Class wf_Grading
 	Inherits Form
 
