@@ -16,7 +16,7 @@ namespace GARTATRO.Module.AccountLogin
     /// </summary>
     public class AccountLoginPlugin : ILannofenPlugin, IExtensionApplication
     {
-        public string PluginName => "账号登录 (Account Login)";
+        public string PluginName => "云端账户 (Account Login)";
         public string CommandName => "LS_LOGIN";
         public string Category => "核心模块";
         public string IconName => "Account.png";

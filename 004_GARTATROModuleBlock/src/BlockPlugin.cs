@@ -85,7 +85,7 @@ namespace GARTATRO.Module.Block
                 // LSStyles.xaml from being merged twice.
                 if (!dictionaries.Any(d => d.Source != null && d.Source.ToString().Contains("LSStyles.xaml"))) {
                     dictionaries.Add(new System.Windows.ResourceDictionary {
-                        Source = new Uri("pack://application:,,,/LS.Common;component/Themes/LSStyles.xaml", UriKind.RelativeOrAbsolute)
+                        Source = new Uri("pack://application:,,,/GARTATRO.Common;component/Themes/LSStyles.xaml", UriKind.RelativeOrAbsolute)
                     });
                 }
             } catch { /* 忽略资源加载失败，避免影响插件加载 */ }

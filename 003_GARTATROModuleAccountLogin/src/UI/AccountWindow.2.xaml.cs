@@ -131,7 +131,7 @@ namespace GARTATRO.Module.AccountLogin.UI
                                 string machineCodeResp = json[StringTable.GetText77()]?.ToString() ?? StringTable.GetText78();
                                 bool isStandalone = json[StringTable.GetText79()]?.Value<bool>() ?? false;
 
-                                AuthService.LoginSuccess(user, pwd, expiryStr, displayName, isStandalone);
+                                AuthService.LoginSuccess(user, pwd, displayName, expiryStr, isStandalone);
                                 string typeText = isStandalone ? StringTable.GetText41() : StringTable.GetText40();
                                 MessageBox.Show($"{StringTable.GetText80()}{user}{StringTable.GetText81()}{machineCodeResp}{StringTable.GetText82()}{typeText}{StringTable.GetText83()}", StringTable.GetText84());
                                 RefreshUIStatus();

@@ -5,7 +5,7 @@ namespace GARTATRO.Module.Block.UI
     public partial class MainView : UserControl
     {
         /// <summary>
-        /// Its XAML holds only an empty Grid, so it shows nothing.
+        /// Hosts the block tools (BlockControl).
         /// </summary>
         public MainView()
         {

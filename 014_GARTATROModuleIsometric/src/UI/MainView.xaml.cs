@@ -6,7 +6,7 @@ namespace GARTATRO.Module.Isometric.UI
     {
         public MainView()
         {
-            // Loads the XAML markup; the grid holds no controls yet.
+            // Loads the XAML markup, which hosts IsoControl.
             InitializeComponent();
         }
     }

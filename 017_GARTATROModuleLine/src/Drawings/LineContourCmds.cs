@@ -33,7 +33,7 @@ namespace GARTATRO.Module.Line.Drawings
             // types even if a wildcard or a later edit would admit them.
             TypedValue[] tvs = new TypedValue[]
             {
-                new TypedValue((int)DxfCode.Start, "GEOMETRY,LINE,ARC,CIRCLE,LWPOLYLINE,POLYLINE,SPLINE,ELLIPSE,BLOCKREF"),
+                new TypedValue((int)DxfCode.Start, "GEOMETRY,LINE,ARC,CIRCLE,LWPOLYLINE,POLYLINE,SPLINE,ELLIPSE,INSERT"),
                 new TypedValue((int)DxfCode.Operator, "<NOT"),
                     new TypedValue((int)DxfCode.Start, "TEXT,MTEXT,DIMENSION,LEADER,MULTILEADER"),
                 new TypedValue((int)DxfCode.Operator, "NOT>")

@@ -8,6 +8,7 @@ using System;
 using System.Collections.Generic;
 using System.Linq;
 using System.Runtime.Versioning;
+using Application = Autodesk.AutoCAD.ApplicationServices.Core.Application;
 
 namespace GARTATRO.Module.Line.Drawings
 {
