@@ -57,7 +57,7 @@ Partial Module go_Grading
             If MyPlugin.ShowAbout() Then dialog_About(False)
 
             ' Ends only when the license is validated (success or error)
-            If MyPlugin.License.ValidationState <> obj_License.eValidationState.Success Then Return Rhino.Commands.Result.Failure
+            If MyPlugin.License.ValidationState <> obj_License.eValidationState.Valid Then Return Rhino.Commands.Result.Failure
 
 
             ''' *** --- WIRE ---

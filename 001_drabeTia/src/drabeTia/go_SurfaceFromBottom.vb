@@ -20,7 +20,7 @@ Module go_SurfaceFromBottom
 
       If MyPlugin.ShowAbout Then go_About.dialog_About(False)
 
-      If MyPlugin.License.ValidationState <> [lib].net.obj_License.eValidationState.IsValid Then Return Rhino.Commands.Result.Failure
+      If MyPlugin.License.ValidationState <> [lib].net.obj_License.eValidationState.Valid Then Return Rhino.Commands.Result.Failure
 
       Dim vCP As obj_SurfaceFromBottom = Nothing
       If Not obj_SurfaceFromBottom.ParseXML(My.Settings.obj_SurfaceFromBottom, vCP) Then vCP = New obj_SurfaceFromBottom(True)

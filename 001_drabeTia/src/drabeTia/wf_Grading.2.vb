@@ -37,11 +37,11 @@ Namespace drabeTia
 
                 'Objects
 
-                If (_Grading.Type = obj_GradingIO.eGradingType.eBoundaryBox) Then
+                If (_Grading.Type = obj_GradingIO.eGradingType.BoundaryBox) Then
 
                     Me.Text = MyPlugin.d.Get("Grading") & " [" & MyPlugin.d.Get("Boundary box") & "]"
 
-                ElseIf (_Grading.Type = obj_GradingIO.eGradingType.eLengthWidthHeight) Then
+                ElseIf (_Grading.Type = obj_GradingIO.eGradingType.LengthWidthHeight) Then
 
                     Me.Text = MyPlugin.d.Get("Grading") & " [" & MyPlugin.d.Get("Length, width and height") & "]"
 
@@ -64,7 +64,7 @@ Namespace drabeTia
                 lbObjects_CopyVector.Text = MyPlugin.d.Get("Copy vector")
                 lbObjects_Ball.Text = MyPlugin.d.Get("Ball curve")
 
-                If (_Grading.Type = obj_GradingIO.eGradingType.eBoundaryBox Or _Grading.Type = obj_GradingIO.eGradingType.eLengthWidthHeight) Then
+                If (_Grading.Type = obj_GradingIO.eGradingType.BoundaryBox Or _Grading.Type = obj_GradingIO.eGradingType.LengthWidthHeight) Then
 
                     lbObjects_Bottom.Text = MyPlugin.d.Get("Bottom curve")
 
@@ -78,7 +78,7 @@ Namespace drabeTia
 
                 'Dimensions
 
-                If (_Grading.Type = obj_GradingIO.eGradingType.eBoundaryBox) Then
+                If (_Grading.Type = obj_GradingIO.eGradingType.BoundaryBox) Then
 
                     ' Box grading hides both the bottom and the ball rows. The objects-to-grade
                     ' panel takes the bottom row's place, and the group box shrinks by two
@@ -89,7 +89,7 @@ Namespace drabeTia
                     gbObjects.Size = New Size(gbObjects.Size.Width, gbObjects.Size.Height - 50)
                     gbDimensions.Location = New Point(gbDimensions.Location.X, gbDimensions.Location.Y - 50)
 
-                ElseIf (_Grading.Type = obj_GradingIO.eGradingType.eLengthWidthHeight) Then
+                ElseIf (_Grading.Type = obj_GradingIO.eGradingType.LengthWidthHeight) Then
 
                     ' Only the ball row is hidden here, so the layout moves up by one 25-pixel
                     ' row.
@@ -104,13 +104,13 @@ Namespace drabeTia
                 ' The dimension fields are shown read-only; the whole group is disabled.
                 gbDimensions.Enabled = False
 
-                If (_Grading.Type = obj_GradingIO.eGradingType.eBoundaryBox) Then
+                If (_Grading.Type = obj_GradingIO.eGradingType.BoundaryBox) Then
 
                     lbDimensions_Length.Text = MyPlugin.d.Get("X")
                     lbDimensions_Width.Text = MyPlugin.d.Get("Y")
                     lbDimensions_Height.Text = MyPlugin.d.Get("Z")
 
-                ElseIf (_Grading.Type = obj_GradingIO.eGradingType.eLengthWidthHeight) Then
+                ElseIf (_Grading.Type = obj_GradingIO.eGradingType.LengthWidthHeight) Then
 
                     lbDimensions_Length.Text = MyPlugin.d.Get("Length")
                     lbDimensions_Width.Text = MyPlugin.d.Get("Width")

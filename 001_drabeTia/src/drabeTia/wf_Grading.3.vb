@@ -44,7 +44,7 @@ Namespace drabeTia
 
         If Not _Grading.Origin.IsValid Then
           Me.pnObjects_CopyVector.Enabled = False
-          Me.pbObjects_CopyVector.Image = [lib].net.IconFactory.GetIcon(My.Resources.flatastic1_delete_svg, "flatastic1_delete_svg", _IconSize, [lib].net.IconFactory.eIconVariant.DISABELD)
+          Me.pbObjects_CopyVector.Image = [lib].net.IconFactory.GetIcon(My.Resources.flatastic1_delete_svg, "flatastic1_delete_svg", _IconSize, [lib].net.IconFactory.eIconVariant.Disabled)
         Else
           Me.pnObjects_CopyVector.Enabled = True
 
@@ -79,9 +79,9 @@ Namespace drabeTia
           Tip.SetToolTip(Me.pbObjects_Bottom, MyPlugin.d.Get("Objects missing."))
           Me.pbObjects_Bottom.Image = [lib].net.IconFactory.GetIcon(My.Resources.flatastic1_delete_svg, "flatastic1_delete_svg", _IconSize)
           Me.pnObjects_Ball.Enabled = False
-          Me.pbObjects_Ball.Image = [lib].net.IconFactory.GetIcon(My.Resources.flatastic1_delete_svg, "flatastic1_delete_svg", _IconSize, [lib].net.IconFactory.eIconVariant.DISABELD)
+          Me.pbObjects_Ball.Image = [lib].net.IconFactory.GetIcon(My.Resources.flatastic1_delete_svg, "flatastic1_delete_svg", _IconSize, [lib].net.IconFactory.eIconVariant.Disabled)
           Me.pnObjects_ObjsToGrade.Enabled = False
-          Me.pbObjects_ObjsToGrade.Image = [lib].net.IconFactory.GetIcon(My.Resources.flatastic1_delete_svg, "flatastic1_delete_svg", _IconSize, [lib].net.IconFactory.eIconVariant.DISABELD)
+          Me.pbObjects_ObjsToGrade.Image = [lib].net.IconFactory.GetIcon(My.Resources.flatastic1_delete_svg, "flatastic1_delete_svg", _IconSize, [lib].net.IconFactory.eIconVariant.Disabled)
         Else
           Tip.SetToolTip(Me.lbObjects_Bottom, "")
           Tip.SetToolTip(Me.pbObjects_Bottom, "")
@@ -94,7 +94,7 @@ Namespace drabeTia
             Tip.SetToolTip(Me.pbObjects_Ball, MyPlugin.d.Get("Objects missing."))
             Me.pbObjects_Ball.Image = [lib].net.IconFactory.GetIcon(My.Resources.flatastic1_delete_svg, "flatastic1_delete_svg", _IconSize)
             Me.pnObjects_ObjsToGrade.Enabled = False
-            Me.pbObjects_ObjsToGrade.Image = [lib].net.IconFactory.GetIcon(My.Resources.flatastic1_delete_svg, "flatastic1_delete_svg", _IconSize, [lib].net.IconFactory.eIconVariant.DISABELD)
+            Me.pbObjects_ObjsToGrade.Image = [lib].net.IconFactory.GetIcon(My.Resources.flatastic1_delete_svg, "flatastic1_delete_svg", _IconSize, [lib].net.IconFactory.eIconVariant.Disabled)
 
           Else
             Tip.SetToolTip(Me.lbObjects_Ball, "")

@@ -44,7 +44,7 @@ Friend Module go_CurveMorph
       MyPlugin.License.UpdateState()
       Rhino.RhinoApp.SetCommandPrompt("")
       If MyPlugin.ShowAbout = True Then Call go_About.dialog_About(False)
-      If MyPlugin.License.ValidationState <> [lib].net.obj_License.eValidationState.eValid Then
+      If MyPlugin.License.ValidationState <> [lib].net.obj_License.eValidationState.Valid Then
         ' Returning here skips the closing log entry and the redraw.
         Return Rhino.Commands.Result.Failure
       End If
