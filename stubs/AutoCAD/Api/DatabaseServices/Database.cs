@@ -305,6 +305,14 @@ namespace Autodesk.AutoCAD.DatabaseServices
 
         public Database Wblock() => AcStandIn.Internals.Cloner.WblockAll(this);
 
+        // Keeps in the collection only the objects nothing refers to (and that the drawing does not need).
+        public void Purge(ObjectIdCollection ids)
+        {
+            var used = AcStandIn.Internals.References.Used(Store);
+            for (int i = ids.Count - 1; i >= 0; i--)
+                if (ids[i].Store != Store || used.Contains(ids[i].HandleValue) || ids[i].IsErased) ids.RemoveAt(i);
+        }
+
         public ObjectId TryGetObjectId(Handle handle) => Store.Objects.ContainsKey(handle.Value) ? Store.Id(handle.Value) : ObjectId.Null;
 
         public ObjectId GetObjectId(bool createIfNotFound, Handle objHandle, int identifier)
