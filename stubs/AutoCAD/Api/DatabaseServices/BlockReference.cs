@@ -214,8 +214,6 @@ namespace Autodesk.AutoCAD.DatabaseServices
 
         internal override void RemapIds(AcStandIn.Internals.IdMap map) { btrId = map.Id(btrId); }
 
-        internal override string Describe() =>
-            "block " + Name + " at " + F(position) + " rotation " + F(rotation * 180 / Math.PI) + " scale " + F(scale.X) + "," + F(scale.Y);
     }
 
     public class DynamicBlockReferencePropertyCollection : ICollection, IEnumerable<DynamicBlockReferenceProperty>

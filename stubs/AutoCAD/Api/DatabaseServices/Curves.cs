@@ -52,7 +52,6 @@ namespace Autodesk.AutoCAD.DatabaseServices
             if (index == 0) start += offset; else if (index == 1) end += offset;
         }
 
-        internal override string Describe() => "from " + F(start) + " to " + F(end) + " length " + F(Length);
     }
 
     [Serializable]
@@ -156,8 +155,6 @@ namespace Autodesk.AutoCAD.DatabaseServices
             if (a.Normal.Z >= 0) { startAngle = Geo.Norm(sa); endAngle = Geo.Norm(ea); } else { startAngle = Geo.Norm(ea); endAngle = Geo.Norm(sa); }
         }
 
-        internal override string Describe() =>
-            "center " + F(center) + " radius " + F(radius) + " start angle " + F(startAngle * 180 / Math.PI) + " end angle " + F(endAngle * 180 / Math.PI);
     }
 
     [Serializable]
@@ -217,7 +214,6 @@ namespace Autodesk.AutoCAD.DatabaseServices
         internal override List<Point3d> StretchPointList() => new List<Point3d> { center };
         internal override void MoveStretchPoint(int index, Vector3d offset) { if (index == 0) center += offset; }
 
-        internal override string Describe() => "center " + F(center) + " radius " + F(radius);
     }
 
     [Serializable]
@@ -285,7 +281,6 @@ namespace Autodesk.AutoCAD.DatabaseServices
             center = c;
         }
 
-        internal override string Describe() => "center " + F(center) + " major radius " + F(MajorRadius) + " minor radius " + F(MinorRadius);
     }
 
     [Serializable]
@@ -316,7 +311,6 @@ namespace Autodesk.AutoCAD.DatabaseServices
             basePoint = p;
         }
 
-        internal override string Describe() => "base point " + F(basePoint) + " direction " + F(unitDir.X) + "," + F(unitDir.Y);
     }
 
     [Serializable]
@@ -563,13 +557,6 @@ namespace Autodesk.AutoCAD.DatabaseServices
             vertices[index] = v;
         }
 
-        internal override string Describe()
-        {
-            var sb = new System.Text.StringBuilder((closed ? "closed" : "open") + " " + vertices.Count + " vertices:");
-            foreach (var v in vertices) sb.Append(' ').Append(F(v.Pt.X)).Append(',').Append(F(v.Pt.Y)).Append(v.Bulge != 0 ? " bulge " + F(v.Bulge) : "");
-            if (closed || IsClosedCurve) sb.Append(" area ").Append(F(Area));
-            return sb.ToString();
-        }
     }
 
     [Serializable]
@@ -640,7 +627,6 @@ namespace Autodesk.AutoCAD.DatabaseServices
             return r;
         }
 
-        internal override string Describe() => (closed ? "closed" : "open") + " " + vertices.Count + " vertices, length " + F(CurveLength);
     }
 
     [Serializable]
@@ -689,11 +675,5 @@ namespace Autodesk.AutoCAD.DatabaseServices
         internal override List<Point3d> StretchPointList() => new List<Point3d>(points);
         internal override void MoveStretchPoint(int index, Vector3d offset) { if (index >= 0 && index < points.Count) points[index] += offset; }
 
-        internal override string Describe()
-        {
-            var sb = new System.Text.StringBuilder((closed ? "closed" : "open") + " " + points.Count + " vertices:");
-            foreach (var p in points) sb.Append(' ').Append(F(p));
-            return sb.ToString();
-        }
     }
 }

@@ -115,7 +115,6 @@ namespace Autodesk.AutoCAD.DatabaseServices
 
         internal override void RemapIds(AcStandIn.Internals.IdMap map) { if (dimStyle != 0) dimStyle = map.Handle(dimStyle); }
 
-        internal override string Describe() => "measurement " + F(Measurement) + " text \"" + ShownText + "\"";
 
         internal static Point3d Project(Point3d p, Point3d onLine, Vector3d dir)
         {

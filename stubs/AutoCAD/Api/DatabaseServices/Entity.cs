@@ -223,11 +223,7 @@ namespace Autodesk.AutoCAD.DatabaseServices
 
         public void GetGripPoints(Point3dCollection gripPoints, IntegerCollection snapModes, IntegerCollection geometryIds) => GetStretchPoints(gripPoints);
 
-        // A line of text for LIST: the geometry in a few numbers.
-        internal virtual string Describe() => "";
 
-        internal static string F(double v) => v.ToString("0.####", CultureInfo.InvariantCulture);
-        internal static string F(Point3d p) => F(p.X) + "," + F(p.Y) + (Math.Abs(p.Z) > 1e-12 ? "," + F(p.Z) : "");
     }
 
     // Curves share one model: the outline as segments walked from start to end, and a parameter per class.

@@ -328,7 +328,6 @@ namespace Autodesk.AutoCAD.DatabaseServices
                 }
         }
 
-        internal override string Describe() => "pattern " + patternName + ", " + loops.Count + " loop(s)" + (loops.Count > 0 ? ", area " + F(Area) : "");
     }
 
     // A planar area bounded by closed loops (kept as polygons; arcs are sampled).
@@ -515,7 +514,6 @@ namespace Autodesk.AutoCAD.DatabaseServices
             return r;
         }
 
-        internal override string Describe() => loops.Count + " loop(s), area " + F(Area);
     }
 
     [Serializable]
@@ -583,6 +581,5 @@ namespace Autodesk.AutoCAD.DatabaseServices
             return new Entity[] { pl };
         }
 
-        internal override string Describe() => StretchPointList().Count + " corner(s)";
     }
 }

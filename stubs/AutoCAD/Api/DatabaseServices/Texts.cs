@@ -201,7 +201,6 @@ namespace Autodesk.AutoCAD.DatabaseServices
 
         internal override void RemapIds(AcStandIn.Internals.IdMap map) { if (textStyle != 0) textStyle = map.Handle(textStyle); }
 
-        internal override string Describe() => "\"" + textString + "\" at " + F(justify == AttachmentPoint.BaseLeft ? position : alignmentPoint) + " height " + F(height);
     }
 
     [Serializable]
@@ -225,7 +224,6 @@ namespace Autodesk.AutoCAD.DatabaseServices
         public bool Preset { get => preset; set => Set(ref preset, value); }
         public bool Verifiable { get => verifiable; set => Set(ref verifiable, value); }
 
-        internal override string Describe() => "tag " + tag + " default \"" + textString + "\"";
     }
 
     [Serializable]
@@ -330,7 +328,6 @@ namespace Autodesk.AutoCAD.DatabaseServices
 
         internal override void RemapIds(AcStandIn.Internals.IdMap map) { if (textStyle != 0) textStyle = map.Handle(textStyle); }
 
-        internal override string Describe() => "\"" + Text.Replace("\n", "\\P") + "\" at " + F(location) + " height " + F(textHeight);
     }
 
     [Serializable]
@@ -427,6 +424,5 @@ namespace Autodesk.AutoCAD.DatabaseServices
             return r;
         }
 
-        internal override string Describe() => leaderLines.Count + " leader line(s)" + (mtext != null ? " text \"" + mtext.Text + "\"" : "");
     }
 }
