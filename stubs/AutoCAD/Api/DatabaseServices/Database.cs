@@ -333,10 +333,20 @@ namespace Autodesk.AutoCAD.DatabaseServices
     {
         private static Database _working;
 
+        // The active document's database, unless code has set another one.
         public static Database WorkingDatabase
         {
-            get => _working;
-            set => _working = value;
+            get => _working ?? ActiveDocumentDatabase;
+            set => _working = value == ActiveDocumentDatabase ? null : value;
+        }
+
+        private static Database ActiveDocumentDatabase
+        {
+            get
+            {
+                try { return Autodesk.AutoCAD.ApplicationServices.Core.Application.DocumentManager.MdiActiveDocument?.Database; }
+                catch (System.Exception) { return null; }
+            }
         }
 
         public static HostApplicationServices Current { get; } = new HostApplicationServices();
