@@ -16,31 +16,11 @@ Namespace [lib].net
 
         Private ReadOnly _AppInfo As obj_AppInfo
         Private ReadOnly _d As obj_Dictionary
-        Private _AvailableVersion As Version
-        Private _Package As FileInfo
 
         Public Sub New(ByVal ivAppInfo As obj_AppInfo, ByVal ivDictionary As obj_Dictionary)
             _AppInfo = ivAppInfo
             _d = ivDictionary
         End Sub
-
-        ''' <summary>
-        ''' The newer version found by the last check, or Nothing.
-        ''' </summary>
-        Public ReadOnly Property AvailableVersion As Version
-            Get
-                Return _AvailableVersion
-            End Get
-        End Property
-
-        ''' <summary>
-        ''' The downloaded package of AvailableVersion, or Nothing.
-        ''' </summary>
-        Public ReadOnly Property Package As FileInfo
-            Get
-                Return _Package
-            End Get
-        End Property
 
         ''' <summary>
         ''' Checks the server when the last check is ivDays days old or more (or never happened).
@@ -82,8 +62,6 @@ Namespace [lib].net
                 Dim package As New FileInfo(Path.Combine(folder.FullName, fileName))
                 File.WriteAllBytes(package.FullName, bytes)
 
-                _AvailableVersion = available
-                _Package = package
                 Dim message As String = If(_d Is Nothing, "{0}: version {1} is available ({2}).", _d.Get("{0}: version {1} is available ({2})."))
                 Rhino.RhinoApp.WriteLine(String.Format(message, _AppInfo.Name, available, package.FullName))
                 Return True

@@ -32,11 +32,8 @@ Namespace [lib].net
 #Region "Fields"
         Private _Created As DateTime
         Private _AppInfo As obj_AppInfo
-        Private _d As obj_Dictionary
         Private _ValidationState As eValidationState = eValidationState.Unknown
         Private _UserAction As eUserAction = eUserAction.Nothing
-        Private _Message As String
-        Private _LastCheck As DateTime = DateTime.MinValue
 #End Region
 
 #Region "Properties"
@@ -50,24 +47,11 @@ Namespace [lib].net
                 Return _UserAction
             End Get
         End Property
-        ''' <summary>
-        ''' The server's message of the last answer (translated), or why there was none.
-        ''' </summary>
-        Public ReadOnly Property Message As String
-            Get
-                Return _Message
-            End Get
-        End Property
-        Public ReadOnly Property LastCheck As DateTime
-            Get
-                Return _LastCheck
-            End Get
-        End Property
 #End Region
 
         ''' <summary>
-        ''' ivArgs = {creation time (UTC ticks, Long), obj_AppInfo, obj_Dictionary}. The state
-        ''' starts Unknown; UpdateState asks the server.
+        ''' ivArgs = {creation time (UTC ticks, Long), obj_AppInfo, obj_Dictionary}; the dictionary is
+        ''' not needed by the client. The state starts Unknown; UpdateState asks the server.
         ''' </summary>
         Public Shared Function TryParse(ByVal ivArgs As List(Of Object), ByRef item As obj_License) As Boolean
             Try
@@ -76,7 +60,6 @@ Namespace [lib].net
                 Dim rc As New obj_License
                 rc._Created = New DateTime(Convert.ToInt64(ivArgs(0), CultureInfo.InvariantCulture), DateTimeKind.Utc)
                 rc._AppInfo = CType(ivArgs(1), obj_AppInfo)
-                rc._d = TryCast(ivArgs(2), obj_Dictionary)
                 item = rc
                 Return True
             Catch ex As Exception
@@ -87,20 +70,18 @@ Fail:
         End Function
 
         ''' <summary>
-        ''' Asks the server for the licence of this product and machine and sets ValidationState,
-        ''' UserAction and Message from the answer.
+        ''' Asks the server for the licence of this product and machine and sets ValidationState
+        ''' and UserAction from the answer.
         ''' </summary>
         Public Sub UpdateState()
             Dim answer As String = Nothing
             Dim result As lib_Remote.eDownloadResult = lib_Remote.PostRequest(
                 New Uri(lib_Remote.ServerUrl, "license/validate").AbsoluteUri,
                 BaseParams("VALIDATE"), 10000, answer)
-            _LastCheck = DateTime.UtcNow
             _UserAction = eUserAction.Nothing
 
             If result = lib_Remote.eDownloadResult.Error_Connection Then
                 _ValidationState = eValidationState.Unknown
-                _Message = Translate("The licence server cannot be reached.")
                 Return
             End If
 
@@ -108,11 +89,10 @@ Fail:
             Try
                 Dim json As JObject = JObject.Parse(answer)
                 valid = json.Value(Of Boolean?)("valid").GetValueOrDefault(False)
-                _Message = Translate(json.Value(Of String)("message"))
                 Dim action As String = json.Value(Of String)("action")
                 If Not String.IsNullOrWhiteSpace(action) Then [Enum].TryParse(action, True, _UserAction)
             Catch ex As Exception
-                _Message = Translate("The licence server gave an invalid answer.")
+                ' Not JSON: not a grant.
             End Try
             ' A 2xx status and "valid": true are both needed.
             _ValidationState = If(result = lib_Remote.eDownloadResult.Success_NewContent AndAlso valid,
@@ -149,10 +129,6 @@ Fail:
                 {"Timestamp", DateTime.UtcNow.Ticks.ToString(CultureInfo.InvariantCulture)}}
         End Function
 
-        Private Function Translate(ByVal ivText As String) As String
-            If ivText Is Nothing Then Return Nothing
-            Return If(_d Is Nothing, ivText, _d.Get(ivText))
-        End Function
 
     End Class
 
