@@ -1,6 +1,5 @@
 using System.Windows;
 using System.Windows.Controls;
-using Autodesk.AutoCAD.ApplicationServices;
 using GARTATRO.Module.Door.Commands;
 using GARTATRO.Module.Door.Models;
 
@@ -22,7 +21,7 @@ namespace GARTATRO.Module.Door.UI
         // 按钮 Tag 为命令名，发送到当前文档
         private void BtnCommand_Click(object sender, RoutedEventArgs e)
         {
-            var doc = Application.DocumentManager.MdiActiveDocument;
+            var doc = Autodesk.AutoCAD.ApplicationServices.Application.DocumentManager.MdiActiveDocument;
             if (doc != null && sender is Button btn && btn.Tag is string cmd)
             {
                 doc.SendStringToExecute(cmd + " ", true, false, false);
