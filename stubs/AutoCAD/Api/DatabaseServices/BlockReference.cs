@@ -155,6 +155,15 @@ namespace Autodesk.AutoCAD.DatabaseServices
             return r;
         }
 
+        internal override List<Seg> PlotSegs()
+        {
+            var r = new List<Seg>();
+            var m = BlockTransform;
+            foreach (var e in VisibleContents())
+                foreach (var s in e.PlotSegs()) r.Add(s.Transformed(m));
+            return r;
+        }
+
         public override Extents3d GeometricExtents
         {
             get

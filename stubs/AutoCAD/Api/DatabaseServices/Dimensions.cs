@@ -92,6 +92,8 @@ namespace Autodesk.AutoCAD.DatabaseServices
             return r;
         }
 
+        internal override List<Seg> PlotSegs() => LineSegs();
+
         internal override IEnumerable<Entity> ExplodeCore()
         {
             var r = new List<Entity>();

@@ -144,6 +144,9 @@ namespace Autodesk.AutoCAD.DatabaseServices
         // The entity's outline as lines and arcs in world coordinates (intersections, hit tests, plotting).
         internal virtual List<Seg> OutlineSegs() => new List<Seg>();
 
+        // The lines a plot draws: the outline, except for text (plots carry no fonts).
+        internal virtual List<Seg> PlotSegs() => OutlineSegs();
+
         public virtual Extents3d GeometricExtents
         {
             get

@@ -162,6 +162,8 @@ namespace Autodesk.AutoCAD.DatabaseServices
 
         internal double Width => TextBox.Width(textString, height, widthFactor);
 
+        internal override List<Seg> PlotSegs() => new List<Seg>();
+
         internal override List<Seg> OutlineSegs()
         {
             bool left = justify == AttachmentPoint.BaseLeft || justify == AttachmentPoint.BaseAlign || justify == AttachmentPoint.BaseFit;
@@ -280,6 +282,8 @@ namespace Autodesk.AutoCAD.DatabaseServices
         }
 
         public double ActualHeight => textHeight + (Lines.Length - 1) * textHeight * 1.6667 * lineSpacingFactor;
+
+        internal override List<Seg> PlotSegs() => new List<Seg>();
 
         internal override List<Seg> OutlineSegs()
         {
@@ -400,6 +404,13 @@ namespace Autodesk.AutoCAD.DatabaseServices
                 if (l.Count == 1) r.Add(Seg.Line(l[0], l[0]));
             }
             if (mtext != null && contentType == ContentType.MTextContent && !string.IsNullOrEmpty(mtext.contents)) r.AddRange(mtext.OutlineSegs());
+            return r;
+        }
+
+        internal override List<Seg> PlotSegs()
+        {
+            var r = new List<Seg>();
+            foreach (var l in leaderLines) for (int i = 0; i + 1 < l.Count; i++) r.Add(Seg.Line(l[i], l[i + 1]));
             return r;
         }
 

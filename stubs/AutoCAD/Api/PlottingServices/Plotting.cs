@@ -204,7 +204,7 @@ namespace Autodesk.AutoCAD.PlottingServices
                 var pen = new XPen(XColors.Black, 0.5);
                 foreach (var e in plotted)
                 {
-                    foreach (var s in e.OutlineSegs())
+                    foreach (var s in e.PlotSegs())
                     {
                         var pts = Geo.Sample(new[] { s });
                         for (int i = 0; i + 1 < pts.Count; i++) gfx.DrawLine(pen, toPage(pts[i]), toPage(pts[i + 1]));
