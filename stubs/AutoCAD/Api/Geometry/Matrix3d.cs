@@ -57,7 +57,17 @@ namespace Autodesk.AutoCAD.Geometry
         public static Matrix3d Mirroring(Point3d point) => Scaling(-1, point);
 
         // Reflection about a line in 3D (a half-turn about the line).
-        public static Matrix3d Mirroring(Line3d line) => Rotation(Math.PI, line.Direction, line.PointOnLine);
+        public static Matrix3d Mirroring(Line3d line)
+        {
+            var k = line.Direction;
+            var a = line.PointOnLine;
+            var h = new Matrix3d(new double[] {
+                2 * k.X * k.X - 1, 2 * k.X * k.Y, 2 * k.X * k.Z, 0,
+                2 * k.Y * k.X, 2 * k.Y * k.Y - 1, 2 * k.Y * k.Z, 0,
+                2 * k.Z * k.X, 2 * k.Z * k.Y, 2 * k.Z * k.Z - 1, 0,
+                0, 0, 0, 1 });
+            return Displacement(a.GetAsVector()) * h * Displacement(a.GetAsVector().Negate());
+        }
 
         public static Matrix3d Mirroring(Plane plane)
         {
