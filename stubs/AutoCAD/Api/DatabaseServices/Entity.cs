@@ -157,7 +157,10 @@ namespace Autodesk.AutoCAD.DatabaseServices
             }
         }
 
-        public virtual Extents3d Bounds => GeometricExtents;
+        public virtual Extents3d? Bounds
+        {
+            get { try { return GeometricExtents; } catch (Runtime.Exception) { return null; } }
+        }
 
         public virtual void TransformBy(Matrix3d transform)
         {
