@@ -212,10 +212,10 @@ namespace AcStandIn.Internals
                 var r = new System.Collections.Generic.List<string>();
                 foreach (var s in Sizes)
                 {
-                    r.Add($"ISO_full_bleed_{s.Key}_({s.H:0.00}_x_{s.W:0.00}_MM)");
-                    r.Add($"ISO_full_bleed_{s.Key}_({s.W:0.00}_x_{s.H:0.00}_MM)");
-                    r.Add($"ISO_{s.Key}_({s.H:0.00}_x_{s.W:0.00}_MM)");
-                    r.Add($"ISO_{s.Key}_({s.W:0.00}_x_{s.H:0.00}_MM)");
+                    r.Add(FormattableString.Invariant($"ISO_full_bleed_{s.Key}_({s.H:0.00}_x_{s.W:0.00}_MM)"));
+                    r.Add(FormattableString.Invariant($"ISO_full_bleed_{s.Key}_({s.W:0.00}_x_{s.H:0.00}_MM)"));
+                    r.Add(FormattableString.Invariant($"ISO_{s.Key}_({s.H:0.00}_x_{s.W:0.00}_MM)"));
+                    r.Add(FormattableString.Invariant($"ISO_{s.Key}_({s.W:0.00}_x_{s.H:0.00}_MM)"));
                 }
                 return r.ToArray();
             }
