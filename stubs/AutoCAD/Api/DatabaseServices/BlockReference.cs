@@ -316,16 +316,17 @@ namespace AcStandIn
             {
                 var copy = new BlockTableRecord { name = "*U", origin = source.origin, dynamicSource = source.handle };
                 db.BlockTableObject.Add(copy);
+                var stretches = new List<Tuple<DynamicParameter, Vector3d>>();
+                foreach (var p in source.dynamicParameters)
+                {
+                    if (!p.HasStretch) continue;
+                    double delta = Convert.ToDouble(br.DynamicValueOf(p)) - Convert.ToDouble(p.DefaultValue);
+                    if (Math.Abs(delta) > 1e-12) stretches.Add(Tuple.Create(p, new Vector3d(p.Direction.X * delta, p.Direction.Y * delta, 0)));
+                }
                 foreach (var e in source.LiveEntities())
                 {
                     var c = (Entity)e.Clone();
-                    foreach (var p in source.dynamicParameters)
-                    {
-                        if (!p.HasStretch) continue;
-                        double delta = Convert.ToDouble(br.DynamicValueOf(p)) - Convert.ToDouble(p.DefaultValue);
-                        if (Math.Abs(delta) < 1e-12) continue;
-                        Stretch(c, p, new Vector3d(p.Direction.X * delta, p.Direction.Y * delta, 0));
-                    }
+                    Stretch(c, stretches);
                     copy.AppendEntity(c);
                 }
                 br.btrId = copy.ObjectId;
@@ -335,20 +336,25 @@ namespace AcStandIn
         private static bool Inside(DynamicParameter p, Point3d q) =>
             q.X >= p.WindowMin.X - 1e-9 && q.X <= p.WindowMax.X + 1e-9 && q.Y >= p.WindowMin.Y - 1e-9 && q.Y <= p.WindowMax.Y + 1e-9;
 
-        // Like the STRETCH command: whole objects inside the window move, crossing ones move their inside points.
-        private static void Stretch(Entity e, DynamicParameter p, Vector3d offset)
+        // Like the STRETCH command, with every window taken on the definition's own geometry: points inside a
+        // window move by its offset (offsets of overlapping windows add up); an object wholly moved is translated.
+        private static void Stretch(Entity e, List<Tuple<DynamicParameter, Vector3d>> stretches)
         {
             var pts = e.StretchPointList();
             if (pts.Count == 0) return;
-            bool all = true;
-            var inside = new List<int>();
-            for (int i = 0; i < pts.Count; i++) { if (Inside(p, pts[i])) inside.Add(i); else all = false; }
-            if (all || e is Circle || e is DBText || e is MText || e is BlockReference)
+            var moves = new Vector3d[pts.Count];
+            for (int i = 0; i < pts.Count; i++)
+                foreach (var st in stretches)
+                    if (Inside(st.Item1, pts[i])) moves[i] += st.Item2;
+            bool same = true;
+            for (int i = 1; i < moves.Length; i++) if (!moves[i].IsEqualTo(moves[0])) same = false;
+            if (same)
             {
-                if (all) e.TransformCore(Autodesk.AutoCAD.Geometry.Matrix3d.Displacement(offset));
+                if (!moves[0].IsZeroLength()) e.TransformCore(Autodesk.AutoCAD.Geometry.Matrix3d.Displacement(moves[0]));
                 return;
             }
-            foreach (var i in inside) e.MoveStretchPoint(i, offset);
+            if (e is Circle || e is DBText || e is MText || e is BlockReference) return;
+            for (int i = 0; i < moves.Length; i++) if (!moves[i].IsZeroLength()) e.MoveStretchPoint(i, moves[i]);
         }
     }
 }
