@@ -67,6 +67,8 @@ namespace GARTATRO.Module.Cabinet.Drawings
                     // the fallback matching at the end.
                     if (ent is DBText dt && dt.GetXDataForApplication("CabinetApp_CabinetStatistics") != null)
                     {
+                        // Labels are rewritten below, so they are upgraded to write while still open.
+                        dt.UpgradeOpen();
                         if (cabId != null) { if (!cabBalloon.ContainsKey(cabId)) cabBalloon[cabId] = new List<DBText>(); cabBalloon[cabId].Add(dt); }
                         else rogueBalloons.Add(dt);
                     }
@@ -77,7 +79,7 @@ namespace GARTATRO.Module.Cabinet.Drawings
                         // matching at the end.
                         if (ent.Layer == LayerConstants.LayerStructure || ent.Layer == LayerConstants.LayerCabinetDashed)
                         {
-                            if (cabId != null) { if (!cabGeometries.ContainsKey(cabId)) cabGeometries[cabId] = new List<Entity>(); cabGeometries[cabId].Add(ent); }
+                            if (cabId != null) { ent.UpgradeOpen(); if (!cabGeometries.ContainsKey(cabId)) cabGeometries[cabId] = new List<Entity>(); cabGeometries[cabId].Add(ent); }
                             else oldEntities.Add(ent);
                         }
                     }

@@ -346,7 +346,9 @@ namespace GARTATRO.Module.Cabinet.Drawings
             using (ResultBuffer newRb = new ResultBuffer())
             {
                 newRb.Add(new TypedValue(1001, "CabinetApp_CabinetStatistics"));
-                newRb.Add(new TypedValue(1000, "CABINET_BOM_DATA"));
+                // The label keeps its own tag, so frame, corner, desk, wall and cut-corner labels stay
+                // routable by the BOM.
+                newRb.Add(vals[1]);
                 newRb.Add(new TypedValue(1040, w));
                 newRb.Add(new TypedValue(1040, h));
                 // Indexes 2 and 3 are replaced with the measured size, and everything from depth

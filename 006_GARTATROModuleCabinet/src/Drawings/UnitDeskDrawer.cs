@@ -108,9 +108,9 @@ namespace GARTATRO.Module.Cabinet.Drawings
                 CreateRect(doc, p.X + W - st, top_base_y, st, D, true, crownGap, cabId);
                 
                 // 2. 俯视图顶板
-                double topW = W + pms.TopLeftEx + pms.TopRightEx;
+                topW = W + pms.TopLeftEx + pms.TopRightEx;
                 double topD = D - pms.TopRetract - pms.TopBackRetract;
-                double topX = p.X - pms.TopLeftEx;
+                topX = p.X - pms.TopLeftEx;
                 double topY = top_base_y + pms.TopRetract;
                 CreateRect(doc, topX, topY, topW, topD, false, 1.0, cabId);
                 
