@@ -190,7 +190,7 @@ namespace GARTATRO.Module.UnitInserts.Drawings
     {
         // 全面接管所有的 6 个专属指令
 
-        [CommandMethod("IN2D")]
+        // IN2D is _2DoorWardrobeCmds' command: the library's 动态块 tile sends it with the folder and Door2Params.
         public void Draw2D() { RunDynamicDraw("2门衣柜"); }
 
         [CommandMethod("IN3D")]
