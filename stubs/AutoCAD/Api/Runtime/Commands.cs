@@ -40,6 +40,8 @@ namespace Autodesk.AutoCAD.Runtime
         public Type Type { get; }
     }
 
+    public delegate void CommandCallback();
+
     public interface IExtensionApplication
     {
         void Initialize();

@@ -24,6 +24,8 @@ namespace AcStandIn
             public string Name;
             public MethodInfo Method;
             public CommandFlags Flags;
+            public string Group;
+            public Action Callback;
         }
 
         private static readonly Dictionary<string, RegisteredCommand> _commands = new Dictionary<string, RegisteredCommand>(StringComparer.OrdinalIgnoreCase);
@@ -177,12 +179,28 @@ namespace AcStandIn
                     if (_commands.TryGetValue(attr.GlobalName, out var first))
                     {
                         Write("  command " + attr.GlobalName + " declared again in " + type.FullName + "." + method.Name
-                              + "; the first (" + first.Method.DeclaringType.FullName + "." + first.Method.Name + ") is kept\n");
+                              + "; the first (" + (first.Method == null ? first.Group : first.Method.DeclaringType.FullName + "." + first.Method.Name) + ") is kept\n");
                         continue;
                     }
                     _commands[attr.GlobalName] = new RegisteredCommand { Name = attr.GlobalName, Method = method, Flags = attr.Flags };
                 }
             }
+        }
+
+        /// <summary>A command added at run time (Internal.Utils.AddCommand); a name that is already a command is refused.</summary>
+        internal static void AddCommand(string group, string name, CommandFlags flags, Action callback)
+        {
+            if (string.IsNullOrWhiteSpace(name)) throw new ArgumentException("A command needs a name.", nameof(name));
+            if (_commands.ContainsKey(name) || BuiltIns.Find(name) != null)
+                throw new Autodesk.AutoCAD.Runtime.Exception(ErrorStatus.DuplicateKey, "Command " + name + " exists.");
+            _commands[name] = new RegisteredCommand { Name = name, Flags = flags, Group = group, Callback = callback };
+        }
+
+        internal static void RemoveCommand(string group, string name)
+        {
+            if (name != null && _commands.TryGetValue(name, out var command) && command.Callback != null
+                && string.Equals(command.Group, group, StringComparison.OrdinalIgnoreCase))
+                _commands.Remove(name);
         }
 
         /// <summary>Reuses an assembly of the same simple name that is already loaded.</summary>
@@ -326,6 +344,11 @@ namespace AcStandIn
 
         private static void Invoke(RegisteredCommand command)
         {
+            if (command.Callback != null)
+            {
+                command.Callback();
+                return;
+            }
             object target = null;
             if (!command.Method.IsStatic)
             {
