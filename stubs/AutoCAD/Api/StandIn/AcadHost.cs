@@ -86,7 +86,7 @@ namespace AcStandIn
                              .OrderBy(f => f, StringComparer.OrdinalIgnoreCase))
                     LoadAndInitialize(file);
             }
-            Write("\n" + _commands.Count + " commands registered.\n");
+            WriteLine(_commands.Count + " commands registered.");
             RaiseIdle();
         }
 
@@ -114,7 +114,7 @@ namespace AcStandIn
         {
             if (!File.Exists(path))
             {
-                Write("Not found: " + path + "\n");
+                WriteLine("Not found: " + path);
                 return;
             }
             Assembly assembly;
@@ -124,24 +124,31 @@ namespace AcStandIn
             }
             catch (System.Exception ex)
             {
-                Write("Cannot load " + Path.GetFileName(path) + ": " + ex.Message + "\n");
+                WriteLine("Cannot load " + Path.GetFileName(path) + ": " + Describe(ex));
                 return;
             }
-            Write("Loaded " + assembly.GetName().Name + "\n");
+            WriteLine("Loaded " + assembly.GetName().Name);
             Type[] types;
             try { types = assembly.GetTypes(); }
             catch (ReflectionTypeLoadException ex)
             {
                 types = ex.Types.Where(t => t != null).ToArray();
-                Write("  " + (ex.Types.Length - types.Length) + " types of " + assembly.GetName().Name + " cannot load: "
-                      + ex.LoaderExceptions.FirstOrDefault()?.Message + "\n");
+                WriteLine("  " + (ex.Types.Length - types.Length) + " types of " + assembly.GetName().Name + " cannot load: "
+                      + ex.LoaderExceptions.FirstOrDefault()?.Message);
             }
 
+            types = types.Where(t => !t.Name.Contains("<")).ToArray(); // compiler-made closures hold no commands
+            var usable = new List<Type>();
             foreach (var type in types)
             {
                 bool isApp;
                 try { isApp = typeof(IExtensionApplication).IsAssignableFrom(type) && !type.IsAbstract && !type.IsInterface; }
-                catch { continue; }
+                catch (System.Exception ex)
+                {
+                    WriteLine("  " + type.FullName + " cannot load (its Initialize and commands cannot run): " + Describe(ex));
+                    continue;
+                }
+                usable.Add(type);
                 if (!isApp) continue;
                 try
                 {
@@ -150,12 +157,12 @@ namespace AcStandIn
                 }
                 catch (System.Exception ex)
                 {
-                    Write("  " + type.FullName + ".Initialize failed: " + Describe(ex) + "\n");
+                    WriteLine("  " + type.FullName + ".Initialize failed: " + Describe(ex));
                 }
             }
 
             var commandClasses = assembly.GetCustomAttributes(typeof(CommandClassAttribute), false).Cast<CommandClassAttribute>().Select(a => a.Type).ToList();
-            foreach (var type in commandClasses.Count > 0 ? commandClasses.ToArray() : types)
+            foreach (var type in commandClasses.Count > 0 ? commandClasses.Where(usable.Contains).ToList() : usable)
                 RegisterCommands(type);
         }
 
@@ -165,7 +172,7 @@ namespace AcStandIn
             try { methods = type.GetMethods(BindingFlags.Public | BindingFlags.Instance | BindingFlags.Static | BindingFlags.DeclaredOnly); }
             catch (System.Exception ex)
             {
-                Write("  cannot read the commands of " + type.FullName + ": " + ex.Message + "\n");
+                WriteLine("  cannot read the commands of " + type.FullName + ": " + Describe(ex));
                 return;
             }
             foreach (var method in methods)
@@ -178,8 +185,8 @@ namespace AcStandIn
                     if (string.IsNullOrEmpty(attr.GlobalName)) continue;
                     if (_commands.TryGetValue(attr.GlobalName, out var first))
                     {
-                        Write("  command " + attr.GlobalName + " declared again in " + type.FullName + "." + method.Name
-                              + "; the first (" + (first.Method == null ? first.Group : first.Method.DeclaringType.FullName + "." + first.Method.Name) + ") is kept\n");
+                        WriteLine("  command " + attr.GlobalName + " declared again in " + type.FullName + "." + method.Name
+                              + "; the first (" + (first.Method == null ? first.Group : first.Method.DeclaringType.FullName + "." + first.Method.Name) + ") is kept");
                         continue;
                     }
                     _commands[attr.GlobalName] = new RegisteredCommand { Name = attr.GlobalName, Method = method, Flags = attr.Flags };
@@ -470,6 +477,13 @@ namespace AcStandIn
             _output?.Write(text);
             _output?.Flush();
             _atLineStart = text.EndsWith("\n");
+        }
+
+        /// <summary>The text on a line of its own.</summary>
+        internal static void WriteLine(string text)
+        {
+            LineStart();
+            Write(text + "\n");
         }
 
         private static void LineStart()
