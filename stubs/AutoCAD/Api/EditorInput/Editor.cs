@@ -262,7 +262,7 @@ namespace Autodesk.AutoCAD.EditorInput
 
         public PromptResult GetString(PromptStringOptions options)
         {
-            object answer = AcadHost.ReadAnswer(options.PromptText());
+            object answer = AcadHost.ReadAnswer(options.PromptText(options.UseDefaultValue && !string.IsNullOrEmpty(options.DefaultValue) ? options.DefaultValue : null));
             if (IsCancel(answer)) return new PromptResult(PromptStatus.Cancel, null);
             string s = Convert.ToString(answer, CultureInfo.InvariantCulture);
             if (s.Length == 0 && options.UseDefaultValue) s = options.DefaultValue ?? "";
@@ -281,7 +281,7 @@ namespace Autodesk.AutoCAD.EditorInput
         {
             while (true)
             {
-                object answer = AcadHost.ReadAnswer(options.PromptText());
+                object answer = AcadHost.ReadAnswer(options.PromptText(string.IsNullOrEmpty(options.Keywords.Default) ? null : options.Keywords.Default));
                 if (IsCancel(answer)) return new PromptResult(PromptStatus.Cancel, null);
                 if (IsEnter(answer))
                 {
@@ -304,7 +304,7 @@ namespace Autodesk.AutoCAD.EditorInput
         {
             while (true)
             {
-                object answer = AcadHost.ReadAnswer(options.PromptText() + (options.UseDefaultValue ? "<" + options.DefaultValue + "> " : ""));
+                object answer = AcadHost.ReadAnswer(options.PromptText(options.UseDefaultValue ? options.DefaultValue.ToString(CultureInfo.InvariantCulture) : null));
                 if (IsCancel(answer)) return new PromptIntegerResult(PromptStatus.Cancel, 0);
                 if (IsEnter(answer))
                 {
@@ -342,7 +342,7 @@ namespace Autodesk.AutoCAD.EditorInput
         {
             while (true)
             {
-                object answer = AcadHost.ReadAnswer(options.PromptText() + (useDefault ? "<" + defaultValue.ToString(CultureInfo.InvariantCulture) + "> " : ""));
+                object answer = AcadHost.ReadAnswer(options.PromptText(useDefault ? AcadHost.Num(defaultValue) : null));
                 if (IsCancel(answer)) return new PromptDoubleResult(PromptStatus.Cancel, 0);
                 if (IsEnter(answer))
                 {

@@ -69,8 +69,7 @@ namespace Autodesk.AutoCAD.EditorInput
         }
 
         internal string Describe()
-            => _items.Count == 0 ? "" : " [" + string.Join("/", _items.Where(k => k.Visible).Select(k => k.DisplayName)) + "]"
-               + (string.IsNullOrEmpty(Default) ? "" : " <" + Default + ">");
+            => _items.Count == 0 ? "" : " [" + string.Join("/", _items.Where(k => k.Visible).Select(k => k.DisplayName)) + "]";
 
         private static bool Eq(string a, string b) => a != null && string.Equals(a, b, StringComparison.OrdinalIgnoreCase);
         private static bool Starts(string a, string b) => a != null && a.StartsWith(b, StringComparison.OrdinalIgnoreCase);
@@ -82,7 +81,7 @@ namespace Autodesk.AutoCAD.EditorInput
 
         public string Message { get; set; }
         public KeywordCollection Keywords { get; } = new KeywordCollection();
-        public bool AppendKeywordsToMessage { get; set; } = true;
+        public bool AppendKeywordsToMessage { get; set; }
         public bool IsReadOnly => false;
 
         public void SetMessageAndKeywords(string messageAndKeywords, string globalKeywords)
@@ -91,9 +90,16 @@ namespace Autodesk.AutoCAD.EditorInput
             foreach (var k in (globalKeywords ?? "").Split(new[] { ' ' }, StringSplitOptions.RemoveEmptyEntries)) Keywords.Add(k);
         }
 
-        /// <summary>The prompt as printed: message, then the keywords when they are appended.</summary>
-        internal virtual string PromptText()
-            => (Message ?? "").TrimStart('\n') + (AppendKeywordsToMessage ? Keywords.Describe() : "") + ": ";
+        /// <summary>The prompt as printed: the message (without its closing colon), the keywords when they are appended,
+        /// the default value, then ": ".</summary>
+        internal string PromptText(string defaultValue = null)
+        {
+            string text = (Message ?? "").Trim('\n', '\r', ' ');
+            if (text.EndsWith(":") || text.EndsWith("：")) text = text.Substring(0, text.Length - 1).TrimEnd();
+            if (AppendKeywordsToMessage) text += Keywords.Describe();
+            if (defaultValue != null) text += " <" + defaultValue + ">";
+            return text + ": ";
+        }
     }
 
     public class PromptCornerOptions : PromptOptions

@@ -64,7 +64,7 @@ namespace AcStandIn
             int count = 0;
             while (true)
             {
-                var options = new PromptPointOptions("\nSpecify next point") { UseBasePoint = true, BasePoint = previous, AllowNone = true };
+                var options = new PromptPointOptions("\nSpecify next point") { UseBasePoint = true, BasePoint = previous, AllowNone = true, AppendKeywordsToMessage = true };
                 if (count >= 2) options.Keywords.Add("Close");
                 var next = Ed.GetPoint(options);
                 if (next.Status == PromptStatus.Keyword)
@@ -87,7 +87,7 @@ namespace AcStandIn
             bool closed = false;
             while (true)
             {
-                var options = new PromptPointOptions("\nSpecify next point") { UseBasePoint = true, BasePoint = points.Last(), AllowNone = true };
+                var options = new PromptPointOptions("\nSpecify next point") { UseBasePoint = true, BasePoint = points.Last(), AllowNone = true, AppendKeywordsToMessage = true };
                 if (points.Count >= 3) options.Keywords.Add("Close");
                 var next = Ed.GetPoint(options);
                 if (next.Status == PromptStatus.Keyword) { closed = true; break; }
@@ -274,7 +274,7 @@ namespace AcStandIn
 
             while (true)
             {
-                var option = new PromptKeywordOptions("\nEnter an option") { AllowNone = true };
+                var option = new PromptKeywordOptions("\nEnter an option") { AllowNone = true, AppendKeywordsToMessage = true };
                 option.Keywords.Add("Close");
                 option.Keywords.Add("Open");
                 option.Keywords.Add("Join");
