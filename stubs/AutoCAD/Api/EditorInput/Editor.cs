@@ -139,12 +139,7 @@ namespace Autodesk.AutoCAD.EditorInput
             {
                 object answer = AcadHost.ReadAnswer(options.PromptText());
                 if (IsCancel(answer)) return new PromptEntityResult(PromptStatus.Cancel, ObjectId.Null, Point3d.Origin);
-                if (IsEnter(answer))
-                {
-                    if (options.AllowNone) return new PromptEntityResult(PromptStatus.None, ObjectId.Null, Point3d.Origin);
-                    AcadHost.Write("Nothing selected.\n");
-                    continue;
-                }
+                if (IsEnter(answer)) return new PromptEntityResult(PromptStatus.None, ObjectId.Null, Point3d.Origin);
                 var kw = options.Keywords.Find(answer as string);
                 if (kw != null) return new PromptEntityResult(PromptStatus.Keyword, ObjectId.Null, Point3d.Origin, kw.GlobalName);
                 if (!Picking.TryPick(Document.Database, answer, out ObjectId id, out Point3d picked))
@@ -169,12 +164,7 @@ namespace Autodesk.AutoCAD.EditorInput
             {
                 object answer = options.UseNonInteractivePickPoint ? options.NonInteractivePickPoint : AcadHost.ReadAnswer(options.PromptText());
                 if (IsCancel(answer)) return new PromptNestedEntityResult(PromptStatus.Cancel, ObjectId.Null, Point3d.Origin, Matrix3d.Identity, null);
-                if (IsEnter(answer))
-                {
-                    if (options.AllowNone) return new PromptNestedEntityResult(PromptStatus.None, ObjectId.Null, Point3d.Origin, Matrix3d.Identity, null);
-                    AcadHost.Write("Nothing selected.\n");
-                    continue;
-                }
+                if (IsEnter(answer)) return new PromptNestedEntityResult(PromptStatus.None, ObjectId.Null, Point3d.Origin, Matrix3d.Identity, null);
                 var kw = options.Keywords.Find(answer as string);
                 if (kw != null) return new PromptNestedEntityResult(PromptStatus.Keyword, ObjectId.Null, Point3d.Origin, Matrix3d.Identity, null, kw.GlobalName);
                 if (Picking.TryPickNested(Document.Database, answer, out ObjectId id, out Point3d picked, out Matrix3d transform, out ObjectId[] containers))
@@ -287,9 +277,7 @@ namespace Autodesk.AutoCAD.EditorInput
                 {
                     if (!string.IsNullOrEmpty(options.Keywords.Default))
                         return new PromptResult(PromptStatus.OK, options.Keywords.Find(options.Keywords.Default)?.GlobalName ?? options.Keywords.Default);
-                    if (options.AllowNone) return new PromptResult(PromptStatus.None, "");
-                    AcadHost.Write("Invalid option keyword.\n");
-                    continue;
+                    return new PromptResult(PromptStatus.None, "");
                 }
                 var kw = options.Keywords.Find(answer as string);
                 if (kw != null) return new PromptResult(PromptStatus.OK, kw.GlobalName);

@@ -31,6 +31,8 @@ namespace AcStandIn
             ["ERASE"] = EraseCommand,
             ["SELECT"] = SelectCommand,
             ["PEDIT"] = PeditCommand,
+            ["BEDIT"] = BeditCommand,
+            ["REFEDIT"] = RefeditCommand,
         };
 
         internal static Action Find(string name) => name != null && _commands.TryGetValue(name, out var a) ? a : null;
@@ -444,6 +446,52 @@ namespace AcStandIn
             grown.Id = chain.Id;
             grown.Elevation = chain.Elevation;
             return grown;
+        }
+
+        /// <summary>BEDIT: the console has no block editor; it names the block and lists what the definition holds.</summary>
+        private static void BeditCommand()
+        {
+            var name = Ed.GetString(new PromptStringOptions("\nEnter block name") { AllowSpaces = true });
+            if (name.Status != PromptStatus.OK || string.IsNullOrWhiteSpace(name.StringResult)) return;
+            ListBlock(name.StringResult.Trim(), "Block editor (listing only)");
+        }
+
+        /// <summary>-REFEDIT: picks the block reference at a point; Ok and the selection mode are taken; the reference's
+        /// block is listed (the console has no in-place editing).</summary>
+        private static void RefeditCommand()
+        {
+            var pick = Ed.GetEntity(new PromptEntityOptions("\nSelect reference"));
+            if (pick.Status != PromptStatus.OK) return;
+            var reference = Picking.Get(pick.ObjectId) as BlockReference;
+            if (reference == null)
+            {
+                Ed.WriteMessage("\nNot a block reference.\n");
+                return;
+            }
+            var ok = Ed.GetKeywords(new PromptKeywordOptions("\nEnter an option [Ok/Next]", "Ok Next") { AllowNone = true });
+            if (ok.Status == PromptStatus.Cancel) return;
+            var mode = Ed.GetKeywords(new PromptKeywordOptions("\nEnter object selection mode [All/Prompt]", "All Prompt") { AllowNone = true });
+            if (mode.Status == PromptStatus.Cancel) return;
+            ListBlock((reference.BlockTableRecord.Resolve() as BlockTableRecord)?.Name ?? "", "Reference edit (listing only)");
+        }
+
+        private static void ListBlock(string blockName, string title)
+        {
+            var db = Db;
+            var text = new StringBuilder();
+            using (var tr = db.TransactionManager.StartTransaction())
+            {
+                var table = (BlockTable)tr.GetObject(db.BlockTableId, OpenMode.ForRead);
+                if (!table.Has(blockName)) text.Append("Block \"" + blockName + "\" not found.\n");
+                else
+                {
+                    var ids = Picking.EntitiesOf(table[blockName]);
+                    text.Append(title + ": block " + blockName + ", " + ids.Count + " entities\n");
+                    foreach (var id in ids) Describe(tr, id, "    ", text, 1);
+                }
+                tr.Commit();
+            }
+            AcadHost.Write(text.ToString());
         }
 
         // ---------------------------------------------------------------- LIST

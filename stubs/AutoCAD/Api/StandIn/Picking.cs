@@ -189,17 +189,21 @@ namespace AcStandIn
             return Math.Max(1e-3, 0.01 * Math.Sqrt((maxX - minX) * (maxX - minX) + (maxY - minY) * (maxY - minY)));
         }
 
-        /// <summary>The entity of the block nearest the point, within the pick distance (the later one on a tie).</summary>
-        internal static ObjectId Nearest(ObjectId blockId, Point3d p, double? pickDistance = null)
+        /// <summary>The entity of the block nearest the point, within the pick distance unless any will do (the later one
+        /// on a tie). An entity measured by its box (text, block, hatch) yields to a curve that passes nearly as close.</summary>
+        internal static ObjectId Nearest(ObjectId blockId, Point3d p, bool anyDistance = false)
         {
             var ids = EntitiesOf(blockId);
-            double limit = pickDistance ?? PickDistance(ids.Select(Get));
+            double limit = PickDistance(ids.Select(Get));
             ObjectId best = ObjectId.Null;
             double bestDistance = double.MaxValue;
             foreach (var id in ids)
             {
-                double d = DistanceTo(Get(id), p);
-                if (d <= limit && d <= bestDistance)
+                var e = Get(id);
+                double d = DistanceTo(e, p);
+                if (d == double.MaxValue) continue;
+                if (!(e is Curve)) d += 0.25 * limit;
+                if ((anyDistance || d <= limit) && d <= bestDistance)
                 {
                     best = id;
                     bestDistance = d;
@@ -251,7 +255,7 @@ namespace AcStandIn
             {
                 Matrix3d blockTransform = reference.BlockTransform;
                 Point3d local = point.TransformBy(blockTransform.Inverse());
-                var inner = Nearest(reference.BlockTableRecord, local, double.MaxValue);
+                var inner = Nearest(reference.BlockTableRecord, local, true);
                 if (inner.IsNull) break;
                 chain.Insert(0, id);
                 transform = transform * blockTransform;
