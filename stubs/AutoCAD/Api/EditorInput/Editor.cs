@@ -184,6 +184,13 @@ namespace Autodesk.AutoCAD.EditorInput
 
         public PromptSelectionResult GetSelection(PromptSelectionOptions options, SelectionFilter filter)
         {
+            if (AcadHost.CommandUsesPickSet && _implied.Length > 0)
+            {
+                // a command that uses the pick set takes it instead of asking (once: it is then cleared)
+                var picked = Picking.Live(_implied).Where(id => Picking.Matches(Picking.Get(id), filter)).ToList();
+                _implied = new ObjectId[0];
+                if (picked.Count > 0) return Result(picked, SelectionMethod.PickPoint);
+            }
             var chosen = new List<ObjectId>();
             string message = string.IsNullOrEmpty(options.MessageForAdding) ? "Select objects" : options.MessageForAdding.TrimStart('\n').TrimEnd(' ', ':', '：');
             while (true)

@@ -217,7 +217,8 @@ namespace Autodesk.AutoCAD.EditorInput
 
     public class PromptKeywordOptions : PromptOptions
     {
-        public PromptKeywordOptions(string message) : base(message) { }
+        /// <summary>A keyword prompt shows its keywords unless told not to.</summary>
+        public PromptKeywordOptions(string message) : base(message) { AppendKeywordsToMessage = true; }
 
         public PromptKeywordOptions(string messageAndKeywords, string globalKeywords) : base(messageAndKeywords)
         {

@@ -62,6 +62,9 @@ namespace AcStandIn
         /// <summary>True while a command runs.</summary>
         public static bool InCommand { get; private set; }
 
+        /// <summary>True while a command declared with CommandFlags.UsePickSet runs.</summary>
+        internal static bool CommandUsesPickSet { get; private set; }
+
         /// <summary>Names of the registered suite commands.</summary>
         public static IEnumerable<string> CommandNames => _commands.Keys;
 
@@ -210,11 +213,15 @@ namespace AcStandIn
                 _commands.Remove(name);
         }
 
-        /// <summary>Reuses an assembly of the same simple name that is already loaded.</summary>
+        /// <summary>Reuses an assembly of the same simple name that is already loaded, then one the application would
+        /// load by that name (a test's own copy), so each assembly is loaded once; else loads the file.</summary>
         private static Assembly LoadAssembly(string path)
         {
-            string name = AssemblyName.GetAssemblyName(path).Name;
-            return FindLoaded(name) ?? Assembly.LoadFrom(path);
+            var name = AssemblyName.GetAssemblyName(path);
+            var loaded = FindLoaded(name.Name);
+            if (loaded != null) return loaded;
+            try { return Assembly.Load(name); }
+            catch (FileNotFoundException) { return Assembly.LoadFrom(path); }
         }
 
         private static Assembly FindLoaded(string simpleName)
@@ -314,6 +321,7 @@ namespace AcStandIn
                 return;
             }
             InCommand = true;
+            CommandUsesPickSet = command != null && (command.Flags & CommandFlags.UsePickSet) != 0;
             _cancelled = false;
             bool failed = false;
             SystemVariables.SetCommandName(globalName);
@@ -332,6 +340,7 @@ namespace AcStandIn
             finally
             {
                 InCommand = false;
+                CommandUsesPickSet = false;
                 SystemVariables.SetCommandName("");
             }
             try

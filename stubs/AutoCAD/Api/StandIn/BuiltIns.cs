@@ -276,7 +276,7 @@ namespace AcStandIn
 
             while (true)
             {
-                var option = new PromptKeywordOptions("\nEnter an option") { AllowNone = true, AppendKeywordsToMessage = true };
+                var option = new PromptKeywordOptions("\nEnter an option") { AllowNone = true };
                 option.Keywords.Add("Close");
                 option.Keywords.Add("Open");
                 option.Keywords.Add("Join");
