@@ -191,7 +191,7 @@ namespace Suite.Tests.Dimension
             DrawKit.Add(DrawKit.Rect(0, 0, 600, 720));
             DrawKit.Add(new Line(new Point3d(200, 0, 0), new Point3d(200, 720, 0)));
 
-            AcadHost.Run("BP\nall\n\n300,-100\n");
+            AcadHost.Run("BP\nall\n\n300,-100\n\n");
 
             Assert.Equal(new[] { 200.0, 400 }, Measures());
             Assert.All(DrawKit.Each<Autodesk.AutoCAD.DatabaseServices.Dimension, double>(DimLineY), y => Assert.Equal(-100, y, 6));
@@ -211,7 +211,7 @@ namespace Suite.Tests.Dimension
         {
             _p.IsFilterThickness = true;
             _p.FilterThicknessValues = "18";
-            AcadHost.Run("BL\n0,0\n300,0\n150,-80\n318,0\n700,0\n\n");
+            AcadHost.Run("BL\n0,0\n300,0\n150,-80\n\n318,0\n\n700,0\n\n\n");
             Assert.Equal(new[] { 300.0, 382 }, Measures());
         }
 

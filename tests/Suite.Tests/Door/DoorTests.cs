@@ -62,7 +62,7 @@ namespace Suite.Tests.Door
         {
             DrawKit.Add(DrawKit.Rect(0, 0, 1000, 720));
 
-            AcadHost.Run("MB\n\nN\n500,360\n600,400\n");
+            AcadHost.Run("MB\n\nN\n500,360\n600,400\n\n");
 
             var doors = Doors();
             Assert.Equal(2, doors.Length);
@@ -79,7 +79,7 @@ namespace Suite.Tests.Door
             _door.DoorCount = 3;
             _door.Gap = 3;
 
-            AcadHost.Run("MB\n\nP\n0,0\n1200,700\n600,350\n");
+            AcadHost.Run("MB\n\nP\n0,0\n1200,700\n600,350\n\n");
 
             var doors = Doors();
             Assert.Equal(new[] { 3.0, 402, 801 }, doors.Select(d => Math.Round(d.x, 6)));
@@ -101,7 +101,7 @@ namespace Suite.Tests.Door
             Assert.Equal("门拉手", _door.SelectedHandleBlockName);
             _door.HandlePos = pos;
 
-            AcadHost.Run("MB\n\nP\n0,0\n1000,720\n500,360\n");
+            AcadHost.Run("MB\n\nP\n0,0\n1000,720\n500,360\n\n");
 
             var handles = DrawKit.Each<BlockReference, (string n, Point3d p, string l)>(b => (DrawKit.BlockName(b), b.Position, b.Layer))
                 .OrderBy(h => h.p.X).ToList();
@@ -120,7 +120,7 @@ namespace Suite.Tests.Door
             _door.IsHandleless = true;
             _door.HandlelessGap = 25;
 
-            AcadHost.Run("MB\n\nP\n0,0\n1000,720\n500,360\n");
+            AcadHost.Run("MB\n\nP\n0,0\n1000,720\n500,360\n\n");
 
             Assert.All(Doors(), d => Assert.Equal(716 - 25, d.h, 6));
             Assert.All(Doors(), d => Assert.Equal(2, d.y, 6));
@@ -134,7 +134,7 @@ namespace Suite.Tests.Door
             _door.HingeDistTop = 100;
             _door.HingeDistBottom = 120;
 
-            AcadHost.Run("MB\n\nP\n0,0\n1000,720\n500,360\n");
+            AcadHost.Run("MB\n\nP\n0,0\n1000,720\n500,360\n\n");
 
             var hinges = DrawKit.Each<Polyline, (string l, Extents3d e)>(p => (p.Layer, p.GeometricExtents))
                 .Where(h => h.l == LayerConstants.LayerHardware).ToList();

@@ -36,6 +36,19 @@ namespace Suite.Tests.Door
 
         public static Database Db => AcadHost.Document.Database;
 
+        /// <summary>
+        /// Runs action as a panel button does, outside any command, while the host reads the typed input lines:
+        /// it starts as the next host command (a LIST) begins.
+        /// </summary>
+        public static string RunFromPanel(Action action, string input)
+        {
+            var doc = AcadHost.Document;
+            Autodesk.AutoCAD.ApplicationServices.CommandEventHandler handler = null;
+            handler = (s, e) => { doc.CommandWillStart -= handler; action(); };
+            doc.CommandWillStart += handler;
+            return AcadHost.Run("LIST\n" + input);
+        }
+
         /// <summary>The Modules folder beside GARTATRO.Common, where the modules keep settings and libraries.</summary>
         public static string ModulesDir(params string[] sub)
         {

@@ -59,7 +59,7 @@ namespace Suite.Tests.Door
                 tr.Commit();
             }
 
-            AcadHost.Run("GARTATRO-CTRL-DRAWER\n\nP\n0,0\n600,900\n300,450\n");
+            AcadHost.Run("GARTATRO-CTRL-DRAWER\n\nP\n0,0\n600,900\n300,450\n\n");
 
             var fronts = Fronts();
             Assert.Equal(3, fronts.Length);
@@ -82,7 +82,7 @@ namespace Suite.Tests.Door
             _drawer.HandlelessGap = 25;
             _drawer.Rows = 2;
 
-            AcadHost.Run("GARTATRO-CTRL-DRAWER\n\nP\n0,0\n1000,600\n500,300\n");
+            AcadHost.Run("GARTATRO-CTRL-DRAWER\n\nP\n0,0\n1000,600\n500,300\n\n");
 
             var fronts = Fronts();
             Assert.Equal(2, fronts.Length);

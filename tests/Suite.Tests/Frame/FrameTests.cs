@@ -3,6 +3,8 @@ using System.Linq;
 using AcStandIn;
 using Autodesk.AutoCAD.DatabaseServices;
 using Autodesk.AutoCAD.Geometry;
+using GARTATRO.Module.Frame.Drawings;
+using GARTATRO.Module.Frame.Models;
 using Suite.Tests.Door;
 using Xunit;
 
@@ -13,8 +15,8 @@ namespace Suite.Tests.Frame
     {
         private const string FrameName = "测试A3";
 
-        /// <summary>A 420 × 297 frame template and a config naming it with margin 10, spacing 100 / 50.</summary>
-        private static void MakeTemplateAndConfig()
+        /// <summary>A 420 × 297 frame template in Modules/FrameTemplates.</summary>
+        private static void MakeTemplate()
         {
             DrawKit.SaveDrawing(Path.Combine(DrawKit.ModulesDir("FrameTemplates"), FrameName + ".dwg"), (db, tr, ms) =>
             {
@@ -22,17 +24,31 @@ namespace Suite.Tests.Frame
                 ms.AppendEntity(r);
                 tr.AddNewlyCreatedDBObject(r, true);
             });
-            File.WriteAllLines(Path.Combine(DrawKit.ModulesDir(), "frame_config.txt"), new[] { FrameName, "10", "100", "50" });
         }
+
+        /// <summary>The parameters FrameControl.SaveAndSync hands to the panel's buttons (TK and DQ read the same from frame_config.txt).</summary>
+        private static FrameParams PanelParams()
+        {
+            var p = FrameParams.Instance;
+            p.BlockName = FrameName;
+            p.BlockFilePath = Path.Combine(DrawKit.ModulesDir("FrameTemplates"), FrameName + ".dwg");
+            p.Margin = 10;
+            p.HorizontalMargin = 100;
+            p.VerticalMargin = 50;
+            return p;
+        }
+
+        // TK and DQ themselves read FrameControl.CurrentUIParams, a WPF class, so under Mono they stop at a
+        // TypeLoadException; their work is run as the panel's 生成图框 and 执行排列 buttons run it.
 
         [Fact]
         public void TK_fits_the_template_frame_around_the_selection_with_the_margin()
         {
-            MakeTemplateAndConfig();
+            MakeTemplate();
             DrawKit.Fresh();
             DrawKit.Add(DrawKit.Rect(100, 100, 1100, 600));
 
-            AcadHost.Run("TK\nall\n\n");
+            DrawKit.RunFromPanel(() => FrameCmds.ExecuteAutoFrame(PanelParams()), "all\n\n");
 
             var frame = DrawKit.Each<BlockReference, (string name, double scale, Extents3d ext)>(b => (DrawKit.BlockName(b), b.ScaleFactors.X, b.GeometricExtents)).Single();
             Assert.Equal(FrameName, frame.name);
@@ -48,8 +64,8 @@ namespace Suite.Tests.Frame
         public void FD_copies_the_circle_area_into_a_scaled_detail_block_at_the_paste_point()
         {
             DrawKit.Fresh();
-            GARTATRO.Module.Frame.Models.DetailParams.Instance.IsCircleFrame = true;
-            GARTATRO.Module.Frame.Models.DetailParams.Instance.ScaleFactor = 2.0;
+            DetailParams.Instance.IsCircleFrame = true;
+            DetailParams.Instance.ScaleFactor = 2.0;
             DrawKit.Add(new Line(new Point3d(0, 0, 0), new Point3d(100, 0, 0)));
 
             AcadHost.Run("FD\n50,0\n30\n500,500\n");
@@ -65,7 +81,7 @@ namespace Suite.Tests.Frame
         [Fact]
         public void DQ_lines_frames_up_on_a_horizontal_base_line_with_the_spacing()
         {
-            MakeTemplateAndConfig();
+            MakeTemplate();
             DrawKit.Fresh();
             ObjectId btrId;
             using (var tr = DrawKit.Db.TransactionManager.StartTransaction())
@@ -77,7 +93,7 @@ namespace Suite.Tests.Frame
             DrawKit.Add(new BlockReference(new Point3d(1000, -200, 0), btrId));
             ObjectId baseLine = DrawKit.Add(new Line(new Point3d(-100, 0, 0), new Point3d(3000, 0, 0)));
 
-            AcadHost.Run("DQ\n#" + baseLine.Handle + "\nw -10,-250 1500,700\n\n");
+            DrawKit.RunFromPanel(() => DuiQiCmds.ExecuteDuiQi(PanelParams()), "#" + baseLine.Handle + "\nw -10,-250 1500,700\n\n");
 
             var mins = DrawKit.Each<BlockReference, Point3d>(b => b.GeometricExtents.MinPoint).OrderBy(p => p.X).ToList();
             Assert.Equal(new Point3d(0, 0, 0), mins[0]);
