@@ -26,7 +26,7 @@ namespace AcStandInHost
             }
             else
             {
-                AcadHost.RunReader(Console.In);
+                AcadHost.RunReader(Console.In, Console.IsInputRedirected);
             }
             return 0;
         }

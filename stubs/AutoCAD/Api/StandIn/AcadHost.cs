@@ -37,6 +37,7 @@ namespace AcStandIn
         private static TextWriter _output;
         private static StringBuilder _capture;
         private static bool _atLineStart = true;
+        private static bool _echo = true;
         private static bool _started;
         private static bool _cancelled;
         private static string _acadFolder;
@@ -264,11 +265,14 @@ namespace AcStandIn
             }
         }
 
-        /// <summary>Runs commands from the reader until it ends (the console: standard input or a script file).</summary>
-        public static void RunReader(TextReader reader)
+        /// <summary>Runs commands from the reader until it ends (the console: standard input or a script file).
+        /// Lines read are echoed after their prompts unless the terminal already shows them (echo false).</summary>
+        public static void RunReader(TextReader reader, bool echo = true)
         {
             var previousReader = _reader;
+            bool previousEcho = _echo;
             _reader = reader;
+            _echo = echo;
             try
             {
                 while (true)
@@ -285,7 +289,7 @@ namespace AcStandIn
                         break;
                     }
                     string name = Convert.ToString(answer, CultureInfo.InvariantCulture).Trim();
-                    Write(name + "\n");
+                    EchoLine(answer, name);
                     if (name.Length == 0 || Editor.IsCancel(name)) continue;
                     Execute(name);
                 }
@@ -293,6 +297,7 @@ namespace AcStandIn
             finally
             {
                 _reader = previousReader;
+                _echo = previousEcho;
             }
         }
 
@@ -445,25 +450,38 @@ namespace AcStandIn
             LineStart();
             Write(prompt);
             object answer = NextInput();
-            Write((answer == null ? "*cancel*" : Echo(answer)) + "\n");
+            EchoLine(answer, answer == null ? "*cancel*" : Echo(answer));
             if (Editor.IsCancel(answer)) _cancelled = true;
             return answer;
         }
+
+        /// <summary>Ends the prompt's line with the answer; a line typed on the console is already shown there.</summary>
+        private static void EchoLine(object answer, string text)
+        {
+            bool typed = _lastFromReader;
+            if (_echo || !typed) Write(text + "\n");
+            else _atLineStart = true;
+        }
+
+        private static bool _lastFromReader;
 
         private static object NextInput()
         {
             if (_arguments.Count > 0)
             {
                 var args = _arguments.Peek();
+                _lastFromReader = false;
                 return args.Count > 0 ? args.Dequeue() : null;
             }
             if (_typed.Count > 0)
             {
                 string line = _typed.First.Value;
                 _typed.RemoveFirst();
+                _lastFromReader = false;
                 return line;
             }
             string read = _reader?.ReadLine();
+            _lastFromReader = read != null;
             return read?.TrimEnd('\r');
         }
 
