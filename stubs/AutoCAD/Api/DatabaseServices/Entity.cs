@@ -474,9 +474,9 @@ namespace Autodesk.AutoCAD.DatabaseServices
             }
             if (segs.Count > 0)
             {
+                // pieces of a split stay open, even when their ends meet
                 var last = segs[segs.Count - 1];
-                if (last.P1.DistanceTo(segs[0].P0) < 1e-10 && segs.Count > 1) pl.Closed = true;
-                else pl.AddVertexAt(i, new Point2d(last.P1.X, last.P1.Y), 0, 0, 0);
+                pl.AddVertexAt(i, new Point2d(last.P1.X, last.P1.Y), 0, 0, 0);
                 pl.Elevation = segs[0].P0.Z;
             }
             return pl;
