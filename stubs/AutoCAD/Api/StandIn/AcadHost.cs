@@ -497,13 +497,19 @@ namespace AcStandIn
             }
         }
 
+        private static readonly object _writeLock = new object();
+
+        /// <summary>Prints to the host's output and to what Run returns (messages may come from other threads).</summary>
         internal static void Write(string text)
         {
             if (string.IsNullOrEmpty(text)) return;
-            _capture?.Append(text);
-            _output?.Write(text);
-            _output?.Flush();
-            _atLineStart = text.EndsWith("\n");
+            lock (_writeLock)
+            {
+                _capture?.Append(text);
+                _output?.Write(text);
+                _output?.Flush();
+                _atLineStart = text.EndsWith("\n");
+            }
         }
 
         /// <summary>The text on a line of its own.</summary>
