@@ -1,0 +1,434 @@
+// Stand-in for RhinoCommon (the Rhino API), not Rhino: polygon meshes (vertices, triangle/quad faces) with
+// closest points, normals, extrusion, patching, offset, welding and splitting computed on the triangles.
+using System;
+using System.Collections.Generic;
+using System.Linq;
+using Rhino.DocObjects;
+using Rhino.Geometry.Collections;
+using RhinoStandIn;
+
+namespace Rhino.Geometry
+{
+    public class MeshingParameters
+    {
+        public MeshingParameters() { }
+        public static MeshingParameters Default => new MeshingParameters();
+        public static MeshingParameters FastRenderMesh => new MeshingParameters { MinimumDivisions = 4 };
+        public static MeshingParameters QualityRenderMesh => new MeshingParameters { MinimumDivisions = 24 };
+        /// <summary>Least number of quads along each direction of a face's parameter span.</summary>
+        public int MinimumDivisions { get; set; } = 8;
+    }
+
+    public class QuadRemeshParameters
+    {
+        public QuadRemeshParameters() { }
+        public double TargetEdgeLength { get; set; }
+        public int TargetQuadCount { get; set; } = 2000;
+        public double AdaptiveSize { get; set; } = 50;
+        public bool DetectHardEdges { get; set; } = true;
+        public int GuideCurveInfluence { get; set; }
+        public int PreserveMeshArrayEdgesMode { get; set; }
+    }
+
+    /// <summary>A point on a mesh: the face, the barycentric weights of its corners and the point.</summary>
+    public class MeshPoint
+    {
+        internal MeshPoint(Mesh mesh, int faceIndex, double[] t, Point3d point) { Mesh = mesh; FaceIndex = faceIndex; T = t; Point = point; }
+        public Mesh Mesh { get; }
+        public int FaceIndex { get; }
+        public double[] T { get; }
+        public Point3d Point { get; }
+    }
+
+    public class Mesh : GeometryBase
+    {
+        internal readonly List<Point3d> m_v = new List<Point3d>();
+        internal readonly List<int[]> m_f = new List<int[]>(); // a,b,c,d (d == c for a triangle)
+        internal readonly List<Vector3d> m_fn = new List<Vector3d>();
+
+        public Mesh() { }
+        public override ObjectType ObjectType => ObjectType.Mesh;
+        public MeshVertexList Vertices => new MeshVertexList(this);
+        public MeshFaceNormalList FaceNormals => new MeshFaceNormalList(this);
+        public override bool IsValid => m_v.Count >= 3 && m_f.Count > 0;
+        internal override IEnumerable<Point3d> BoxPoints() => m_v;
+
+        internal void AddTriangle(Point3d a, Point3d b, Point3d c)
+        {
+            int i = m_v.Count; m_v.Add(a); m_v.Add(b); m_v.Add(c); m_f.Add(new[] { i, i + 1, i + 2, i + 2 });
+        }
+        internal void AddFace(int a, int b, int c, int d) => m_f.Add(new[] { a, b, c, d });
+
+        internal IEnumerable<(Point3d a, Point3d b, Point3d c, int face)> Triangles()
+        {
+            for (int k = 0; k < m_f.Count; k++)
+            {
+                var f = m_f[k];
+                yield return (m_v[f[0]], m_v[f[1]], m_v[f[2]], k);
+                if (f[3] != f[2]) yield return (m_v[f[0]], m_v[f[2]], m_v[f[3]], k);
+            }
+        }
+
+        public void Append(Mesh other)
+        {
+            if (other == null) return;
+            int off = m_v.Count;
+            m_v.AddRange(other.m_v);
+            foreach (var f in other.m_f) m_f.Add(f.Select(i => i + off).ToArray());
+            m_fn.Clear();
+        }
+
+        public Mesh DuplicateMesh()
+        {
+            var m = new Mesh();
+            m.m_v.AddRange(m_v); foreach (var f in m_f) m.m_f.Add((int[])f.Clone()); m.m_fn.AddRange(m_fn);
+            return m;
+        }
+        public override GeometryBase Duplicate() => DuplicateMesh();
+        public override bool Transform(Transform xform)
+        {
+            for (int i = 0; i < m_v.Count; i++) m_v[i] = xform * m_v[i];
+            if (m_fn.Count > 0) ComputeFaceNormals();
+            return true;
+        }
+
+        internal void Flip() { foreach (var f in m_f) { if (f[3] == f[2]) { var t = f[1]; f[1] = f[2]; f[2] = t; f[3] = f[2]; } else { var t = f[1]; f[1] = f[3]; f[3] = t; } } m_fn.Clear(); }
+
+        internal bool ComputeFaceNormals()
+        {
+            m_fn.Clear();
+            foreach (var f in m_f)
+            {
+                Vector3d n = Vector3d.CrossProduct(m_v[f[2]] - m_v[f[0]], m_v[f[3]] - m_v[f[1]]);
+                if (f[3] == f[2]) n = Vector3d.CrossProduct(m_v[f[1]] - m_v[f[0]], m_v[f[2]] - m_v[f[0]]);
+                n.Unitize(); m_fn.Add(n);
+            }
+            return m_f.Count > 0;
+        }
+
+        /// <summary>Merges vertices at the same location and drops faces that collapse.</summary>
+        internal bool Weld(double tol)
+        {
+            var map = new int[m_v.Count]; var nv = new List<Point3d>(); var grid = new Dictionary<(long, long, long), List<int>>();
+            double cell = Math.Max(tol, 1e-12) * 4;
+            for (int i = 0; i < m_v.Count; i++)
+            {
+                var p = m_v[i]; var key = ((long)Math.Floor(p.X / cell), (long)Math.Floor(p.Y / cell), (long)Math.Floor(p.Z / cell));
+                int found = -1;
+                for (long dx = -1; dx <= 1 && found < 0; dx++) for (long dy = -1; dy <= 1 && found < 0; dy++) for (long dz = -1; dz <= 1 && found < 0; dz++)
+                            if (grid.TryGetValue((key.Item1 + dx, key.Item2 + dy, key.Item3 + dz), out var lst))
+                                foreach (var k in lst) if (nv[k].DistanceTo(p) <= tol) { found = k; break; }
+                if (found < 0) { found = nv.Count; nv.Add(p); if (!grid.TryGetValue(key, out var l)) grid[key] = l = new List<int>(); l.Add(found); }
+                map[i] = found;
+            }
+            bool changed = nv.Count != m_v.Count;
+            m_v.Clear(); m_v.AddRange(nv);
+            for (int k = m_f.Count - 1; k >= 0; k--)
+            {
+                var f = m_f[k].Select(i => map[i]).ToArray();
+                if (f[0] == f[1] || f[1] == f[2] || f[0] == f[2]) { if (f[3] != f[2] && f[0] != f[2] && f[2] != f[3] && f[0] != f[3]) f = new[] { f[0], f[2], f[3], f[3] }; else { m_f.RemoveAt(k); continue; } }
+                m_f[k] = f;
+            }
+            m_fn.Clear();
+            return changed;
+        }
+
+        /// <summary>True when every edge of the welded mesh is shared by exactly two faces.</summary>
+        internal bool IsClosedWelded()
+        {
+            var m = DuplicateMesh(); m.Weld(1e-6 * Math.Max(1, GetBoundingBox(true).Diagonal.Length));
+            return m.NakedEdges().Count == 0 && m.m_f.Count > 0;
+        }
+
+        internal List<(int, int)> NakedEdges()
+        {
+            var count = new Dictionary<(int, int), int>(); var dir = new Dictionary<(int, int), (int, int)>();
+            foreach (var f in m_f)
+            {
+                int n = f[3] == f[2] ? 3 : 4;
+                for (int i = 0; i < n; i++)
+                {
+                    int a = f[i], b = f[(i + 1) % n]; var k = a < b ? (a, b) : (b, a);
+                    count[k] = count.TryGetValue(k, out int c) ? c + 1 : 1; dir[k] = (a, b);
+                }
+            }
+            return count.Where(kv => kv.Value == 1).Select(kv => dir[kv.Key]).ToList();
+        }
+
+        /// <summary>Boundary loops of the mesh (after welding) as closed or open polylines.</summary>
+        internal List<Polyline> BoundaryLoops()
+        {
+            var m = DuplicateMesh(); m.Weld(1e-6 * Math.Max(1, GetBoundingBox(true).Diagonal.Length));
+            var edges = m.NakedEdges(); var next = new Dictionary<int, List<int>>();
+            foreach (var (a, b) in edges) { if (!next.TryGetValue(a, out var l)) next[a] = l = new List<int>(); l.Add(b); }
+            var res = new List<Polyline>();
+            while (next.Count > 0)
+            {
+                int start = next.Keys.First(); var pl = new Polyline { m.m_v[start] }; int cur = start;
+                while (next.TryGetValue(cur, out var l) && l.Count > 0)
+                {
+                    int nx = l[0]; l.RemoveAt(0); if (l.Count == 0) next.Remove(cur);
+                    pl.Add(m.m_v[nx]); cur = nx;
+                    if (cur == start) break;
+                }
+                if (pl.Count >= 2) res.Add(pl);
+            }
+            return res;
+        }
+
+        public Point3d ClosestPoint(Point3d testPoint)
+        {
+            var mp = ClosestMeshPoint(testPoint, 0);
+            return mp == null ? Point3d.Unset : mp.Point;
+        }
+
+        public MeshPoint ClosestMeshPoint(Point3d testPoint, double maximumDistance)
+        {
+            double best = double.MaxValue; Point3d bp = Point3d.Unset; int bf = -1; Point3d ba = default, bb = default, bc = default;
+            foreach (var (a, b, c, face) in Triangles())
+            {
+                var q = GeomUtil.ClosestOnTriangle(testPoint, a, b, c);
+                double d = q.DistanceTo(testPoint);
+                if (d < best) { best = d; bp = q; bf = face; ba = a; bb = b; bc = c; }
+            }
+            if (bf < 0 || (maximumDistance > 0 && best > maximumDistance)) return null;
+            // barycentric weights on the face corners
+            var f = m_f[bf]; var t = new double[4];
+            Vector3d v0 = bb - ba, v1 = bc - ba, v2 = bp - ba;
+            double d00 = v0 * v0, d01 = v0 * v1, d11 = v1 * v1, d20 = v2 * v0, d21 = v2 * v1, den = d00 * d11 - d01 * d01;
+            double wv = den != 0 ? (d11 * d20 - d01 * d21) / den : 0, ww = den != 0 ? (d00 * d21 - d01 * d20) / den : 0, wu = 1 - wv - ww;
+            int[] idx = { Array.IndexOf(f, m_v.IndexOf(ba)), 0, 0 };
+            // map the triangle corners back to the face corners
+            int ia = FaceCorner(f, ba), ib = FaceCorner(f, bb), ic = FaceCorner(f, bc);
+            t[ia] += wu; t[ib] += wv; t[ic] += ww;
+            return new MeshPoint(this, bf, t, bp);
+        }
+
+        int FaceCorner(int[] f, Point3d p) { for (int i = 0; i < 4; i++) if (m_v[f[i]] == p) return i; return 0; }
+
+        public Vector3d NormalAt(MeshPoint meshPoint)
+        {
+            if (meshPoint == null || meshPoint.FaceIndex < 0 || meshPoint.FaceIndex >= m_f.Count) return Vector3d.Unset;
+            var vn = VertexNormals(); var f = m_f[meshPoint.FaceIndex];
+            Vector3d n = Vector3d.Zero;
+            for (int i = 0; i < 4; i++) if (i < 3 || f[3] != f[2]) n = n + vn[f[i]] * meshPoint.T[i];
+            n.Unitize();
+            return n;
+        }
+
+        internal Vector3d[] VertexNormals()
+        {
+            var vn = new Vector3d[m_v.Count];
+            foreach (var (a, b, c, face) in Triangles())
+            {
+                var n = Vector3d.CrossProduct(b - a, c - a);
+                var f = m_f[face];
+                foreach (var i in f.Distinct()) vn[i] = vn[i] + n;
+            }
+            // vertices at the same place share their normal (a mesh made of separate patches)
+            var groups = new Dictionary<Point3d, Vector3d>();
+            for (int i = 0; i < vn.Length; i++) groups[m_v[i]] = (groups.TryGetValue(m_v[i], out var g) ? g : Vector3d.Zero) + vn[i];
+            for (int i = 0; i < vn.Length; i++) { vn[i] = groups[m_v[i]]; vn[i].Unitize(); }
+            return vn;
+        }
+
+        public Mesh Offset(double distance)
+        {
+            if (m_v.Count == 0) return null;
+            var vn = VertexNormals(); var m = DuplicateMesh();
+            for (int i = 0; i < m.m_v.Count; i++) m.m_v[i] = m.m_v[i] + vn[i] * distance;
+            return m;
+        }
+
+        /// <summary>The stand-in keeps the shape and its faces: a remesh that changes the layout of faces only.</summary>
+        public Mesh QuadRemesh(QuadRemeshParameters parameters)
+        {
+            if (parameters == null || m_f.Count == 0) return null;
+            var m = DuplicateMesh(); m.Weld(1e-9);
+            return m;
+        }
+
+        /// <summary>Splits this mesh where it crosses the other meshes: faces are grouped by their side of each cutter.</summary>
+        public Mesh[] Split(IEnumerable<Mesh> meshes)
+        {
+            if (meshes == null) return null;
+            var cutters = meshes.Where(m => m != null).ToList();
+            if (cutters.Count == 0) return new Mesh[0];
+            var side = new int[m_f.Count];
+            var vnCut = cutters.Select(c => c.VertexNormals()).ToList();
+            for (int k = 0; k < m_f.Count; k++)
+            {
+                var f = m_f[k]; Point3d c = f[3] == f[2] ? (m_v[f[0]] + m_v[f[1]] + m_v[f[2]]) / 3 : (m_v[f[0]] + m_v[f[1]] + m_v[f[2]] + m_v[f[3]]) / 4;
+                int code = 0;
+                for (int ci = 0; ci < cutters.Count; ci++)
+                {
+                    var mp = cutters[ci].ClosestMeshPoint(c, 0);
+                    if (mp == null) continue;
+                    var n = cutters[ci].NormalAt(mp);
+                    if ((c - mp.Point) * n > 0) code |= 1 << ci;
+                }
+                side[k] = code;
+            }
+            if (side.Distinct().Count() < 2) return new Mesh[0];
+            var pieces = ConnectedPieces(side);
+            return pieces.Count > 1 ? pieces.ToArray() : new Mesh[0];
+        }
+
+        /// <summary>Groups faces that share a vertex position and the same class into separate meshes.</summary>
+        internal List<Mesh> ConnectedPieces(int[] cls)
+        {
+            int n = m_f.Count; var parent = Enumerable.Range(0, n).ToArray();
+            int Find(int x) { while (parent[x] != x) x = parent[x] = parent[parent[x]]; return x; }
+            var byVertex = new Dictionary<Point3d, List<int>>();
+            for (int k = 0; k < n; k++) foreach (var i in m_f[k].Distinct()) { var p = m_v[i]; if (!byVertex.TryGetValue(p, out var l)) byVertex[p] = l = new List<int>(); l.Add(k); }
+            foreach (var l in byVertex.Values)
+                for (int a = 1; a < l.Count; a++) if (cls[l[a]] == cls[l[0]]) parent[Find(l[a])] = Find(l[0]);
+                    else { int j = l.FindIndex(x => cls[x] == cls[l[a]]); if (j >= 0 && j < a) parent[Find(l[a])] = Find(l[j]); }
+            var groups = new Dictionary<int, Mesh>();
+            for (int k = 0; k < n; k++)
+            {
+                int r = Find(k); if (!groups.TryGetValue(r, out var m)) groups[r] = m = new Mesh();
+                var f = m_f[k]; int off = m.m_v.Count;
+                foreach (var i in f.Take(4)) m.m_v.Add(m_v[i]);
+                m.m_f.Add(f[3] == f[2] ? new[] { off, off + 1, off + 2, off + 2 } : new[] { off, off + 1, off + 2, off + 3 });
+            }
+            foreach (var m in groups.Values) m.Weld(1e-12);
+            return groups.Values.ToList();
+        }
+
+        public static Mesh CreateExtrusion(Curve profile, Vector3d direction)
+        {
+            if (profile == null || !direction.IsValid || direction.IsZero) return null;
+            var pts = profile.SamplePoints(); var m = new Mesh();
+            foreach (var p in pts) { m.m_v.Add(p); m.m_v.Add(p + direction); }
+            for (int i = 1; i < pts.Count; i++) m.AddFace(2 * (i - 1), 2 * i, 2 * i + 1, 2 * (i - 1) + 1);
+            return m;
+        }
+
+        public static Mesh[] CreateFromBrep(Brep brep, MeshingParameters meshingParameters)
+        {
+            if (brep == null) return null;
+            int div = meshingParameters?.MinimumDivisions ?? 8;
+            return brep.m_faces.Select(f => f.Tessellate(div)).ToArray();
+        }
+
+        /// <summary>A mesh through the points (and boundary): a height field over their best-fit plane on a grid of divisions.</summary>
+        public static Mesh CreatePatch(Polyline outerBoundary, double angleToleranceRadians, Surface pullbackSurface,
+            IEnumerable<Curve> innerBoundaryCurves, IEnumerable<Curve> innerBothSideCurves, IEnumerable<Point3d> innerPoints,
+            bool trimback, int divisions)
+        {
+            var pts = new List<Point3d>();
+            if (outerBoundary != null) pts.AddRange(outerBoundary);
+            if (innerPoints != null) pts.AddRange(innerPoints);
+            foreach (var c in (innerBoundaryCurves ?? new Curve[0]).Concat(innerBothSideCurves ?? new Curve[0])) if (c != null) pts.AddRange(c.SamplePoints());
+            if (pts.Count < 3 || !GeomUtil.FitPlane(pts, out Plane pl)) return null;
+            var loc = GeomUtil.To2d(pts, pl); var xf = Geometry.Transform.ChangeBasisInverse(pl); var back = Geometry.Transform.ChangeBasis(pl);
+            var h = pts.Select(p => (xf * p).Z).ToList();
+            var bb = new BoundingBox(loc);
+            int n = Math.Max(2, divisions);
+            if (pullbackSurface != null) return PatchOnSurface(pullbackSurface, pts, n);
+            var m = new Mesh();
+            for (int i = 0; i <= n; i++)
+                for (int j = 0; j <= n; j++)
+                {
+                    double x = bb.Min.X + (bb.Max.X - bb.Min.X) * i / n, y = bb.Min.Y + (bb.Max.Y - bb.Min.Y) * j / n;
+                    m.m_v.Add(back * new Point3d(x, y, Idw(loc, h, x, y)));
+                }
+            for (int i = 0; i < n; i++) for (int j = 0; j < n; j++) m.AddFace(i * (n + 1) + j, (i + 1) * (n + 1) + j, (i + 1) * (n + 1) + j + 1, i * (n + 1) + j + 1);
+            if (trimback && outerBoundary != null && outerBoundary.Count >= 3)
+            {
+                var poly = GeomUtil.To2d(outerBoundary, pl);
+                var cls = new int[m.m_f.Count];
+                for (int k = 0; k < m.m_f.Count; k++)
+                {
+                    var f = m.m_f[k]; var c = (m.m_v[f[0]] + m.m_v[f[1]] + m.m_v[f[2]] + m.m_v[f[3]]) / 4; var q = xf * c;
+                    cls[k] = GeomUtil.PointInPolygon(new Point3d(q.X, q.Y, 0), poly) ? 1 : 0;
+                }
+                var keep = new Mesh();
+                for (int k = 0; k < m.m_f.Count; k++) if (cls[k] == 1) { var f = m.m_f[k]; int o = keep.m_v.Count; foreach (var i in f) keep.m_v.Add(m.m_v[i]); keep.AddFace(o, o + 1, o + 2, o + 3); }
+                keep.Weld(1e-12);
+                return keep.m_f.Count > 0 ? keep : null;
+            }
+            return m;
+        }
+
+        static Mesh PatchOnSurface(Surface s, List<Point3d> pts, int n)
+        {
+            var m = new Mesh(); Interval du = s.Domain(0), dv = s.Domain(1);
+            for (int i = 0; i <= n; i++) for (int j = 0; j <= n; j++) m.m_v.Add(s.PointAt(du.ParameterAt((double)i / n), dv.ParameterAt((double)j / n)));
+            for (int i = 0; i < n; i++) for (int j = 0; j < n; j++) m.AddFace(i * (n + 1) + j, (i + 1) * (n + 1) + j, (i + 1) * (n + 1) + j + 1, i * (n + 1) + j + 1);
+            return m;
+        }
+
+        static double Idw(List<Point3d> loc, List<double> h, double x, double y)
+        {
+            double sw = 0, sh = 0;
+            for (int i = 0; i < loc.Count; i++)
+            {
+                double d2 = (loc[i].X - x) * (loc[i].X - x) + (loc[i].Y - y) * (loc[i].Y - y);
+                if (d2 < 1e-20) return h[i];
+                double w = 1 / (d2 * d2); sw += w; sh += w * h[i];
+            }
+            return sh / sw;
+        }
+
+        /// <summary>Parity of ray crossings along three directions (majority), for a closed mesh.</summary>
+        internal bool IsPointInside(Point3d p)
+        {
+            Vector3d[] dirs = { new Vector3d(0.5773, 0.5774, 0.5775), new Vector3d(-0.31, 0.87, 0.38), new Vector3d(0.13, -0.41, 0.90) };
+            int votes = 0;
+            foreach (var d in dirs)
+            {
+                int hits = 0;
+                foreach (var (a, b, c, _) in Triangles()) if (GeomUtil.RayTriangle(p, d, a, b, c, out double t) && t > 1e-12) hits++;
+                if ((hits & 1) == 1) votes++;
+            }
+            return votes >= 2;
+        }
+
+        /// <summary>Signed volume and centroid by the divergence theorem over the triangles.</summary>
+        internal void VolumeCentroid(out double volume, out Point3d centroid)
+        {
+            double v = 0; Vector3d c = Vector3d.Zero;
+            foreach (var (a, b, cc, _) in Triangles())
+            {
+                double dv = new Vector3d(a) * Vector3d.CrossProduct(new Vector3d(b), new Vector3d(cc)) / 6.0;
+                v += dv; c = c + (new Vector3d(a) + new Vector3d(b) + new Vector3d(cc)) * (dv / 4.0);
+            }
+            volume = v; centroid = v != 0 ? new Point3d(c / v) : Point3d.Unset;
+        }
+
+        internal double Area()
+        {
+            double a = 0; foreach (var (p, q, r, _) in Triangles()) a += 0.5 * Vector3d.CrossProduct(q - p, r - p).Length;
+            return a;
+        }
+    }
+}
+
+namespace Rhino.Geometry.Collections
+{
+    public class MeshVertexList
+    {
+        readonly Mesh m_mesh;
+        internal MeshVertexList(Mesh mesh) { m_mesh = mesh; }
+        public int Count => m_mesh.m_v.Count;
+        public Point3f this[int index]
+        {
+            get { var p = m_mesh.m_v[index]; return new Point3f((float)p.X, (float)p.Y, (float)p.Z); }
+            set => m_mesh.m_v[index] = new Point3d(value);
+        }
+        public int Add(double x, double y, double z) { m_mesh.m_v.Add(new Point3d(x, y, z)); return m_mesh.m_v.Count - 1; }
+        public int Add(Point3d vertex) { m_mesh.m_v.Add(vertex); return m_mesh.m_v.Count - 1; }
+        public Point3d[] ToPoint3dArray() => m_mesh.m_v.ToArray();
+        public bool CombineIdentical(bool ignoreNormals, bool ignoreAdditional) { int before = Count; m_mesh.Weld(1e-12); return true; }
+    }
+
+    public class MeshFaceNormalList
+    {
+        readonly Mesh m_mesh;
+        internal MeshFaceNormalList(Mesh mesh) { m_mesh = mesh; }
+        public int Count => m_mesh.m_fn.Count;
+        public bool ComputeFaceNormals() => m_mesh.ComputeFaceNormals();
+    }
+}
