@@ -147,6 +147,25 @@ namespace Suite.Tests.Door
         }
 
         [Fact]
+        public void Door_replace_from_the_panel_stretches_a_frame_template_into_each_old_door()
+        {
+            AcadHost.Run("MB\n\nP\n0,0\n1000,720\n500,360\n\n");
+            DrawKit.Add(DrawKit.Rect(2000, 0, 2400, 600));
+            DrawKit.Add(DrawKit.Rect(2050, 50, 2350, 550));
+
+            // The panel's 智能门板替换 button: template by window, then the old doors (only panels are taken).
+            DrawKit.RunFromPanel(() => new GARTATRO.Module.Door.Drawings.DoorReplaceCmds().ReplaceDoorCmd(), "w 1990,-10 2410,610\n\nall\n\n");
+
+            Assert.Empty(Doors());
+            var frames = Doors("FRAME_DOOR");
+            Assert.Equal(new[] { 2.0, 501 }, frames.Select(d => Math.Round(d.x, 6)));
+            Assert.All(frames, d => Assert.Equal((497, 716), (Math.Round(d.w, 6), Math.Round(d.h, 6))));
+            // Each door also gets the template's inner panel, grown by the same amount.
+            Assert.Equal(2, DrawKit.Each<Polyline, (string l, double w)>(p => (p.Layer, DrawKit.Ext(p).MaxPoint.X - DrawKit.Ext(p).MinPoint.X))
+                .Count(p => p.l == LayerConstants.LayerPanels && Math.Abs(p.w - 397) < 1e-6));
+        }
+
+        [Fact]
         public void MZD_draws_middle_rail_rectangles_until_enter()
         {
             AcadHost.Run("MZD\n0,300\n500,320\n0,600\n500,618\n\n");
