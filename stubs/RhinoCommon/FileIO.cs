@@ -178,7 +178,8 @@ namespace Rhino.FileIO
                 if (g == null) continue;
                 a.LayerIndex = layerMap.TryGetValue(a.LayerIndex, out int li) ? li : doc.m_currentLayer;
                 a.m_groups = a.m_groups.Select(x => groupMap.TryGetValue(x, out int y) ? y : -1).Where(x => x >= 0).ToList();
-                doc.Objects.AddObject(g, a, false);
+                Guid.TryParse(Json.Get(od, "id") as string, out Guid id);
+                doc.Objects.AddObject(g, a, false, id);
             }
             if (!import)
             {

@@ -66,7 +66,8 @@ namespace Rhino
         public InstanceDefinitionTable InstanceDefinitions { get; }
         public string Path { get; internal set; }
         public string Name => Path == null ? null : System.IO.Path.GetFileName(Path);
-        public bool Modified { get; set; }
+        public bool Modified { get => m_modified; set { m_modified = value; if (value) m_changes++; } }
+        bool m_modified;
         public UnitSystem ModelUnitSystem { get; set; } = UnitSystem.Millimeters;
         public double ModelAbsoluteTolerance { get; set; } = 0.001;
         public double ModelAngleToleranceRadians { get; set; } = Math.PI / 180.0;
@@ -77,7 +78,10 @@ namespace Rhino
         {
             public uint Serial; public string Description;
             public List<RhinoObject> Objects; public List<Layer> Layers; public List<Group> Groups; public int CurrentLayer;
+            public long ChangeCount;
         }
+        /// <summary>Counts changes to the document; a command that changed nothing leaves no undo record.</summary>
+        internal long m_changes;
         uint m_nextUndo = 1;
         UndoRecord m_active;
         readonly List<UndoRecord> m_undo = new List<UndoRecord>();
@@ -94,7 +98,7 @@ namespace Rhino
                 Objects = m_objects.Select(o => o.CloneForUndo()).ToList(),
                 Layers = m_layers.Select(l => l.Copy()).ToList(),
                 Groups = m_groups.Select(g => (Group)g.MemberwiseCopy()).ToList(),
-                CurrentLayer = m_currentLayer,
+                CurrentLayer = m_currentLayer, ChangeCount = m_changes,
             };
             return m_active.Serial;
         }
@@ -104,6 +108,14 @@ namespace Rhino
             if (m_active == null || m_active.Serial != undoRecordSerialNumber) return false;
             m_undo.Add(m_active); m_active = null;
             return true;
+        }
+
+        /// <summary>Ends the active record; it is dropped when nothing changed since it began (or when drop is set).</summary>
+        internal void EndActiveRecord(bool drop)
+        {
+            if (m_active == null) return;
+            if (!drop && m_active.ChangeCount != m_changes) m_undo.Add(m_active);
+            m_active = null;
         }
 
         public bool ClearUndoRecords(bool purgeDeletedObjects) { m_undo.Clear(); return true; }
@@ -179,12 +191,12 @@ namespace Rhino.DocObjects.Tables
         IEnumerator IEnumerable.GetEnumerator() => GetEnumerator();
 
         // ---- adding ----
-        internal Guid AddObject(GeometryBase geometry, ObjectAttributes attributes, bool copy = true)
+        internal Guid AddObject(GeometryBase geometry, ObjectAttributes attributes, bool copy = true, Guid keepId = default)
         {
             if (geometry == null || !geometry.IsValid) return Guid.Empty;
             var a = attributes?.Duplicate() ?? new ObjectAttributes { LayerIndex = m_doc.m_currentLayer };
             if (m_doc.Layers[a.LayerIndex] == null) a.LayerIndex = m_doc.m_currentLayer;
-            var id = Guid.NewGuid();
+            var id = keepId != Guid.Empty && FindId(keepId) == null ? keepId : Guid.NewGuid();
             var o = new RhinoObject(m_doc, copy ? geometry.Duplicate() : geometry, a, id);
             Live.Add(o);
             m_doc.RaiseAdd(o);
@@ -249,12 +261,12 @@ namespace Rhino.DocObjects.Tables
             var o = FindId(objectId); if (o == null) return false;
             return o.Select(select) == (select ? 1 : 0);
         }
-        public bool Hide(RhinoObject obj, bool ignoreLayerMode) { if (obj == null || obj.m_hidden) return false; obj.m_hidden = true; obj.m_selected = false; obj.m_attributes.Visible = false; return true; }
+        public bool Hide(RhinoObject obj, bool ignoreLayerMode) { if (obj == null || obj.m_hidden) return false; obj.m_hidden = true; obj.m_selected = false; obj.m_attributes.Visible = false; m_doc.Modified = true; return true; }
         public bool Hide(Guid objectId, bool ignoreLayerMode) => Hide(FindId(objectId), ignoreLayerMode);
-        public bool Show(RhinoObject obj, bool ignoreLayerMode) { if (obj == null || !obj.m_hidden) return false; obj.m_hidden = false; obj.m_attributes.Visible = true; return true; }
+        public bool Show(RhinoObject obj, bool ignoreLayerMode) { if (obj == null || !obj.m_hidden) return false; obj.m_hidden = false; obj.m_attributes.Visible = true; m_doc.Modified = true; return true; }
         public bool Show(Guid objectId, bool ignoreLayerMode) => Show(FindId(objectId), ignoreLayerMode);
-        public bool Lock(RhinoObject obj, bool ignoreLayerMode) { if (obj == null || obj.m_locked) return false; obj.m_locked = true; obj.m_selected = false; return true; }
-        public bool Unlock(RhinoObject obj, bool ignoreLayerMode) { if (obj == null || !obj.m_locked) return false; obj.m_locked = false; return true; }
+        public bool Lock(RhinoObject obj, bool ignoreLayerMode) { if (obj == null || obj.m_locked) return false; obj.m_locked = true; obj.m_selected = false; m_doc.Modified = true; return true; }
+        public bool Unlock(RhinoObject obj, bool ignoreLayerMode) { if (obj == null || !obj.m_locked) return false; obj.m_locked = false; m_doc.Modified = true; return true; }
         public bool Unlock(Guid objectId, bool ignoreLayerMode) => Unlock(FindId(objectId), ignoreLayerMode);
 
         // ---- deleting, replacing, transforming ----
@@ -431,7 +443,7 @@ namespace Rhino.DocObjects.Tables
             if (groupName != null && FindName(groupName) != null) return -1;
             var g = new Group { Index = m_doc.m_groups.Count };
             g.Name = groupName ?? $"Group{g.Index:00}";
-            m_doc.m_groups.Add(g);
+            m_doc.m_groups.Add(g); m_doc.Modified = true;
             return g.Index;
         }
         public int Add(string groupName, IEnumerable<Guid> objectIds)

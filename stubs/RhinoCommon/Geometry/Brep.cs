@@ -556,7 +556,7 @@ namespace Rhino.Geometry
         public static VolumeMassProperties Compute(Brep brep)
         {
             if (brep == null || brep.m_faces.Count == 0) return null;
-            brep.ToMesh(16).VolumeCentroid(out double v, out Point3d c);
+            brep.ToMesh(64).VolumeCentroid(out double v, out Point3d c);
             if (v == 0) return null;
             return new VolumeMassProperties(Math.Abs(v), c);
         }

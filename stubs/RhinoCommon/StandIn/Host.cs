@@ -116,7 +116,7 @@ namespace RhinoStandIn
             Result r;
             try { r = cmd.Run(doc, mode); }
             catch (Exception ex) { HostIO.WriteLine($"{cmd.EnglishName} failed: {ex.GetType().Name}: {ex.Message}"); r = Result.Failure; }
-            if (doc.CurrentUndoRecordSerialNumber != 0) doc.EndUndoRecord(doc.CurrentUndoRecordSerialNumber);
+            doc.EndActiveRecord(false);
             Command.s_stack.Pop();
             Command.RaiseEnd(cmd, doc, r);
             if (r != Result.Success) HostIO.WriteLine($"{cmd.EnglishName}: {r}");

@@ -42,7 +42,7 @@ namespace RhinoStandIn
             Add("SelAll", (d, m) => { foreach (var o in d.Objects) o.Select(true); return Result.Success; });
             Add("SelNone", (d, m) => { d.Objects.UnselectAll(); return Result.Success; });
             Add("Delete", (d, m) => Delete(d));
-            Add("Undo", (d, m) => { d.EndUndoRecord(d.CurrentUndoRecordSerialNumber); bool ok = d.Undo(); HostIO.WriteLine(ok ? "Undone." : "Nothing to undo."); return ok ? Result.Success : Result.Nothing; });
+            Add("Undo", (d, m) => { d.EndActiveRecord(true); bool ok = d.Undo(); HostIO.WriteLine(ok ? "Undone." : "Nothing to undo."); return ok ? Result.Success : Result.Nothing; });
             Add("Toolbar", (d, m) => Toolbar());
             Add("Commands", (d, m) => { HostIO.WriteLine(string.Join(" ", Command.s_registry.Select(c => c.EnglishName).OrderBy(n => n))); return Result.Success; });
         }
@@ -256,11 +256,11 @@ namespace RhinoStandIn
                 case Curve c: return $"length {F(c.GetLength())}";
                 case Brep b:
                     {
-                        var m = b.ToMesh(16); m.VolumeCentroid(out double v, out _);
+                        var m = b.ToMesh(32); m.VolumeCentroid(out double v, out _);
                         bool solid = b.IsSolid;
                         return $"faces {b.Faces.Count}, area {F(m.Area())}{(solid ? $", solid, volume {F(Math.Abs(v))}" : ", open")}";
                     }
-                case Surface s: return $"surface, area {F(Brep.CreateFromSurface(s).ToMesh(16).Area())}";
+                case Surface s: return $"surface, area {F(Brep.CreateFromSurface(s).ToMesh(32).Area())}";
                 case Mesh m: return $"vertices {m.m_v.Count}, faces {m.m_f.Count}, area {F(m.Area())}";
                 case PointGeometry p: return $"location {F(p.Location)}";
                 case PointCloud pc: return $"points {pc.Count}";
