@@ -277,7 +277,6 @@ namespace AcStandIn
             {
                 while (true)
                 {
-                    _typed.Clear();
                     foreach (var line in _pending) _typed.AddLast(line);
                     _pending.Clear();
                     LineStart();
