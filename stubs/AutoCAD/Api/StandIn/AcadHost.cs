@@ -322,6 +322,7 @@ namespace AcStandIn
             {
                 LineStart();
                 Write("*Command " + globalName + " vetoed*\n");
+                RaiseIdle();
                 return;
             }
             InCommand = true;
