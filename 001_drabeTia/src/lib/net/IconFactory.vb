@@ -49,16 +49,15 @@ Namespace [lib].net
         ''' </summary>
         Public Function GetIcon(ByVal ivData As Byte(), ByVal ivName As String, ByVal ivSize As Size,
                                 Optional ByVal optVariant As eIconVariant = eIconVariant.Normal) As Image
-            Dim w As Integer = Math.Max(1, ivSize.Width), h As Integer = Math.Max(1, ivSize.Height)
-            Dim key As String = $"{ivName}|{w}x{h}|{optVariant}"
-            SyncLock _Lock
-                Dim cached As Image = Nothing
-                If Not _Cache.TryGetValue(key, cached) Then
-                    cached = Render(ivData, w, h, optVariant)
-                    _Cache(key) = cached
-                End If
-                Return CType(cached.Clone, Image)
-            End SyncLock
+            Return Cached(ivName, ivSize, optVariant, Function() Decode(ivData))
+        End Function
+
+        ''' <summary>
+        ''' The same from a bitmap resource (or any image), scaled to ivSize.
+        ''' </summary>
+        Public Function GetIcon(ByVal ivImage As Image, ByVal ivName As String, ByVal ivSize As Size,
+                                Optional ByVal optVariant As eIconVariant = eIconVariant.Normal) As Image
+            Return Cached(ivName, ivSize, optVariant, Function() If(ivImage Is Nothing, Nothing, New Bitmap(ivImage)))
         End Function
 
         ''' <summary>
@@ -70,11 +69,34 @@ Namespace [lib].net
             ivImages.Add(ivName, GetIcon(ivData, ivName, ivSize, optVariant))
         End Sub
 
+        Public Sub Add(ByVal ivImages As ImageList.ImageCollection, ByVal ivImage As Image, ByVal ivName As String, ByVal ivSize As Size,
+                       Optional ByVal optVariant As eIconVariant = eIconVariant.Normal)
+            If ivImages Is Nothing Then Return
+            ivImages.Add(ivName, GetIcon(ivImage, ivName, ivSize, optVariant))
+        End Sub
+
 #Region "Private"
 
-        Private Function Render(ByVal ivData As Byte(), ByVal w As Integer, ByVal h As Integer, ByVal ivVariant As eIconVariant) As Bitmap
+        Private Function Cached(ByVal ivName As String, ByVal ivSize As Size, ByVal ivVariant As eIconVariant, ByVal ivSource As Func(Of Image)) As Image
+            Dim w As Integer = Math.Max(1, ivSize.Width), h As Integer = Math.Max(1, ivSize.Height)
+            Dim key As String = $"{ivName}|{w}x{h}|{ivVariant}"
+            SyncLock _Lock
+                Dim icon As Image = Nothing
+                If Not _Cache.TryGetValue(key, icon) Then
+                    icon = Render(ivSource(), w, h, ivVariant)
+                    _Cache(key) = icon
+                End If
+                Return CType(icon.Clone, Image)
+            End SyncLock
+        End Function
+
+        ''' <summary>
+        ''' ivSource fitted into w x h in the variant (and disposed); a blank image when it is
+        ''' Nothing.
+        ''' </summary>
+        Private Function Render(ByVal ivSource As Image, ByVal w As Integer, ByVal h As Integer, ByVal ivVariant As eIconVariant) As Bitmap
             Dim bmp As New Bitmap(w, h, PixelFormat.Format32bppArgb)
-            Dim source As Image = Decode(ivData)
+            Dim source As Image = ivSource
             If source Is Nothing Then Return bmp
             Using source
                 Using g As Graphics = Graphics.FromImage(bmp)

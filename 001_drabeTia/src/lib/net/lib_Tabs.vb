@@ -15,7 +15,7 @@ Namespace [lib].net
                 If ivCommands Is Nothing Then Return False
                 For Each cmd As String In ivCommands
                     If String.IsNullOrWhiteSpace(cmd) Then Continue For
-                    If Not Rhino.RhinoApp.RunScript(cmd, False) Then Return False
+                    If Not Global.Rhino.RhinoApp.RunScript(cmd, False) Then Return False
                 Next
                 Return True
             Catch ex As Exception

@@ -63,7 +63,7 @@ Namespace [lib].net
                 File.WriteAllBytes(package.FullName, bytes)
 
                 Dim message As String = If(_d Is Nothing, "{0}: version {1} is available ({2}).", _d.Get("{0}: version {1} is available ({2})."))
-                Rhino.RhinoApp.WriteLine(String.Format(message, _AppInfo.Name, available, package.FullName))
+                Global.Rhino.RhinoApp.WriteLine(String.Format(message, _AppInfo.Name, available, package.FullName))
                 Return True
             Catch ex As Exception
                 errThrow(Me, ex)

@@ -119,7 +119,7 @@ Namespace [lib].rhino.net
                 If Not inward.Unitize Then Return Nothing
 
                 ' The heights where the strip meets the two curves.
-                Dim strip As Surface = Surface.CreateExtrusion(New Line(a, b).ToNurbsCurve, New Vector3d(0, 0, zHigh - zLow))
+                Dim strip As Surface = Global.Rhino.Geometry.Surface.CreateExtrusion(New Line(a, b).ToNurbsCurve, New Vector3d(0, 0, zHigh - zLow))
                 Dim top As Double = Crossing(ivTop, strip, ivTolerance, zHigh)
                 Dim bottom As Double = Crossing(ivBottom, strip, ivTolerance, zLow)
                 If top < bottom Then

@@ -81,15 +81,15 @@ Namespace [lib].rhino.net
         ''' Plane.Unset for a curve without length.
         ''' </summary>
         Public Function TiltOrient(ByVal ivCurve As Curve, ByVal ivTolerance As Double) As Plane
-            If ivCurve Is Nothing Then Return Plane.Unset
+            If ivCurve Is Nothing Then Return Global.Rhino.Geometry.Plane.Unset
             Dim pts As List(Of Point3d) = lib_Curve.SamplePoints(ivCurve, _Samples)
-            If pts.Count < 2 Then Return Plane.Unset
+            If pts.Count < 2 Then Return Global.Rhino.Geometry.Plane.Unset
             Dim heel As Point3d = pts.OrderBy(Function(p) p.X).First
             Dim toe As Point3d = pts.OrderBy(Function(p) p.X).Last
             Dim x As Vector3d = toe - heel
-            If x.Length <= ivTolerance OrElse Not x.Unitize Then Return Plane.Unset
+            If x.Length <= ivTolerance OrElse Not x.Unitize Then Return Global.Rhino.Geometry.Plane.Unset
             Dim y As Vector3d = Vector3d.YAxis - x * (Vector3d.YAxis * x)
-            If Not y.Unitize Then Return Plane.Unset
+            If Not y.Unitize Then Return Global.Rhino.Geometry.Plane.Unset
             Return New Plane(heel, x, y)
         End Function
 

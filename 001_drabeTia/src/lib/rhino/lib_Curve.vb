@@ -15,15 +15,15 @@ Namespace [lib].rhino.net
         ''' the curve encloses no area and is not planar.
         ''' </summary>
         Public Function Plane(ByVal ivCurve As Curve, ByVal ivTolerance As Double) As Plane
-            If ivCurve Is Nothing Then Return Rhino.Geometry.Plane.Unset
-            Dim pl As Rhino.Geometry.Plane
+            If ivCurve Is Nothing Then Return Global.Rhino.Geometry.Plane.Unset
+            Dim pl As Global.Rhino.Geometry.Plane
             If ivCurve.IsPlanar(ivTolerance) AndAlso ivCurve.TryGetPlane(pl, ivTolerance) Then Return Upward(pl)
 
             Dim pts As List(Of Point3d) = SamplePoints(ivCurve, 200)
-            If pts.Count < 3 Then Return Rhino.Geometry.Plane.Unset
+            If pts.Count < 3 Then Return Global.Rhino.Geometry.Plane.Unset
             Dim normal As Vector3d = NewellNormal(pts)
-            If Not normal.Unitize Then Return Rhino.Geometry.Plane.Unset
-            Return Upward(New Rhino.Geometry.Plane(Centroid(pts), normal))
+            If Not normal.Unitize Then Return Global.Rhino.Geometry.Plane.Unset
+            Return Upward(New Global.Rhino.Geometry.Plane(Centroid(pts), normal))
         End Function
 
         ''' <summary>
@@ -127,7 +127,7 @@ Namespace [lib].rhino.net
         ''' </summary>
         Friend Function Upward(ByVal ivPlane As Plane) As Plane
             If ivPlane.ZAxis.Z >= 0 Then Return ivPlane
-            Return New Rhino.Geometry.Plane(ivPlane.Origin, ivPlane.XAxis, -ivPlane.YAxis)
+            Return New Global.Rhino.Geometry.Plane(ivPlane.Origin, ivPlane.XAxis, -ivPlane.YAxis)
         End Function
 
 #End Region

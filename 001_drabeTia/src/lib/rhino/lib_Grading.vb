@@ -70,7 +70,7 @@ Namespace [lib].rhino.net
 #Region "Private"
 
         Private Function CurveLength(ByVal ivObject As RhinoObject) As Double
-            Dim c As Rhino.Geometry.Curve = lib_Cast.Curve(ivObject)
+            Dim c As Global.Rhino.Geometry.Curve = lib_Cast.Curve(ivObject)
             If c Is Nothing Then Return Double.NaN
             Return c.GetLength
         End Function

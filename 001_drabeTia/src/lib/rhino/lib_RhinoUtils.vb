@@ -42,7 +42,7 @@ Namespace [lib].rhino.net
         ''' The index of the pair whose English text is ivEnglish (ignoring case), or 0 when there
         ''' is none, so an option list always starts on a valid entry.
         ''' </summary>
-        Public Function IndexOfLocalizeString(ByVal ivPairs As Rhino.UI.LocalizeStringPair(), ByVal ivEnglish As String) As Integer
+        Public Function IndexOfLocalizeString(ByVal ivPairs As Global.Rhino.UI.LocalizeStringPair(), ByVal ivEnglish As String) As Integer
             If ivPairs Is Nothing Then Return 0
             For i As Integer = 0 To ivPairs.Length - 1
                 If ivPairs(i) IsNot Nothing AndAlso String.Equals(ivPairs(i).English, ivEnglish, StringComparison.OrdinalIgnoreCase) Then Return i

@@ -35,7 +35,7 @@ Namespace [lib].rhino.net
         Private _Name As String
         Private _Group As String
         Private _Type As eType = eType.Constant
-        Private _Units As Rhino.UnitSystem = Rhino.UnitSystem.Millimeters
+        Private _Units As Global.Rhino.UnitSystem = Global.Rhino.UnitSystem.Millimeters
         Private _Increments As New obj_LWH
         Private _Sizes As New obj_SizeList
         Private _FilePath As FileInfo
@@ -92,11 +92,11 @@ Namespace [lib].rhino.net
                 _Type = value
             End Set
         End Property
-        Public Property Units As Rhino.UnitSystem
+        Public Property Units As Global.Rhino.UnitSystem
             Get
                 Return _Units
             End Get
-            Set(value As Rhino.UnitSystem)
+            Set(value As Global.Rhino.UnitSystem)
                 _Units = value
             End Set
         End Property

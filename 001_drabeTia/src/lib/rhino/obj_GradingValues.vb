@@ -55,9 +55,9 @@ Namespace [lib].rhino.net
         ''' <summary>
         ''' (Length, Width, Height) as a point, e.g. the x, y, z scale factors.
         ''' </summary>
-        Public ReadOnly Property Point3d As Rhino.Geometry.Point3d
+        Public ReadOnly Property Point3d As Global.Rhino.Geometry.Point3d
             Get
-                Return New Rhino.Geometry.Point3d(_Length, _Width, _Height)
+                Return New Global.Rhino.Geometry.Point3d(_Length, _Width, _Height)
             End Get
         End Property
 

@@ -15,7 +15,7 @@ Namespace [lib].rhino.net
         ''' </summary>
         Public Sub New(ByVal ivRhVersion As Version)
             _RhVersion = ivRhVersion
-            _RunningVersion = GetType(Rhino.RhinoApp).Assembly.GetName.Version
+            _RunningVersion = GetType(Global.Rhino.RhinoApp).Assembly.GetName.Version
         End Sub
 
         ''' <summary>
