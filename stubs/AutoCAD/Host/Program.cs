@@ -10,15 +10,15 @@ namespace AcStandInHost
     {
         private static int Main(string[] args)
         {
+            if (args.Length > 0 && !File.Exists(args[0]))
+            {
+                Console.Error.WriteLine("Script not found: " + args[0]);
+                return 1;
+            }
             string folder = Path.GetDirectoryName(typeof(Program).Assembly.Location);
             AcadHost.Start(folder, Console.Out);
             if (args.Length > 0)
             {
-                if (!File.Exists(args[0]))
-                {
-                    Console.Error.WriteLine("Script not found: " + args[0]);
-                    return 1;
-                }
                 using (var script = new StreamReader(args[0]))
                 {
                     AcadHost.RunReader(script);
