@@ -1,6 +1,6 @@
 // Stand-in for the AutoCAD program's boundary tracing (Editor.TraceBoundary), not AutoCAD: the smallest closed region
-// around a point, found in the plan graph of the current space's curves (arcs as short chords), returned as a new
-// closed polyline that is not in the drawing.
+// around a point, found in the plan graph of the current space's curves and those in its block references (arcs as
+// short chords), returned as a new closed polyline that is not in the drawing.
 using System;
 using System.Collections.Generic;
 using System.Linq;
@@ -15,17 +15,7 @@ namespace AcStandIn
         {
             var result = new DBObjectCollection();
             var segments = new List<(Point2d A, Point2d B)>();
-            foreach (var id in Picking.EntitiesOf(db.CurrentSpaceId))
-            {
-                var pts = Picking.Tessellate(Picking.Get(id));
-                if (pts == null) continue;
-                for (int i = 0; i + 1 < pts.Count; i++)
-                {
-                    var a = new Point2d(pts[i].X, pts[i].Y);
-                    var b = new Point2d(pts[i + 1].X, pts[i + 1].Y);
-                    if (a.GetDistanceTo(b) > 1e-9) segments.Add((a, b));
-                }
-            }
+            Collect(db.CurrentSpaceId, Matrix3d.Identity, segments, 0);
             if (segments.Count < 3) return result;
             double scale = segments.Max(s => Math.Max(Math.Max(Math.Abs(s.A.X), Math.Abs(s.A.Y)), Math.Max(Math.Abs(s.B.X), Math.Abs(s.B.Y))));
             double tol = Math.Max(1e-9, scale * 1e-9);
@@ -124,6 +114,29 @@ namespace AcStandIn
             pl.Elevation = seed.Z;
             result.Add(pl);
             return result;
+        }
+
+        /// <summary>The plan segments of the block's curves, and of the curves inside its block references.</summary>
+        private static void Collect(ObjectId blockId, Matrix3d transform, List<(Point2d A, Point2d B)> segments, int depth)
+        {
+            foreach (var id in Picking.EntitiesOf(blockId))
+            {
+                var e = Picking.Get(id);
+                if (e is BlockReference reference)
+                {
+                    if (depth < 8) Collect(reference.BlockTableRecord, transform * reference.BlockTransform, segments, depth + 1);
+                    continue;
+                }
+                var pts = Picking.Tessellate(e);
+                if (pts == null) continue;
+                for (int i = 0; i + 1 < pts.Count; i++)
+                {
+                    Point3d p = pts[i].TransformBy(transform), q = pts[i + 1].TransformBy(transform);
+                    var a = new Point2d(p.X, p.Y);
+                    var b = new Point2d(q.X, q.Y);
+                    if (a.GetDistanceTo(b) > 1e-9) segments.Add((a, b));
+                }
+            }
         }
 
         /// <summary>Parameters along a→b where c→d meets it (crossing, touching or overlapping).</summary>
