@@ -64,8 +64,15 @@ namespace Autodesk.AutoCAD.EditorInput
             var enabled = _items.Where(k => k.Enabled).ToList();
             var exact = enabled.FirstOrDefault(k => Eq(k.GlobalName, s) || Eq(k.LocalName, s) || Eq(k.DisplayName, s));
             if (exact != null) return exact;
-            var starts = enabled.Where(k => Starts(k.LocalName, s) || Starts(k.GlobalName, s)).ToList();
+            var starts = enabled.Where(k => Starts(k.LocalName, s) || Starts(k.GlobalName, s) || Eq(Capitals(k.LocalName), s)).ToList();
             return starts.Count == 1 ? starts[0] : null;
+        }
+
+        /// <summary>The capital letters of a mixed-case name ("eXit" → "X"), the short form shown to the user.</summary>
+        private static string Capitals(string name)
+        {
+            if (string.IsNullOrEmpty(name) || name.ToUpperInvariant() == name) return null;
+            return new string(name.Where(char.IsUpper).ToArray());
         }
 
         internal string Describe()
