@@ -27,8 +27,8 @@ namespace GARTATRO.Module.Print
         public void Initialize() { }
         public void Execute()
         {
-            // 自动发送 GARTATRO 命令
-            Autodesk.AutoCAD.ApplicationServices.Core.Application.DocumentManager.MdiActiveDocument.SendStringToExecute("GARTATRO ", true, false, false);
+            // 自动发送 LS 命令 (打开面板)
+            Autodesk.AutoCAD.ApplicationServices.Core.Application.DocumentManager.MdiActiveDocument.SendStringToExecute("LS ", true, false, false);
         }
 
         public UserControl GetCustomControl()

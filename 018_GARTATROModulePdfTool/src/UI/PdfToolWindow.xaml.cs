@@ -239,7 +239,7 @@ namespace GARTATRO.Module.PdfTool.UI
                     {
                         // Each file is reopened at merge time, so files changed or deleted since
                         // listing are read as they are now or cause the whole merge to fail.
-                        using (PdfDocument inputDocument = PdfReader.Open(file.FilePath, PdfDocumentOpenMode.ReadOnly))
+                        using (PdfDocument inputDocument = PdfReader.Open(file.FilePath, PdfDocumentOpenMode.Import))
                         {
                             for (int i = 0; i < inputDocument.PageCount; i++)
                             {
