@@ -127,14 +127,14 @@ namespace Rhino.Geometry
             if (!IsSolid || !point.IsValid) return false;
             var cp = ClosestPoint(point);
             if (cp.IsValid && cp.DistanceTo(point) <= tolerance) return !strictlyIn;
-            return ToMesh(12).IsPointInside(point);
+            return ToMesh(2).IsPointInside(point);
         }
 
         // ---- solids from meshes ----
         /// <summary>Triangles of every face of a, classified against the closed brep b: kept when inside == keepInside.</summary>
         static IEnumerable<(NurbsSurface, Mesh)> Classify(Brep a, Brep b, bool keepInside, bool flip)
         {
-            var bm = b.ToMesh(12);
+            var bm = b.ToMesh(2);
             foreach (var f in a.m_faces)
             {
                 var fm = f.Tessellate(24); var keep = new Mesh();
@@ -277,9 +277,13 @@ namespace Rhino.Geometry
                 b.m_faces.Add(cap); caps++;
             }
             if (caps == 0) return null;
-            // caps face outwards: flip those whose normal points into the solid
-            var m = b.ToMesh(8); m.VolumeCentroid(out double vol, out _);
-            if (vol < 0) foreach (var f in b.m_faces.Skip(b.m_faces.Count - caps)) f.FlipInPlace();
+            // caps face outwards: each cap takes the side that makes the enclosed volume larger
+            foreach (var f in b.m_faces.Skip(b.m_faces.Count - caps).ToList())
+            {
+                b.ToMesh(8).VolumeCentroid(out double with, out _);
+                f.Tessellate(8).VolumeCentroid(out double own, out _);
+                if (with - 2 * own > with) f.FlipInPlace();
+            }
             return b;
         }
 
@@ -504,6 +508,16 @@ namespace Rhino.Geometry
             return new BrepFace(owner, srf, m, new List<Curve> { loop.DuplicateCurve() });
         }
 
+        /// <summary>Inside or on the triangle, except at its corners.</summary>
+        static bool InTriangle(Point3d p, Point3d a, Point3d b, Point3d c)
+        {
+            if (p.DistanceTo(a) < 1e-12 || p.DistanceTo(b) < 1e-12 || p.DistanceTo(c) < 1e-12) return false;
+            double d1 = (b.X - a.X) * (p.Y - a.Y) - (b.Y - a.Y) * (p.X - a.X);
+            double d2 = (c.X - b.X) * (p.Y - b.Y) - (c.Y - b.Y) * (p.X - b.X);
+            double d3 = (a.X - c.X) * (p.Y - c.Y) - (a.Y - c.Y) * (p.X - c.X);
+            return d1 >= -1e-12 && d2 >= -1e-12 && d3 >= -1e-12;
+        }
+
         /// <summary>Ear clipping of a simple polygon (counter-clockwise output).</summary>
         internal static List<(int, int, int)> Triangulate(List<Point3d> poly)
         {
@@ -524,7 +538,7 @@ namespace Rhino.Geometry
                     foreach (var k in idx)
                     {
                         if (k == a || k == b || k == c) continue;
-                        if (GeomUtil.PointInPolygon(poly[k], new[] { A, B, C })) { inside = true; break; }
+                        if (InTriangle(poly[k], A, B, C)) { inside = true; break; }
                     }
                     if (inside) continue;
                     res.Add((a, b, c)); idx.RemoveAt(i); clipped = true; break;

@@ -60,40 +60,59 @@ namespace Rhino.Geometry
         }
 
         // ---- lengths ----
-        public double GetLength()
+        /// <summary>Parameters and arc lengths along the curve: the chord lengths of the sampling and of its halving,
+        /// extrapolated (Richardson) and spread over the fine chords. Exact for polylines.</summary>
+        internal void LengthTable(out List<double> ts, out List<double> lengths)
         {
-            var pts = SamplePoints(); double l = 0;
-            for (int i = 1; i < pts.Count; i++) l += pts[i - 1].DistanceTo(pts[i]);
-            return l;
+            var coarseTs = SampleParameters();
+            ts = Degree > 1 ? Densify(coarseTs, 2) : coarseTs;
+            lengths = new List<double>(ts.Count) { 0 };
+            Point3d prev = PointAt(ts[0]); double fine = 0;
+            for (int i = 1; i < ts.Count; i++) { var p = PointAt(ts[i]); fine += prev.DistanceTo(p); lengths.Add(fine); prev = p; }
+            if (Degree > 1 && fine > 0)
+            {
+                double coarse = 0; prev = PointAt(coarseTs[0]);
+                for (int i = 1; i < coarseTs.Count; i++) { var p = PointAt(coarseTs[i]); coarse += prev.DistanceTo(p); prev = p; }
+                double scale = (fine + (fine - coarse) / 3.0) / fine;
+                for (int i = 0; i < lengths.Count; i++) lengths[i] *= scale;
+            }
         }
 
-        internal double LengthBetween(double t0, double t1)
+        public double GetLength()
         {
-            if (t1 <= t0) return 0;
-            var ts = SampleParameters(); double l = 0; Point3d prev = PointAt(t0);
-            foreach (var t in ts) { if (t <= t0 || t >= t1) continue; var p = PointAt(t); l += prev.DistanceTo(p); prev = p; }
-            return l + prev.DistanceTo(PointAt(t1));
+            LengthTable(out _, out var l);
+            return l[l.Count - 1];
         }
+
+        internal double LengthAt(double t)
+        {
+            LengthTable(out var ts, out var l);
+            if (t <= ts[0]) return 0;
+            for (int i = 1; i < ts.Count; i++)
+                if (t <= ts[i]) return l[i - 1] + (l[i] - l[i - 1]) * (t - ts[i - 1]) / (ts[i] - ts[i - 1]);
+            return l[l.Count - 1];
+        }
+
+        internal double LengthBetween(double t0, double t1) => t1 <= t0 ? 0 : LengthAt(t1) - LengthAt(t0);
 
         public bool LengthParameter(double segmentLength, out double t)
         {
             t = RhinoMath.UnsetValue;
-            var ts = SampleParameters(); double acc = 0;
-            if (segmentLength < 0) return false;
-            Point3d prev = PointAt(ts[0]);
-            if (segmentLength == 0) { t = ts[0]; return true; }
+            if (!(segmentLength >= 0)) return false;
+            LengthTable(out var ts, out var l);
+            double total = l[l.Count - 1];
+            if (segmentLength > total * (1 + 1e-9) + 1e-12) return false;
             for (int i = 1; i < ts.Count; i++)
             {
-                Point3d p = PointAt(ts[i]); double seg = prev.DistanceTo(p);
-                if (acc + seg >= segmentLength && seg > 0)
+                if (segmentLength <= l[i])
                 {
-                    t = ts[i - 1] + (ts[i] - ts[i - 1]) * (segmentLength - acc) / seg;
+                    double seg = l[i] - l[i - 1];
+                    t = seg > 0 ? ts[i - 1] + (ts[i] - ts[i - 1]) * (segmentLength - l[i - 1]) / seg : ts[i - 1];
                     return true;
                 }
-                acc += seg; prev = p;
             }
-            if (segmentLength - acc <= 1e-9 * Math.Max(1, acc)) { t = ts[ts.Count - 1]; return true; }
-            return false;
+            t = ts[ts.Count - 1];
+            return true;
         }
 
         public bool NormalizedLengthParameter(double s, out double t) => LengthParameter(s * GetLength(), out t);
