@@ -328,6 +328,8 @@ namespace Rhino.UI
         public string English { get; }
         public string Local { get; }
         public override string ToString() => Local;
+        /// <summary>The plug-in hands a pair where text is wanted (a tree node's text): it reads as its local text.</summary>
+        public static implicit operator string(LocalizeStringPair pair) => pair?.Local;
     }
 
     public static class Dialogs

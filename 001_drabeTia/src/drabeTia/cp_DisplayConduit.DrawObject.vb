@@ -25,8 +25,6 @@ Namespace drabeTia
                     ivDisplay.DrawPolyline(DirectCast(ivObject, Polyline), ivColor, ivThickness)
                 Case TypeOf ivObject Is Point3d
                     ivDisplay.DrawPoint(DirectCast(ivObject, Point3d), ivColor)
-                Case TypeOf ivObject Is Point
-                    ivDisplay.DrawPoint(DirectCast(ivObject, Point).Location, ivColor)
                 Case TypeOf ivObject Is TextDot
                     Dim dot As TextDot = DirectCast(ivObject, TextDot)
                     ivDisplay.DrawDot(dot.Point, dot.Text, ivColor, ivSecondaryColor)

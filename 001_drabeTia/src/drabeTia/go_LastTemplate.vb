@@ -501,7 +501,7 @@ Friend Module go_LastTemplate
             If iLayerIndex < 0 Then
               ' Each level of the template layer path is created under the assembly layer when it
               ' is missing, parented to the level before it, and rebuilt from the saved JSON.
-              Dim iFullPathElement As String() = _LastTemplateContinue.TemplateObjects(i).FullPath.Split(ModelComponent.NamePathSeparator, StringSplitOptions.None)
+              Dim iFullPathElement As String() = _LastTemplateContinue.TemplateObjects(i).FullPath.Split({ModelComponent.NamePathSeparator}, StringSplitOptions.None)
               Dim sPath As String = Nothing
               Dim iParentId As Guid = iLayer.Id
               For k As Integer = 0 To iFullPathElement.Length - 1

@@ -269,7 +269,7 @@ lck_ReshowDialog:
 
   Friend Function SurfaceFromBottom(ByVal ivCP As obj_SurfaceFromBottom, ByVal ivToleranceMillimeters As Double, ByVal ivAngleToleranceDegrees As Double, Optional optCancellationToken As Threading.CancellationTokenSource = Nothing) As Rhino.Geometry.Brep
 
-    bc = Nothing
+    SurfaceFromBottom = Nothing
 
     Try
       If ivCP Is Nothing Then Throw New ArgumentException("ivCP = Nothing")
@@ -421,7 +421,7 @@ lck_ReshowDialog:
               ' The first piece whose first face has only an outer loop is kept. A leftover around
               ' the curve would carry an inner loop.
               If iFace.Loops.Count = 1 AndAlso iFace.Loops(0).LoopType = Rhino.Geometry.BrepLoopType.Outer Then
-                bc = iBrep
+                SurfaceFromBottom = iBrep
                 Exit For
 
               End If
@@ -433,15 +433,15 @@ lck_ReshowDialog:
         End If
 
       Else
-        bc = bResult
+        SurfaceFromBottom = bResult
       End If
 
-      If bc Is Nothing Then Throw New Exception("6d40d655-fcf5-46d7-846d-e0e6e23b34ce; result = Nothing")
+      If SurfaceFromBottom Is Nothing Then Throw New Exception("6d40d655-fcf5-46d7-846d-e0e6e23b34ce; result = Nothing")
 
       ' Cache_BottomPlane is WorldXY moved into the working frame, so this maps the result back to
       ' world coordinates.
       Dim f1 As Rhino.Geometry.Transform = Rhino.Geometry.Transform.PlaneToPlane(ivCP.Cache_BottomPlane, Rhino.Geometry.Plane.WorldXY)
-      If Not bc.Transform(f1) Then Throw New Exception("af37b413-cc2a-462c-abf6-8343131b86db; Curve.Transform = False")
+      If Not SurfaceFromBottom.Transform(f1) Then Throw New Exception("af37b413-cc2a-462c-abf6-8343131b86db; Curve.Transform = False")
 
 ' Reached only on cancellation, with bc still Nothing.
 lck_Exit:

@@ -596,7 +596,7 @@ Fatal:      LoadCode = eLoadCode.Error
                         ' Campaign names arrive as one comma-separated list. Entries are trimmed
                         ' and lower-cased and empty ones dropped, so " Spring,,winter " gives
                         ' "spring" and "winter".
-                        Dim campaigns As List(Of String) = campaignsText.Split(","c, StringSplitOptions.RemoveEmptyEntries).
+                        Dim campaigns As List(Of String) = campaignsText.Split({","c}, StringSplitOptions.RemoveEmptyEntries).
                             Select(Function(c) c.Trim.ToLower).ToList
 
                         ' Any local folder not in the list is removed, so an empty Campaigns
@@ -640,7 +640,13 @@ Fatal:      LoadCode = eLoadCode.Error
                                     End If
                                     ' Extraction overwrites files of the same name, and the
                                     ' temporary zip beside the folder is then deleted.
-                                    Compression.ZipFile.ExtractToDirectory(zipPath, directoryInfo.FullName, True)
+                                    Using zip As Compression.ZipArchive = Compression.ZipFile.OpenRead(zipPath)
+                                        For Each entry As Compression.ZipArchiveEntry In zip.Entries
+                                            Dim target As String = IO.Path.Combine(directoryInfo.FullName, entry.FullName)
+                                            IO.Directory.CreateDirectory(IO.Path.GetDirectoryName(target))
+                                            If entry.Name <> "" Then Compression.ZipFileExtensions.ExtractToFile(entry, target, True)
+                                        Next
+                                    End Using
                                     File.Delete(zipPath)
                                 End If
                             End If

@@ -309,13 +309,11 @@ Partial Friend Class wf_Grading
         Try
             Dim iDialog As System.Windows.Forms.FolderBrowserDialog
             iDialog = New System.Windows.Forms.FolderBrowserDialog()
-            iDialog.ShowPinnedPlaces = True
-            iDialog.UseDescriptionForTitle = True
             iDialog.Description = MyPlugin.d.Get("Select increments library")
             Dim iPath As System.IO.DirectoryInfo = Nothing
             ' The start folder is set only when the stored library path parses to a directory.
             If [lib].net.lib_Parse.DirectoryInfoTryParse(_Grading.LibraryPath, iPath) Then
-                iDialog.InitialDirectory = iPath.FullName
+                iDialog.SelectedPath = iPath.FullName
             End If
 
             If iDialog.ShowDialog(_Win32Handle) = System.Windows.Forms.DialogResult.OK Then

@@ -684,14 +684,12 @@ Friend Class wf_LastTemplate
 
     Try
       Dim vFolderBrowserDialog As New FolderBrowserDialog
-      vFolderBrowserDialog.ShowPinnedPlaces = True
-      vFolderBrowserDialog.UseDescriptionForTitle = True
       vFolderBrowserDialog.Description = MyPlugin.d.Get("Select last templates library")
 
       Dim vDirectoryInfo As DirectoryInfo = Nothing
       ' Browsing starts at the current library when its path parses.
       If lib_Parse.DirectoryInfoTryParse(_LastTemplate.LibraryPath, vDirectoryInfo) Then
-        vFolderBrowserDialog.InitialDirectory = vDirectoryInfo.FullName
+        vFolderBrowserDialog.SelectedPath = vDirectoryInfo.FullName
       End If
 
       If vFolderBrowserDialog.ShowDialog(_Win32Handle) = System.Windows.Forms.DialogResult.OK Then

@@ -414,10 +414,7 @@ Friend Class wf_LastTemplate_Worker
         For i As Integer = 0 To lvLog.Items.Count - 1
           If TypeOf lvLog.Items.Item(i).Tag Is Guid Then
             Dim ivTaskId As Guid = lvLog.Items.Item(i).Tag
-            Dim ivTaskResult As New obj_OptimizeStockResultList(True) With {
-              .Id = ivTaskId,
-              .ResultType = obj_OptimizeStockResultList.eResultType.Error
-            }
+            Dim ivTaskResult As New obj_String_AsyncReport_Info(ivTaskId.ToString, MyPlugin.d.Get(obj_OptimizeStockResultList.eResultType.Error.ToString))
             UpdateListViewItem(ivTaskResult)
           End If
         Next

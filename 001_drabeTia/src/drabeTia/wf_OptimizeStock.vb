@@ -721,8 +721,6 @@ Friend Class wf_OptimizeStock
     Private Sub tsStocks_Browse_Click(sender As Object, e As EventArgs) Handles tsStocks_Browse.Click
         Try
             Dim fbdlg As New FolderBrowserDialog With {
-                .ShowPinnedPlaces = True,
-                .UseDescriptionForTitle = True,
                 .Description = MyPlugin.d.Get("Select stock library")
             }
             Dim diag As DialogResult = fbdlg.ShowDialog(_Win32Handle)

@@ -13,7 +13,7 @@ namespace Rhino.Geometry
 {
     public enum BrepLoopType { Unknown = 0, Outer = 1, Inner = 2, Slit = 3, CurveOnSurface = 4, PointOnSurface = 5 }
 
-    public class Brep : GeometryBase
+    public partial class Brep : GeometryBase
     {
         internal readonly List<BrepFace> m_faces = new List<BrepFace>();
 

@@ -140,7 +140,7 @@ Module go_OrientByBottom
 
   End Function
 
-  Friend Function dialog_OrientByBottom(ByRef iovOrientByBottom As gartatro.Core.obj_OrientByBottom, ByRef iovErrorDescription As String) As Rhino.Commands.Result
+  Friend Function dialog_OrientByBottom(ByRef iovOrientByBottom As drabeTia.obj_OrientByBottom, ByRef iovErrorDescription As String) As Rhino.Commands.Result
 
     dialog_OrientByBottom = Rhino.Commands.Result.[Nothing]
 
@@ -447,7 +447,7 @@ Module go_OrientByBottom
 
       ' The Y rotation is applied after centring, so turning 90° about Z at the origin keeps the
       ' result centred. The axis, lying along X, ends up along Y.
-      If ivCP.OrientAxis = gartatro.Core.obj_OrientByBottom.eOrientAxis.Y Then
+      If ivCP.OrientAxis = drabeTia.obj_OrientByBottom.eOrientAxis.Y Then
         Dim iTransform As Rhino.Geometry.Transform = Rhino.Geometry.Transform.Rotation(RhinoMath.ToRadians(90), Rhino.Geometry.Vector3d.ZAxis, Rhino.Geometry.Point3d.Origin)
         If Not iBottomCurve.Transform(iTransform) Then
           Throw New Exception("48d2afb5-126d-40f2-9675-fd16685e0791; Curve.Transform = False")

@@ -173,7 +173,7 @@ Friend Module go_RhCAM
                      Else
 
                         '--- Value: style, amount
-                        Dim options() As String = userAttribList(j).Value.Split(",", System.StringSplitOptions.None)
+                        Dim options() As String = userAttribList(j).Value.Split({","}, System.StringSplitOptions.None)
                         If options Is Nothing OrElse options.Length <> 2 Then
                            rc += 1
                         Else
