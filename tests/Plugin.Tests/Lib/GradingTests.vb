@@ -1,3 +1,4 @@
+Imports Rhino.Geometry
 Imports [lib].rhino.net
 Imports Xunit
 
@@ -7,6 +8,7 @@ Namespace LibTests
     ''' The grading systems shipped in Data, as wf_Grading loads them, and the sizes and scale
     ''' factors the grading computes from them.
     ''' </summary>
+    <Collection("rhino")>
     Public Class GradingTests
 
         Private Shared Function Library() As obj_GradingSystemList
@@ -72,6 +74,23 @@ Namespace LibTests
             Finally
                 folder.Delete(True)
             End Try
+        End Sub
+
+        <Fact>
+        Public Sub LengthBall_ScaleFactors_AreMeasuredOnTheBottomAndBallCurves()
+            RhinoStandIn.RhinoHost.NewDocument()
+            Dim objects = Global.Rhino.RhinoDoc.ActiveDoc.Objects
+            ' A bottom 260 long and a ball girth of 240, graded to 273 and 252: 5% larger.
+            Dim bottom As Guid = objects.AddCurve(New PolylineCurve({New Point3d(0, 0, 0), New Point3d(260, 0, 0)}))
+            Dim ball As Guid = objects.AddCurve(New PolylineCurve({New Point3d(0, 0, 0), New Point3d(60, 0, 0), New Point3d(60, 60, 0), New Point3d(0, 60, 0), New Point3d(0, 0, 0)}))
+
+            Dim factors As obj_LWH = lib_Grading.Grading_ComputeScaleFactors(objects.FindId(bottom), 273, objects.FindId(ball), 252, 0.01)
+
+            Assert.Equal(1.05, factors.Length, 9)
+            Assert.Equal(1.05, factors.Width, 9)
+            Assert.Equal(1.05, factors.Height, 9)
+            ' Without a ball curve nothing can be measured, and Grading_Size refuses the size.
+            Assert.False(lib_Grading.Grading_ComputeScaleFactors(objects.FindId(bottom), 273, Nothing, 252, 0.01).IsValid)
         End Sub
 
     End Class
