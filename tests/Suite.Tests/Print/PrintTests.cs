@@ -9,6 +9,7 @@ using GARTATRO.Module.Print;
 using GARTATRO.Module.Print.Utils;
 using PdfSharp.Pdf.IO;
 using Suite.Tests.Door;
+using Suite.Tests.Text;
 using Xunit;
 
 namespace Suite.Tests.Print
@@ -74,6 +75,26 @@ namespace Suite.Tests.Print
             {
                 if (Directory.Exists(dir)) Directory.Delete(dir, true);
             }
+        }
+    
+        [Fact]
+        public void Panel_draws_rectangular_frames_that_the_block_search_then_finds()
+        {
+            DrawKit.Fresh();
+
+            TextTests.RunPanel(DrawFrameCmds.DrawRectangularFrameContinuous, "420,297\n0,0\n500,0\n920,297\n\n");
+
+            var frames = PrintCmds.GetAllFrames(true, "矩形图框", true);
+            Assert.Equal(new[] { (new Point3d(0, 0, 0), new Point3d(420, 297, 0)), (new Point3d(500, 0, 0), new Point3d(920, 297, 0)) },
+                         frames.Select(f => (f.MinPoint, f.MaxPoint)).ToArray());
+        }
+
+        [Fact]
+        public void DY_opens_the_palette_through_the_LS_command()
+        {
+            DrawKit.Fresh();
+
+            Assert.Contains("Command: LS", AcadHost.Run("DY\n"));
         }
     }
 }

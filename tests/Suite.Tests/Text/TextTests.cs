@@ -1,8 +1,11 @@
+using System;
 using System.Linq;
 using AcStandIn;
 using Autodesk.AutoCAD.DatabaseServices;
 using Autodesk.AutoCAD.Geometry;
 using GARTATRO.Common;
+using Autodesk.AutoCAD.Runtime;
+using GARTATRO.Module.Text.Drawings;
 using GARTATRO.Module.Text.Models;
 using Suite.Tests.Door;
 using Xunit;
@@ -12,6 +15,21 @@ namespace Suite.Tests.Text
     [Collection("acad")]
     public class TextTests
     {
+        /// <summary>Runs what a panel click calls, answering its prompts with the typed lines: the call is
+        /// made a command for the time of the run (Internal.Utils.AddCommand), so the host feeds it input.</summary>
+        internal static string RunPanel(Action panelCall, string input)
+        {
+            Autodesk.AutoCAD.Internal.Utils.AddCommand("TESTS", "PANELCALL", "PANELCALL", CommandFlags.Modal, () => panelCall());
+            try { return AcadHost.Run("PANELCALL\n" + input); }
+            finally { Autodesk.AutoCAD.Internal.Utils.RemoveCommand("TESTS", "PANELCALL"); }
+        }
+
+        private static (Point3d[] vertices, MText text) LeaderAndText()
+        {
+            var leader = DrawKit.Each<MLeader, Point3d[]>(m => Enumerable.Range(0, m.VerticesCount(0)).Select(i => m.GetVertex(0, i)).ToArray()).Single();
+            return (leader, DrawKit.Each<MText, MText>(t => t).Single());
+        }
+
         [Fact]
         public void ZT_places_an_anonymous_block_holding_the_text_as_an_attribute_at_each_point()
         {
@@ -54,6 +72,35 @@ namespace Suite.Tests.Text
             Assert.Equal("主卧 衣柜", text.TextString);
             Assert.Equal(LayerConstants.LayerText, text.Layer);
             Assert.Empty(DrawKit.Each<BlockReference, BlockReference>(b => b));
+        }
+    
+        [Fact]
+        public void Panel_leader_mode_draws_a_three_point_leader_with_the_text_beside_its_end()
+        {
+            DrawKit.Fresh();
+
+            RunPanel(() => TextCmds.ExecuteDraw(AcadHost.Document, "拉手", 1, 50, "TEXT", 2, false, 5), "0,0\n100,100\n40,100\n\n");
+
+            var (vertices, text) = LeaderAndText();
+            Assert.Equal(new[] { new Point3d(0, 0, 0), new Point3d(100, 100, 0), new Point3d(40, 100, 0) }, vertices);
+            // The last segment runs left, so the text is right-attached 0.5 left of the end.
+            Assert.Equal(new Point3d(39.5, 100, 0), text.Location);
+            Assert.Equal(AttachmentPoint.MiddleRight, text.Attachment);
+            Assert.Equal("拉手", text.Contents);
+            Assert.Equal(LayerConstants.LayerText, text.Layer);
+        }
+
+        [Fact]
+        public void Panel_multileader_mode_draws_a_chain_of_any_length_with_the_text_beside_its_end()
+        {
+            DrawKit.Fresh();
+
+            RunPanel(() => TextCmds.ExecuteDraw(AcadHost.Document, "层板", 2, 50, "TEXT", 2, false, 5), "0,0\n100,0\n100,100\n200,100\n\n\n");
+
+            var (vertices, text) = LeaderAndText();
+            Assert.Equal(4, vertices.Length);
+            Assert.Equal(new Point3d(200.5, 100, 0), text.Location);
+            Assert.Equal(AttachmentPoint.MiddleLeft, text.Attachment);
         }
     }
 }
