@@ -6,8 +6,9 @@ using GARTATRO.Module.Cabinet.Drawings;
 namespace GARTATRO.Module.Cabinet.Models
 {
     /// <summary>
-    /// 吊柜参数. One shared instance, filled from WallCabinetConfig.json on first use by WallCabinetConfigManager; every later
-    /// change is saved back through it. Values are in drawing units (mm).
+    /// 吊柜参数. One shared instance, filled from WallCabinetConfig.json on first use by
+    /// WallCabinetConfigManager; every later change is saved back through it. Values are in
+    /// drawing units (mm).
     /// </summary>
     public class WallCabinetParams : INotifyPropertyChanged
     {
@@ -68,7 +69,8 @@ namespace GARTATRO.Module.Cabinet.Models
 
         /// <summary>
         /// Stores the value, notifies the bound views and saves the shared instance, unless it is
-        /// being loaded. A separate instance (for example one built only to write XData) is not saved.
+        /// being loaded. A separate instance (for example one built only to write XData) is not
+        /// saved.
         /// </summary>
         private void Set<T>(ref T field, T value, [CallerMemberName] string propertyName = "")
         {

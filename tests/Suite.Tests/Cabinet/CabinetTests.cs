@@ -43,6 +43,17 @@ namespace Suite.Tests.Cabinet
         }
 
         [Fact]
+        public void Parameter_changes_are_saved_and_read_back_through_the_config_manager()
+        {
+            CabinetParams.Instance.W = 812;
+            var fresh = new CabinetParams();
+            GARTATRO.Module.Cabinet.Drawings.CabinetConfigManager.LoadConfig(fresh);
+            Assert.Equal(812, fresh.W);
+            Assert.Equal(720, fresh.H);
+            Assert.False(fresh.IsLoading);
+        }
+
+        [Fact]
         public void Side_view_back_panel_spans_bottom_to_top_board_plus_extensions()
         {
             CabinetParams.Instance.IsSideViewEnabled = true;
