@@ -150,7 +150,7 @@ namespace GARTATRO.Module.Bom
                 }
 
                 // 尝试从当前应用程序资源中查找
-                var uri = "pack://application:,,,/LS.Common;component/Themes/LSStyles.xaml";
+                var uri = "pack://application:,,,/GARTATRO.Common;component/Themes/LSStyles.xaml";
                 bool alreadyLoaded = false;
                 // Matches on the file name only, so the styles are added at most once no matter
                 // how many times the panel is built.

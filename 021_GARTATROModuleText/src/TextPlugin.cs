@@ -135,7 +135,7 @@ namespace GARTATRO.Module.Text
                     new System.Windows.Application();
                 }
 
-                string dictSource = "pack://application:,,,/LS.Common;component/Themes/LSStyles.xaml";
+                string dictSource = "pack://application:,,,/GARTATRO.Common;component/Themes/LSStyles.xaml";
 
                 // 检测当前 Application 是否丢失了样式挂载
                 if (!System.Windows.Application.Current.Resources.MergedDictionaries

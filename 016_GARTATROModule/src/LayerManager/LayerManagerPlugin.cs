@@ -111,7 +111,7 @@ namespace GARTATRO.Module.LayerManager
         if (System.Windows.Application.Current == null)
           _ = new System.Windows.Application();
 
-        var uriStr = "pack://application:,,,/LS.Common;component/Themes/LSStyles.xaml";
+        var uriStr = "pack://application:,,,/GARTATRO.Common;component/Themes/LSStyles.xaml";
         // The match is on the file name, not the full URI, so repeated panel loads add the style
         // dictionary only once.
         var exists = System.Windows.Application
