@@ -107,7 +107,8 @@ namespace Rhino.DocObjects
         public uint RuntimeSerialNumber { get; internal set; }
         public RhinoDoc Document => m_doc;
         public GeometryBase Geometry => m_geometry;
-        public virtual ObjectType ObjectType => m_geometry?.ObjectType ?? ObjectType.None;
+        /// <summary>As in Rhino, a brep object of a single face is a surface object.</summary>
+        public virtual ObjectType ObjectType => m_geometry is Brep b && b.m_faces.Count == 1 ? ObjectType.Surface : m_geometry?.ObjectType ?? ObjectType.None;
         public override Guid Id { get => base.Id; set { } }
         public override string Name { get => m_attributes.Name; set => m_attributes.Name = value; }
         public ObjectAttributes Attributes

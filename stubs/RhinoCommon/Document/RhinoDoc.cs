@@ -194,6 +194,8 @@ namespace Rhino.DocObjects.Tables
         internal Guid AddObject(GeometryBase geometry, ObjectAttributes attributes, bool copy = true, Guid keepId = default)
         {
             if (geometry == null || !geometry.IsValid) return Guid.Empty;
+            // the document keeps surfaces (other than extrusions) as breps of one face, as Rhino does
+            if (geometry is Surface srf && !(geometry is Extrusion)) { geometry = Brep.CreateFromSurface(srf); copy = false; }
             var a = attributes?.Duplicate() ?? new ObjectAttributes { LayerIndex = m_doc.m_currentLayer };
             if (m_doc.Layers[a.LayerIndex] == null) a.LayerIndex = m_doc.m_currentLayer;
             var id = keepId != Guid.Empty && FindId(keepId) == null ? keepId : Guid.NewGuid();
@@ -283,6 +285,7 @@ namespace Rhino.DocObjects.Tables
         internal bool ReplaceGeometry(RhinoObject old, GeometryBase geometry, bool copy = true)
         {
             if (old == null || geometry == null || !Live.Contains(old)) return false;
+            if (geometry is Surface srf && !(geometry is Extrusion)) { geometry = Brep.CreateFromSurface(srf); copy = false; }
             var o = new RhinoObject(m_doc, copy ? geometry.Duplicate() : geometry, old.Attributes.Duplicate(), old.Id) { m_hidden = old.m_hidden, m_locked = old.m_locked };
             int i = Live.IndexOf(old); Live[i] = o;
             old.IsDeleted = true;

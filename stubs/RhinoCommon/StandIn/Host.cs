@@ -127,7 +127,10 @@ namespace RhinoStandIn
         internal static PlugIn LoadPlugIn(string path)
         {
             var full = Path.GetFullPath(path);
-            var asm = AppDomain.CurrentDomain.GetAssemblies().FirstOrDefault(a => !a.IsDynamic && SamePath(a, full)) ?? Assembly.LoadFrom(full);
+            // an assembly of the same name that is already loaded (a test that references the plug-in) is reused,
+            // so the host and its caller share one copy of the plug-in's types and state
+            string simple = AssemblyName.GetAssemblyName(full).Name;
+            var asm = AppDomain.CurrentDomain.GetAssemblies().FirstOrDefault(a => !a.IsDynamic && (SamePath(a, full) || a.GetName().Name == simple)) ?? Assembly.LoadFrom(full);
             Type[] types;
             try { types = asm.GetTypes(); }
             catch (ReflectionTypeLoadException ex) { types = ex.Types.Where(t => t != null).ToArray(); foreach (var le in ex.LoaderExceptions.Take(3)) HostIO.WriteLine("Load warning: " + le.Message); }
