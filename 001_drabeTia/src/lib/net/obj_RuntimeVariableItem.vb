@@ -75,10 +75,11 @@ Namespace [lib].net
 #End Region
 
         ''' <summary>
-        ''' A name made of letters, digits and "_" is required; the value may be empty.
+        ''' A name is required and may not hold "%", which marks references; the value may be
+        ''' empty.
         ''' </summary>
         Public Function IsValid() As Boolean
-            Return Not String.IsNullOrWhiteSpace(_Name) AndAlso Regex.IsMatch(_Name, "^[A-Za-z0-9_]+$")
+            Return Not String.IsNullOrWhiteSpace(_Name) AndAlso Not _Name.Contains("%")
         End Function
 
         ''' <summary>
@@ -194,7 +195,7 @@ Fail:
             For Each v As obj_RuntimeVariableItem In _Items
                 v.RuntimeValue = v.Value
             Next
-            Dim pattern As New Regex("%([A-Za-z0-9_]+)%")
+            Dim pattern As New Regex("%([^%]+)%")
             For pass As Integer = 1 To _Items.Count
                 Dim changed As Boolean = False
                 For Each v As obj_RuntimeVariableItem In _Items
