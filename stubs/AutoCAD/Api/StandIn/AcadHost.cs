@@ -49,7 +49,8 @@ namespace AcStandIn
             get
             {
                 if (_acadFolder != null) return _acadFolder;
-                string dir = Path.GetDirectoryName(typeof(AcadHost).Assembly.Location);
+                // CodeBase is where the assembly was built to, even when a test runner shadow-copies it.
+                string dir = Path.GetDirectoryName(new Uri(typeof(AcadHost).Assembly.CodeBase).LocalPath);
                 for (var d = dir; d != null; d = Path.GetDirectoryName(d))
                 {
                     if (File.Exists(Path.Combine(d, "drabeTia.slnx"))) return _acadFolder = Path.Combine(d, "out", "acad");
