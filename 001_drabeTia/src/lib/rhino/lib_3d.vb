@@ -62,6 +62,7 @@ Namespace [lib].rhino.net
                     nx, ny, nz, Math.Min(3, nx - 1), Math.Min(3, ny - 1), Math.Min(3, nz - 1),
                     pt(ivBox.Min.X, ivBox.Min.Y, ivBox.Min.Z), pt(ivBox.Max.X, ivBox.Max.Y, ivBox.Min.Z), pt(ivBox.Max.X, ivBox.Max.Y, ivBox.Max.Z))
                 If Not RhinoApp.RunScript(script, False) Then Return Nothing
+                If RhinoObject.NextRuntimeSerialNumber <= firstSerial Then Return Nothing
                 Dim cageObject As RhinoObject = Nothing
                 For serial As UInteger = firstSerial To RhinoObject.NextRuntimeSerialNumber - 1UI
                     cageObject = doc.Objects.Find(serial)
