@@ -1,10 +1,12 @@
 using System;
+using System.Diagnostics;
+using System.IO;
 using System.Linq;
 using System.Net;
 using System.Net.Sockets;
 using System.Reflection;
+using System.Threading.Tasks;
 using GARTATRO.Common;
-using VendorStandIn;
 using Xunit;
 
 namespace Suite.Tests.Core
@@ -37,13 +39,32 @@ namespace Suite.Tests.Core
             return port;
         }
 
+        /// <summary>
+        /// Starts out/vendor/VendorServer.exe on a free loopback port, as its own process (as it runs
+        /// beside the host), and waits for its first line.
+        /// </summary>
+        private static Process StartVendorServer(out string baseUrl)
+        {
+            string root = Path.GetDirectoryName(new Uri(typeof(AuthGuardTests).Assembly.CodeBase).LocalPath);
+            while (!File.Exists(Path.Combine(root, "drabeTia.slnx"))) root = Path.GetDirectoryName(root);
+            int port = FreePort();
+            var server = Process.Start(new ProcessStartInfo("mono", $"\"{Path.Combine(root, "out", "vendor", "VendorServer.exe")}\" --port {port}")
+            {
+                UseShellExecute = false,
+                RedirectStandardOutput = true,
+            });
+            server.StandardOutput.ReadLine(); // "Vendor server stand-in on ..."
+            baseUrl = "http://127.0.0.1:" + port + "/";
+            return server;
+        }
+
         [Fact]
-        public void ForceCheckAsync_ServerRefuses_RevokesStoredSession()
+        public async Task ForceCheckAsync_ServerRefuses_RevokesStoredSession()
         {
             string saved = Environment.GetEnvironmentVariable("VENDOR_SERVER_URL");
-            using (var server = new VendorServer(FreePort(), AppDomain.CurrentDomain.BaseDirectory))
+            using (Process server = StartVendorServer(out string baseUrl))
             {
-                Environment.SetEnvironmentVariable("VENDOR_SERVER_URL", server.BaseUrl);
+                Environment.SetEnvironmentVariable("VENDOR_SERVER_URL", baseUrl);
                 try
                 {
                     AuthGuard.SaveOfflineInfo("tester", "session-token");
@@ -51,7 +72,7 @@ namespace Suite.Tests.Core
                     Assert.Equal("tester", AuthService.CurrentUserName);
                     Assert.True(AuthService.IsAccountValid);
 
-                    AuthGuard.ForceCheckAsync().GetAwaiter().GetResult();
+                    await AuthGuard.ForceCheckAsync();
 
                     Assert.False(AuthService.IsAccountValid);
                     Assert.Equal("未登录", AuthService.CurrentUserName);
@@ -60,12 +81,13 @@ namespace Suite.Tests.Core
                 finally
                 {
                     Environment.SetEnvironmentVariable("VENDOR_SERVER_URL", saved);
+                    server.Kill();
                 }
             }
         }
 
         [Fact]
-        public void ForceCheckAsync_ServerUnreachable_KeepsOfflineSession()
+        public async Task ForceCheckAsync_ServerUnreachable_KeepsOfflineSession()
         {
             string saved = Environment.GetEnvironmentVariable("VENDOR_SERVER_URL");
             Environment.SetEnvironmentVariable("VENDOR_SERVER_URL", "http://127.0.0.1:" + FreePort() + "/");
@@ -74,7 +96,7 @@ namespace Suite.Tests.Core
                 AuthGuard.SaveOfflineInfo("tester", "session-token");
                 Assert.True(AuthGuard.CheckOfflineValid());
 
-                AuthGuard.ForceCheckAsync().GetAwaiter().GetResult();
+                await AuthGuard.ForceCheckAsync();
 
                 Assert.True(AuthService.IsAccountValid);
                 Assert.True(AuthGuard.CheckOfflineValid());
