@@ -26,7 +26,25 @@ namespace Rhino.Geometry
         internal abstract Curve ReversedCopy();
         internal abstract Curve TrimExact(double t0, double t1);
         /// <summary>Parameters of a sampling fine enough to stand for the curve (increasing, ends included).</summary>
-        internal abstract List<double> SampleParameters();
+        internal abstract List<double> ComputeSampleParameters();
+        /// <summary>A hash of the curve's defining numbers: the cached sampling is reused while it is unchanged.</summary>
+        internal abstract long ContentKey();
+
+        long m_cacheKey = long.MinValue;
+        List<double> m_cacheTs, m_cacheLenTs, m_cacheLens;
+        List<Point3d> m_cachePts;
+
+        void Refresh()
+        {
+            long k = ContentKey();
+            if (k == m_cacheKey && m_cacheTs != null) return;
+            m_cacheKey = k; m_cacheTs = ComputeSampleParameters(); m_cachePts = null; m_cacheLens = null; m_cacheLenTs = null;
+        }
+
+        /// <summary>The cached sampling parameters (callers must not change the list).</summary>
+        internal List<double> SampleParameters() { Refresh(); return m_cacheTs; }
+
+        internal static long Hash(long h, double x) => unchecked((h ^ BitConverter.DoubleToInt64Bits(x)) * 1099511628211L);
 
         public Point3d PointAtStart => PointAt(Domain.T0);
         public Point3d PointAtEnd => PointAt(Domain.T1);
@@ -36,7 +54,12 @@ namespace Rhino.Geometry
 
         bool IsDegenerate() => GetLength() <= RhinoMath.ZeroTolerance;
 
-        internal List<Point3d> SamplePoints() => SampleParameters().Select(PointAt).ToList();
+        internal List<Point3d> SamplePoints()
+        {
+            Refresh();
+            if (m_cachePts == null) m_cachePts = m_cacheTs.Select(PointAt).ToList();
+            return new List<Point3d>(m_cachePts);
+        }
         internal override IEnumerable<Point3d> BoxPoints() => SamplePoints();
 
         public Vector3d TangentAt(double t)
@@ -63,6 +86,13 @@ namespace Rhino.Geometry
         /// <summary>Parameters and arc lengths along the curve: the chord lengths of the sampling and of its halving,
         /// extrapolated (Richardson) and spread over the fine chords. Exact for polylines.</summary>
         internal void LengthTable(out List<double> ts, out List<double> lengths)
+        {
+            Refresh();
+            if (m_cacheLens == null) { ComputeLengthTable(out m_cacheLenTs, out m_cacheLens); }
+            ts = m_cacheLenTs; lengths = m_cacheLens;
+        }
+
+        void ComputeLengthTable(out List<double> ts, out List<double> lengths)
         {
             var coarseTs = SampleParameters();
             ts = Degree > 1 ? Densify(coarseTs, 2) : coarseTs;

@@ -90,10 +90,21 @@ namespace Rhino.Geometry
             return w == 0 ? Point3d.Unset : new Point3d(x / w, y / w, z / w);
         }
 
-        internal override List<double> SampleParameters()
+        internal override long ContentKey()
+        {
+            long h = 1469598103934665603L ^ m_deg;
+            foreach (var p in m_cv) { h = Hash(h, p.X); h = Hash(h, p.Y); h = Hash(h, p.Z); }
+            if (m_w != null) foreach (var w in m_w) h = Hash(h, w);
+            foreach (var k in m_knots) h = Hash(h, k);
+            return h;
+        }
+
+        internal override List<double> ComputeSampleParameters()
         {
             var res = new List<double>();
-            int n = m_cv.Length, per = m_deg == 1 ? 1 : Math.Max(16, 8 * m_deg);
+            int n = m_cv.Length, spans = Math.Max(1, n - m_deg);
+            // fine enough for short curves, capped for curves of many spans
+            int per = m_deg == 1 ? 1 : Math.Max(4, Math.Min(8 * m_deg, 1200 / spans));
             double a = m_knots[m_deg], b = m_knots[n];
             res.Add(a);
             for (int i = m_deg; i < n; i++)
@@ -284,7 +295,14 @@ namespace Rhino.Geometry
             return Point3d.Interpolate(m_pts[i - 1], m_pts[i], s);
         }
 
-        internal override List<double> SampleParameters() => new List<double>(m_t);
+        internal override List<double> ComputeSampleParameters() => new List<double>(m_t);
+        internal override long ContentKey()
+        {
+            long h = 1469598103934665603L;
+            foreach (var p in m_pts) { h = Hash(h, p.X); h = Hash(h, p.Y); h = Hash(h, p.Z); }
+            foreach (var t in m_t) h = Hash(h, t);
+            return h;
+        }
 
         internal override List<Interval> SegmentBreaks()
         {
@@ -350,7 +368,8 @@ namespace Rhino.Geometry
         public override Interval Domain => m_curve.Domain;
         public override int Degree => m_curve.Degree;
         public override Point3d PointAt(double t) => m_curve.PointAt(t);
-        internal override List<double> SampleParameters() => m_curve.SampleParameters();
+        internal override List<double> ComputeSampleParameters() => new List<double>(m_curve.SampleParameters());
+        internal override long ContentKey() => m_curve.ContentKey();
         internal override List<Interval> SegmentBreaks() => m_curve.SegmentBreaks();
         internal override Curve TrimExact(double t0, double t1) => m_curve.TrimExact(t0, t1);
         internal override Curve ReversedCopy() => m_curve.ReversedCopy();

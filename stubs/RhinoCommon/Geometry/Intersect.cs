@@ -147,13 +147,20 @@ namespace Rhino.Geometry.Intersect
             return res;
         }
 
-        /// <summary>Intersection curves of two surfaces from the crossing of their meshes, chained into polylines.</summary>
+        /// <summary>Intersection curves of two surfaces: the crossing of their meshes, chained, moved onto both
+        /// surfaces (alternating closest points) and interpolated.</summary>
         public static bool SurfaceSurface(Surface surfaceA, Surface surfaceB, double tolerance, out Curve[] intersectionCurves, out Point3d[] intersectionPoints)
         {
             intersectionCurves = new Curve[0]; intersectionPoints = new Point3d[0];
             if (surfaceA == null || surfaceB == null) return false;
             var ma = Brep.CreateFromSurface(surfaceA).m_faces[0].Tessellate(32); var mb = Brep.CreateFromSurface(surfaceB).m_faces[0].Tessellate(32);
-            intersectionCurves = MeshMesh(ma, mb, tolerance).ToArray();
+            var res = new List<Curve>();
+            foreach (var chain in MeshMeshChains(ma, mb))
+            {
+                var c = Refine(chain, new[] { surfaceA, surfaceB }, tolerance);
+                if (c != null) res.Add(c);
+            }
+            intersectionCurves = res.ToArray();
             return true;
         }
 
@@ -163,28 +170,143 @@ namespace Rhino.Geometry.Intersect
             if (brep == null || surface == null) return false;
             var mb = Brep.CreateFromSurface(surface).m_faces[0].Tessellate(32);
             var curves = new List<Curve>();
-            foreach (var f in brep.m_faces) curves.AddRange(MeshMesh(f.Tessellate(32), mb, tolerance));
-            intersectionCurves = Curve.JoinCurves(curves, Math.Max(tolerance, 1e-6));
+            foreach (var f in brep.m_faces)
+                foreach (var chain in MeshMeshChains(f.Tessellate(32), mb))
+                {
+                    var c = Refine(chain, f.m_trim == null ? new Surface[] { f, surface } : new Surface[] { surface }, tolerance);
+                    if (c != null) curves.Add(c);
+                }
+            intersectionCurves = curves.Count > 1 ? Curve.JoinCurves(curves, Math.Max(tolerance, 1e-6)) : curves.ToArray();
             return true;
+        }
+
+        /// <summary>Points of a chain moved onto every surface in turn (a few rounds), then a curve through them:
+        /// cubic when there are enough points, closed when the chain is.</summary>
+        static Curve Refine(List<Point3d> chain, Surface[] surfaces, double tolerance)
+        {
+            bool closed = chain.Count > 3 && chain[0].DistanceTo(chain[chain.Count - 1]) <= 1e-9;
+            var pts = new List<Point3d>();
+            int step = Math.Max(1, chain.Count / 200);
+            for (int i = 0; i < chain.Count; i += step) pts.Add(chain[i]);
+            if (!closed && pts[pts.Count - 1] != chain[chain.Count - 1]) pts.Add(chain[chain.Count - 1]);
+            if (closed && pts[pts.Count - 1].DistanceTo(pts[0]) <= 1e-9) pts.RemoveAt(pts.Count - 1);
+            for (int i = 0; i < pts.Count; i++)
+            {
+                var p = pts[i];
+                for (int round = 0; round < 6; round++)
+                {
+                    var q = p;
+                    foreach (var s in surfaces) if (s.ClosestPoint(q, out double u, out double v)) q = s.PointAt(u, v);
+                    bool done = q.DistanceTo(p) < 1e-10;
+                    p = q;
+                    if (done) break;
+                }
+                pts[i] = p;
+            }
+            var clean = new List<Point3d>();
+            foreach (var p in pts) if (clean.Count == 0 || clean[clean.Count - 1].DistanceTo(p) > 1e-9) clean.Add(p);
+            if (clean.Count < 2) return null;
+            if (closed)
+            {
+                if (clean.Count >= 4) return Curve.CreateInterpolatedCurve(clean, 3, CurveKnotStyle.ChordPeriodic);
+                clean.Add(clean[0]); return new PolylineCurve(clean);
+            }
+            return clean.Count >= 4 ? Curve.CreateInterpolatedCurve(clean, 3, CurveKnotStyle.Chord) : new PolylineCurve(clean);
         }
 
         internal static List<Curve> MeshMesh(Mesh a, Mesh b, double tolerance)
         {
-            var segs = new List<(Point3d, Point3d)>();
+            return MeshMeshChains(a, b).Select(c => (Curve)new PolylineCurve(c)).ToList();
+        }
+
+        /// <summary>The segments where the triangles of two meshes cross, chained end to end into polylines.</summary>
+        internal static List<List<Point3d>> MeshMeshChains(Mesh a, Mesh b)
+        {
             var tb = b.Triangles().Select(t => (t.a, t.b, t.c, box: new BoundingBox(new[] { t.a, t.b, t.c }))).ToList();
+            var segs = new List<(Point3d, Point3d)>();
+            if (tb.Count == 0) return new List<List<Point3d>>();
+            // a uniform grid over b's triangles, so each triangle of a meets only its neighbours
+            var all = new BoundingBox(b.m_v); all.Inflate(1e-9);
+            double cell = Math.Max(1e-9, tb.Average(t => t.box.Diagonal.Length) * 1.5);
+            var grid = new Dictionary<(int, int, int), List<int>>();
+            (int, int, int) Cell(Point3d p) => ((int)Math.Floor((p.X - all.Min.X) / cell), (int)Math.Floor((p.Y - all.Min.Y) / cell), (int)Math.Floor((p.Z - all.Min.Z) / cell));
+            for (int k = 0; k < tb.Count; k++)
+            {
+                var c0 = Cell(tb[k].box.Min); var c1 = Cell(tb[k].box.Max);
+                for (int x = c0.Item1; x <= c1.Item1; x++) for (int y = c0.Item2; y <= c1.Item2; y++) for (int z = c0.Item3; z <= c1.Item3; z++)
+                        { if (!grid.TryGetValue((x, y, z), out var l)) grid[(x, y, z)] = l = new List<int>(); l.Add(k); }
+            }
+            var seen = new HashSet<int>();
             foreach (var (p, q, r, _) in a.Triangles())
             {
                 var boxA = new BoundingBox(new[] { p, q, r }); boxA.Inflate(1e-9);
-                foreach (var t in tb)
-                {
-                    if (t.box.Max.X < boxA.Min.X || t.box.Min.X > boxA.Max.X || t.box.Max.Y < boxA.Min.Y || t.box.Min.Y > boxA.Max.Y || t.box.Max.Z < boxA.Min.Z || t.box.Min.Z > boxA.Max.Z) continue;
-                    if (TriTri(p, q, r, t.a, t.b, t.c, out Point3d s0, out Point3d s1)) segs.Add((s0, s1));
-                }
+                if (boxA.Max.X < all.Min.X || boxA.Min.X > all.Max.X || boxA.Max.Y < all.Min.Y || boxA.Min.Y > all.Max.Y || boxA.Max.Z < all.Min.Z || boxA.Min.Z > all.Max.Z) continue;
+                var c0 = Cell(boxA.Min); var c1 = Cell(boxA.Max);
+                seen.Clear();
+                for (int x = c0.Item1; x <= c1.Item1; x++) for (int y = c0.Item2; y <= c1.Item2; y++) for (int z = c0.Item3; z <= c1.Item3; z++)
+                        {
+                            if (!grid.TryGetValue((x, y, z), out var l)) continue;
+                            foreach (int k in l)
+                            {
+                                if (!seen.Add(k)) continue;
+                                var t = tb[k];
+                                if (t.box.Max.X < boxA.Min.X || t.box.Min.X > boxA.Max.X || t.box.Max.Y < boxA.Min.Y || t.box.Min.Y > boxA.Max.Y || t.box.Max.Z < boxA.Min.Z || t.box.Min.Z > boxA.Max.Z) continue;
+                                if (TriTri(p, q, r, t.a, t.b, t.c, out Point3d s0, out Point3d s1) && s0.DistanceTo(s1) > 1e-12) segs.Add((s0, s1));
+                            }
+                        }
             }
-            var lines = segs.Where(s => s.Item1.DistanceTo(s.Item2) > 1e-12).Select(s => (Curve)new PolylineCurve(new[] { s.Item1, s.Item2 })).ToList();
-            if (lines.Count == 0) return new List<Curve>();
-            return Curve.JoinCurves(lines, Math.Max(tolerance, 1e-7)).ToList();
+            return Chain(segs, 1e-7 * Math.Max(1, all.Diagonal.Length));
         }
+
+        /// <summary>Joins segments that share end points (within tol) into polylines; closed ones repeat their first point.</summary>
+        static List<List<Point3d>> Chain(List<(Point3d, Point3d)> segs, double tol)
+        {
+            var ends = new Dictionary<(long, long, long), List<int>>();
+            (long, long, long) Key(Point3d p) => ((long)Math.Round(p.X / tol), (long)Math.Round(p.Y / tol), (long)Math.Round(p.Z / tol));
+            IEnumerable<int> Near(Point3d p)
+            {
+                var k = Key(p);
+                for (long dx = -1; dx <= 1; dx++) for (long dy = -1; dy <= 1; dy++) for (long dz = -1; dz <= 1; dz++)
+                            if (ends.TryGetValue((k.Item1 + dx, k.Item2 + dy, k.Item3 + dz), out var l)) foreach (var i in l) yield return i;
+            }
+            for (int i = 0; i < segs.Count; i++)
+                foreach (var p in new[] { segs[i].Item1, segs[i].Item2 })
+                { var k = Key(p); if (!ends.TryGetValue(k, out var l)) ends[k] = l = new List<int>(); l.Add(i); }
+            var used = new bool[segs.Count];
+            var res = new List<List<Point3d>>();
+            for (int i = 0; i < segs.Count; i++)
+            {
+                if (used[i]) continue;
+                used[i] = true;
+                var chain = new LinkedList<Point3d>(); chain.AddLast(segs[i].Item1); chain.AddLast(segs[i].Item2);
+                foreach (bool forward in new[] { true, false })
+                {
+                    while (true)
+                    {
+                        var tip = forward ? chain.Last.Value : chain.First.Value;
+                        int next = -1; Point3d other = default;
+                        foreach (var j in Near(tip))
+                        {
+                            if (used[j]) continue;
+                            if (segs[j].Item1.DistanceTo(tip) <= tol) { next = j; other = segs[j].Item2; break; }
+                            if (segs[j].Item2.DistanceTo(tip) <= tol) { next = j; other = segs[j].Item1; break; }
+                        }
+                        if (next < 0) break;
+                        used[next] = true;
+                        if (other.DistanceTo(tip) <= tol) continue;
+                        if (forward) chain.AddLast(other); else chain.AddFirst(other);
+                    }
+                }
+                var list = chain.ToList();
+                if (list.Count > 3 && list[0].DistanceTo(list[list.Count - 1]) <= tol * 10) list[list.Count - 1] = list[0];
+                res.Add(list);
+            }
+            // drop tiny fragments next to longer chains (where a crossing runs along a mesh edge)
+            double longest = res.Count == 0 ? 0 : res.Max(Length);
+            return res.Where(c => Length(c) > longest * 1e-3 || res.Count == 1).ToList();
+        }
+
+        static double Length(List<Point3d> c) { double l = 0; for (int i = 1; i < c.Count; i++) l += c[i - 1].DistanceTo(c[i]); return l; }
 
         /// <summary>Segment where two triangles cross (each triangle's edges against the other's plane, overlapped).</summary>
         static bool TriTri(Point3d a0, Point3d a1, Point3d a2, Point3d b0, Point3d b1, Point3d b2, out Point3d s0, out Point3d s1)

@@ -172,15 +172,16 @@ namespace Rhino.Geometry
             if (profile == null || !direction.IsValid || direction.IsZero) return null;
             var c = profile.ToNurbsCurve();
             if (c == null) return null;
+            // as in Rhino: u runs along the direction (0 to its length), v along the profile
             int n = c.m_cv.Length;
-            var cv = new Point3d[n, 2]; double[,] w = c.m_w == null ? null : new double[n, 2];
-            for (int i = 0; i < n; i++)
+            var cv = new Point3d[2, n]; double[,] w = c.m_w == null ? null : new double[2, n];
+            for (int j = 0; j < n; j++)
             {
-                cv[i, 0] = c.m_cv[i]; cv[i, 1] = c.m_cv[i] + direction;
-                if (w != null) { w[i, 0] = w[i, 1] = c.m_w[i]; }
+                cv[0, j] = c.m_cv[j]; cv[1, j] = c.m_cv[j] + direction;
+                if (w != null) { w[0, j] = w[1, j] = c.m_w[j]; }
             }
             double L = direction.Length;
-            return new NurbsSurface(c.m_deg, 1, cv, w, (double[])c.m_knots.Clone(), new[] { 0, 0, L, L });
+            return new NurbsSurface(1, c.m_deg, cv, w, new[] { 0, 0, L, L }, (double[])c.m_knots.Clone());
         }
     }
 
@@ -225,7 +226,8 @@ namespace Rhino.Geometry
         internal static double[] SampleParams(double[] U, int p, int n)
         {
             var res = new List<double> { U[p] };
-            int per = p == 1 ? 1 : Math.Max(6, 3 * p);
+            int spans = Math.Max(1, n - p);
+            int per = p == 1 ? 1 : Math.Max(2, Math.Min(Math.Max(6, 3 * p), 160 / spans));
             for (int i = p; i < n; i++)
             {
                 if (U[i + 1] <= U[i]) continue;
@@ -234,12 +236,31 @@ namespace Rhino.Geometry
             return res.ToArray();
         }
 
+        long m_gridKey = long.MinValue; Point3d[,] m_grid; double[] m_gridUs, m_gridVs;
+
+        internal long ContentKey()
+        {
+            long h = 1469598103934665603L ^ (m_du * 31 + m_dv);
+            foreach (var p in m_cv) { h = Curve.Hash(h, p.X); h = Curve.Hash(h, p.Y); h = Curve.Hash(h, p.Z); }
+            if (m_w != null) foreach (var w in m_w) h = Curve.Hash(h, w);
+            foreach (var k in m_ku) h = Curve.Hash(h, k);
+            foreach (var k in m_kv) h = Curve.Hash(h, k);
+            return h;
+        }
+
+        /// <summary>Points of the surface on its sampling parameters (cached while the surface is unchanged; not to be changed).</summary>
         internal Point3d[,] SampleGrid(out double[] us, out double[] vs)
         {
-            us = SampleParams(m_ku, m_du, CvCountU); vs = SampleParams(m_kv, m_dv, CvCountV);
-            var g = new Point3d[us.Length, vs.Length];
-            for (int i = 0; i < us.Length; i++) for (int j = 0; j < vs.Length; j++) g[i, j] = Evaluate(us[i], vs[j]);
-            return g;
+            long key = ContentKey();
+            if (key != m_gridKey || m_grid == null)
+            {
+                var su = SampleParams(m_ku, m_du, CvCountU); var sv = SampleParams(m_kv, m_dv, CvCountV);
+                var g = new Point3d[su.Length, sv.Length];
+                for (int i = 0; i < su.Length; i++) for (int j = 0; j < sv.Length; j++) g[i, j] = Evaluate(su[i], sv[j]);
+                m_grid = g; m_gridUs = su; m_gridVs = sv; m_gridKey = key;
+            }
+            us = m_gridUs; vs = m_gridVs;
+            return m_grid;
         }
 
         internal NurbsSurface Copy() => new NurbsSurface(m_du, m_dv, (Point3d[,])m_cv.Clone(), (double[,])m_w?.Clone(), (double[])m_ku.Clone(), (double[])m_kv.Clone());
