@@ -1,0 +1,108 @@
+Imports System.Diagnostics
+Imports System.IO
+Imports System.Net
+Imports System.Net.Sockets
+Imports System.Windows.Forms
+Imports Rhino
+Imports RhinoStandIn
+Imports Xunit
+
+Namespace JobsTests
+
+    ''' <summary>
+    ''' One plug-in for all tests that touch the Rhino document: they share this collection and
+    ''' never run in parallel.
+    ''' </summary>
+    <CollectionDefinition("rhino")>
+    Public Class RhinoCollection
+        Implements ICollectionFixture(Of PluginFixture)
+    End Class
+
+    ''' <summary>
+    ''' Starts the vendor server stand-in (out/vendor/VendorServer.exe under mono) on a free
+    ''' loopback port, points VENDOR_SERVER_URL at it, and loads the plug-in through the host
+    ''' engine as Rhino does (PlugIn.OnLoad, its commands, the new-document event that makes MyData).
+    ''' </summary>
+    Public Class PluginFixture
+        Implements IDisposable
+
+        Private ReadOnly _Server As Process
+        Public ReadOnly Property ServerUrl As String
+
+        Public Sub New()
+            Dim rhinoFolder As DirectoryInfo = LibTests.LibDataFolder.Data.Parent
+            Dim port As Integer = FreePort()
+            ServerUrl = $"http://127.0.0.1:{port}/"
+            Dim exe As String = Path.Combine(rhinoFolder.Parent.FullName, "vendor", "VendorServer.exe")
+            _Server = Process.Start(New ProcessStartInfo("mono", $"""{exe}"" --port {port}") With {
+                                    .UseShellExecute = False, .RedirectStandardOutput = True, .CreateNoWindow = True})
+            Environment.SetEnvironmentVariable("VENDOR_SERVER_URL", ServerUrl)
+            WaitForServer()
+            RhinoHost.Start(Path.Combine(rhinoFolder.FullName, "drabeTia.dll"), TextWriter.Null)
+        End Sub
+
+        Private Shared Function FreePort() As Integer
+            Dim probe As New TcpListener(IPAddress.Loopback, 0)
+            probe.Start()
+            Dim port As Integer = CType(probe.LocalEndpoint, IPEndPoint).Port
+            probe.Stop()
+            Return port
+        End Function
+
+        Private Sub WaitForServer()
+            For i As Integer = 1 To 100
+                Try
+                    Using c As New WebClient
+                        If c.DownloadString(ServerUrl & "ping").Length > 0 Then Return
+                    End Using
+                Catch ex As WebException
+                    Threading.Thread.Sleep(100)
+                End Try
+            Next
+        End Sub
+
+        Public Sub Dispose() Implements IDisposable.Dispose
+            Try
+                If Not _Server.HasExited Then _Server.Kill()
+            Catch ex As Exception
+            End Try
+            _Server.Dispose()
+        End Sub
+
+    End Class
+
+    ''' <summary>
+    ''' What the tests share: a fresh document, and a user who closes every modal window the
+    ''' plug-in opens (as Cancel) while a command runs.
+    ''' </summary>
+    Friend Module Jobs
+
+        Friend Function NewDoc() As RhinoDoc
+            RhinoHost.NewDocument()
+            Return RhinoDoc.ActiveDoc
+        End Function
+
+        ''' <summary>Runs the script through the host; modal windows are closed as they appear. Returns what was printed.</summary>
+        Friend Function RunClosingDialogs(ByVal ivScript As String, Optional ByRef iovShown As List(Of String) = Nothing) As String
+            Dim shown As New List(Of String)
+            Dim closer As EventHandler =
+                Sub(s, e)
+                    For Each f As Form In Application.OpenForms.Cast(Of Form).ToList
+                        If f.Modal AndAlso f.Visible Then
+                            shown.Add(f.GetType.Name)
+                            f.DialogResult = DialogResult.Cancel
+                        End If
+                    Next
+                End Sub
+            AddHandler Application.Idle, closer
+            Try
+                Return RhinoHost.Run(ivScript)
+            Finally
+                RemoveHandler Application.Idle, closer
+                iovShown = shown
+            End Try
+        End Function
+
+    End Module
+
+End Namespace
