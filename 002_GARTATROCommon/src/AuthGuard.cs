@@ -39,7 +39,7 @@ namespace GARTATRO.Common
         /// <summary>
         /// The base address of the vendor server, always ending in "/".
         /// </summary>
-        public static string ServerBaseUrl
+        private static string ServerBaseUrl
         {
             get
             {
