@@ -106,7 +106,8 @@ namespace Rhino.DocObjects
         public static uint NextRuntimeSerialNumber => s_nextSerial;
         public uint RuntimeSerialNumber { get; internal set; }
         public RhinoDoc Document => m_doc;
-        public GeometryBase Geometry => m_geometry;
+        /// <summary>As in Rhino, the document's geometry cannot be changed through it: a caller that transforms or edits it works on its own copy.</summary>
+        public GeometryBase Geometry => m_geometry?.Duplicate();
         /// <summary>As in Rhino, a brep object of a single face is a surface object.</summary>
         public virtual ObjectType ObjectType => m_geometry is Brep b && b.m_faces.Count == 1 ? ObjectType.Surface : m_geometry?.ObjectType ?? ObjectType.None;
         public override Guid Id { get => base.Id; set { } }
