@@ -4,6 +4,7 @@ Imports System.Net
 Imports System.Net.Sockets
 Imports System.Windows.Forms
 Imports Rhino
+Imports Rhino.Geometry
 Imports RhinoStandIn
 Imports Xunit
 
@@ -102,6 +103,57 @@ Namespace JobsTests
                 iovShown = shown
             End Try
         End Function
+
+#Region "Input drawn with the host's own commands"
+
+        ''' <summary>Runs a drawing command of the host and returns the id of the object it added.</summary>
+        Friend Function Draw(ByVal ivScript As String) As Guid
+            Dim output As String = RhinoHost.Run(ivScript)
+            Dim m As Text.RegularExpressions.Match = Text.RegularExpressions.Regex.Match(output, "Added ([0-9a-fA-F-]{36})")
+            Assert.True(m.Success, output)
+            Return Guid.Parse(m.Groups(1).Value)
+        End Function
+
+        Friend Function P(ByVal ivPoint As Point3d) As String
+            Return String.Format(Globalization.CultureInfo.InvariantCulture, "{0},{1},{2}", ivPoint.X, ivPoint.Y, ivPoint.Z)
+        End Function
+
+        Friend Function AddCurve(ByVal ivPoints As IEnumerable(Of Point3d), Optional ByVal optInterpolate As Boolean = False) As Guid
+            Return Draw(If(optInterpolate, "InterpCrv", "Polyline") & vbLf & String.Join(vbLf, ivPoints.Select(AddressOf P)) & vbLf & vbLf)
+        End Function
+
+        Friend Function AddBox(ByVal ivMin As Point3d, ByVal ivMax As Point3d) As Guid
+            Return Draw($"Box{vbLf}{P(ivMin)}{vbLf}{P(New Point3d(ivMax.X, ivMax.Y, ivMin.Z))}{vbLf}{N(ivMax.Z - ivMin.Z)}{vbLf}")
+        End Function
+
+        Friend Function AddSphere(ByVal ivCenter As Point3d, ByVal ivRadius As Double) As Guid
+            Return Draw($"Sphere{vbLf}{P(ivCenter)}{vbLf}{N(ivRadius)}{vbLf}")
+        End Function
+
+        Private Function N(ByVal ivValue As Double) As String
+            Return ivValue.ToString(Globalization.CultureInfo.InvariantCulture)
+        End Function
+
+        ''' <summary>
+        ''' A bottom outline: a closed egg 260 long and 80..96 wide (wider at the toe, +X), its
+        ''' heel-to-toe axis turned ivAngleDegrees from +X about its centre ivCenter.
+        ''' </summary>
+        Friend Function BottomPoints(ByVal ivCenter As Point3d, Optional ByVal ivAngleDegrees As Double = 0) As List(Of Point3d)
+            Dim pts As New List(Of Point3d)
+            Dim a As Double = ivAngleDegrees * Math.PI / 180
+            For i As Integer = 0 To 48
+                Dim t As Double = 2 * Math.PI * (i Mod 48) / 48
+                Dim x As Double = 130 * Math.Cos(t), y As Double = (44 + 4 * Math.Cos(t)) * Math.Sin(t)
+                pts.Add(New Point3d(ivCenter.X + x * Math.Cos(a) - y * Math.Sin(a), ivCenter.Y + x * Math.Sin(a) + y * Math.Cos(a), ivCenter.Z))
+            Next
+            Return pts
+        End Function
+
+        Friend Function Geometry(ByVal ivId As Guid) As GeometryBase
+            Return RhinoDoc.ActiveDoc.Objects.FindId(ivId).Geometry
+        End Function
+
+#End Region
 
     End Module
 

@@ -1,0 +1,44 @@
+Imports drabeTia
+Imports Rhino.Commands
+Imports Rhino.Geometry
+Imports Xunit
+
+Namespace JobsTests
+
+    ''' <summary>
+    ''' The work of the licensed bottom commands, from behind the licence check: their workers
+    ''' with the options their dialogs collect.
+    ''' </summary>
+    <Collection("rhino")>
+    Public Class BottomJobsTests
+
+        <Fact>
+        Public Sub OrientByBottom_LaysTheBottomOnXY_CentredAlongX_WithItsObjects_AndAddsTheAxis()
+            Dim doc As Rhino.RhinoDoc = NewDoc()
+            Dim bottom As Guid = AddCurve(BottomPoints(New Point3d(50, 30, 10), 30))
+            Dim onAxis As Guid = AddCurve({New Point3d(50, 30, 10), New Point3d(50 + 100 * Math.Cos(Math.PI / 6), 30 + 50, 10)})
+            Dim cp As New obj_OrientByBottom(True) With {.Bottom = bottom, .AxisType = [lib].rhino.net.eAxisType.HeelAxis,
+                                                        .OrientAxis = obj_OrientByBottom.eOrientAxis.X}
+            cp.ObjsToOrient.Add(onAxis)
+            Dim err As String = Nothing
+
+            Assert.Equal(Result.Success, gartatro.Core.go_OrientByBottom.bb(cp, 0.01, 1, err))
+
+            Dim curves As List(Of Curve) = doc.Objects.Select(Function(o) CType(o.Geometry, Curve)).ToList
+            Assert.Equal(3, curves.Count)
+            Dim box As BoundingBox = curves.Single(Function(c) c.IsClosed).GetBoundingBox(True)
+            Assert.Equal(0, box.Center.X, 6)
+            Assert.Equal(0, box.Center.Y, 6)
+            Assert.Equal(0, box.Max.Z, 6)
+            Assert.Equal(260, box.Max.X - box.Min.X, 1)
+            ' The object went with the bottom: its start, the outline's centre, is at the origin.
+            Assert.Equal(0, Geometry(cp.ObjsToOrient(0)).GetBoundingBox(True).Min.DistanceTo(New Point3d(0, 0, 0)), 1)
+            ' The axis line runs heel to toe along +X.
+            Dim axis As Curve = curves.Single(Function(c) Not c.IsClosed AndAlso c.GetLength > 200)
+            Assert.Equal(260, axis.PointAtEnd.X - axis.PointAtStart.X, 1)
+            Assert.Equal(0, axis.PointAtEnd.Y, 6)
+        End Sub
+
+    End Class
+
+End Namespace
