@@ -193,8 +193,8 @@ namespace Rhino.Geometry
             foreach (var f in m_faces)
             {
                 var fm = f.Tessellate(24);
-                var parts = fm.Split(cutMeshes);
-                if (parts == null || parts.Length < 2) { pieces.Add(SingleFace(f.m_srf.Copy(), f.m_trim?.DuplicateMesh())); continue; }
+                var parts = fm.SplitPieces(cutMeshes, out bool cut);
+                if (!cut || parts.Count < 2) { pieces.Add(SingleFace(f.m_srf.Copy(), f.m_trim?.DuplicateMesh())); continue; }
                 any = true;
                 foreach (var p in parts) pieces.Add(SingleFace(f.m_srf.Copy(), p));
             }

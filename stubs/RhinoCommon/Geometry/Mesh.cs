@@ -248,30 +248,105 @@ namespace Rhino.Geometry
             return m;
         }
 
-        /// <summary>Splits this mesh where it crosses the other meshes: faces are grouped by their side of each cutter.</summary>
+        /// <summary>Splits this mesh where it crosses the other meshes: triangles that straddle a cutter are cut along it
+        /// (the crossing on each edge found on the cutter's signed distance), then the triangles are grouped by their side
+        /// of each cutter into connected pieces. No crossing: an empty array.</summary>
         public Mesh[] Split(IEnumerable<Mesh> meshes)
         {
             if (meshes == null) return null;
-            var cutters = meshes.Where(m => m != null).ToList();
+            var cutters = meshes.Where(m => m != null && m.m_f.Count > 0).ToList();
             if (cutters.Count == 0) return new Mesh[0];
-            var side = new int[m_f.Count];
-            var vnCut = cutters.Select(c => c.VertexNormals()).ToList();
-            for (int k = 0; k < m_f.Count; k++)
+            var pieces = SplitPieces(cutters, out bool cut);
+            return cut && pieces.Count > 1 ? pieces.ToArray() : new Mesh[0];
+        }
+
+        internal List<Mesh> SplitPieces(List<Mesh> cutters, out bool cut)
+        {
+            var tris = Triangles().Select(t => new[] { t.a, t.b, t.c }).ToList();
+            var codes = new List<int>(new int[tris.Count]);
+            cut = false;
+            for (int ci = 0; ci < cutters.Count; ci++)
             {
-                var f = m_f[k]; Point3d c = f[3] == f[2] ? (m_v[f[0]] + m_v[f[1]] + m_v[f[2]]) / 3 : (m_v[f[0]] + m_v[f[1]] + m_v[f[2]] + m_v[f[3]]) / 4;
-                int code = 0;
-                for (int ci = 0; ci < cutters.Count; ci++)
+                var sd = new SignedDistance(cutters[ci]);
+                var nextTris = new List<Point3d[]>(); var nextCodes = new List<int>();
+                var edgeCache = new Dictionary<(Point3d, Point3d), Point3d>();
+                Point3d Cross(Point3d a, Point3d b)
                 {
-                    var mp = cutters[ci].ClosestMeshPoint(c, 0);
-                    if (mp == null) continue;
-                    var n = cutters[ci].NormalAt(mp);
-                    if ((c - mp.Point) * n > 0) code |= 1 << ci;
+                    var key = a.X < b.X || (a.X == b.X && (a.Y < b.Y || (a.Y == b.Y && a.Z <= b.Z))) ? (a, b) : (b, a);
+                    if (edgeCache.TryGetValue(key, out var x)) return x;
+                    Point3d lo = key.Item1, hi = key.Item2; double dlo = sd.At(lo);
+                    for (int k = 0; k < 48; k++)
+                    {
+                        var mid = Point3d.Interpolate(lo, hi, 0.5); double dm = sd.At(mid);
+                        if (dm == 0) { lo = hi = mid; break; }
+                        if (Math.Sign(dm) == Math.Sign(dlo)) { lo = mid; dlo = dm; } else hi = mid;
+                    }
+                    x = Point3d.Interpolate(lo, hi, 0.5); edgeCache[key] = x;
+                    return x;
                 }
-                side[k] = code;
+                for (int k = 0; k < tris.Count; k++)
+                {
+                    var t = tris[k]; var d = t.Select(sd.At).ToArray();
+                    bool pos = d.Any(x => x > 1e-12), neg = d.Any(x => x < -1e-12);
+                    if (!(pos && neg))
+                    {
+                        nextTris.Add(t); nextCodes.Add(codes[k] | (pos || (!neg && sd.At((t[0] + t[1] + t[2]) / 3) > 0) ? 1 << ci : 0));
+                        continue;
+                    }
+                    cut = true;
+                    // the two sides of the triangle, as polygons, cut where the signed distance changes sign
+                    var sides = new[] { new List<Point3d>(), new List<Point3d>() };
+                    for (int i = 0; i < 3; i++)
+                    {
+                        int j = (i + 1) % 3;
+                        if (d[i] >= 0) sides[0].Add(t[i]);
+                        if (d[i] <= 0) sides[1].Add(t[i]);
+                        if ((d[i] > 0 && d[j] < 0) || (d[i] < 0 && d[j] > 0)) { var x = Cross(t[i], t[j]); sides[0].Add(x); sides[1].Add(x); }
+                    }
+                    for (int sdx = 0; sdx < 2; sdx++)
+                    {
+                        var poly = sides[sdx];
+                        for (int i = 1; i + 1 < poly.Count; i++)
+                        {
+                            var tri = new[] { poly[0], poly[i], poly[i + 1] };
+                            if (Vector3d.CrossProduct(tri[1] - tri[0], tri[2] - tri[0]).Length < 1e-18) continue;
+                            nextTris.Add(tri); nextCodes.Add(codes[k] | (sdx == 0 ? 1 << ci : 0));
+                        }
+                    }
+                }
+                tris = nextTris; codes = nextCodes;
             }
-            if (side.Distinct().Count() < 2) return new Mesh[0];
-            var pieces = ConnectedPieces(side);
-            return pieces.Count > 1 ? pieces.ToArray() : new Mesh[0];
+            var all = new Mesh();
+            foreach (var t in tris) all.AddTriangle(t[0], t[1], t[2]);
+            return all.ConnectedPieces(codes.ToArray());
+        }
+
+        /// <summary>Distance to a mesh, signed by the side of the nearest face (positive along its normal).</summary>
+        sealed class SignedDistance
+        {
+            readonly List<(Point3d a, Point3d b, Point3d c, Vector3d n, BoundingBox box)> m_tris;
+            readonly Dictionary<Point3d, double> m_cache = new Dictionary<Point3d, double>();
+            public SignedDistance(Mesh m)
+            {
+                m_tris = m.Triangles().Select(t => { var n = Vector3d.CrossProduct(t.b - t.a, t.c - t.a); n.Unitize(); return (t.a, t.b, t.c, n, new BoundingBox(new[] { t.a, t.b, t.c })); }).Where(t => !t.n.IsZero).ToList();
+            }
+            public double At(Point3d p)
+            {
+                if (m_cache.TryGetValue(p, out double v)) return v;
+                double best = double.MaxValue; double sgn = 0;
+                foreach (var t in m_tris)
+                {
+                    // skip triangles whose box is farther than the best distance so far
+                    var bp = t.box.ClosestPoint(p); if (bp.DistanceTo(p) > best) continue;
+                    var q = GeomUtil.ClosestOnTriangle(p, t.a, t.b, t.c);
+                    double dist = q.DistanceTo(p);
+                    if (dist < best - 1e-12) { best = dist; sgn = (p - q) * t.n; }
+                    else if (Math.Abs(dist - best) <= 1e-12) sgn += (p - q) * t.n;
+                }
+                v = best == double.MaxValue ? 0 : (sgn >= 0 ? best : -best);
+                m_cache[p] = v;
+                return v;
+            }
         }
 
         /// <summary>Groups faces that share a vertex position and the same class into separate meshes.</summary>
@@ -282,8 +357,11 @@ namespace Rhino.Geometry
             var byVertex = new Dictionary<Point3d, List<int>>();
             for (int k = 0; k < n; k++) foreach (var i in m_f[k].Distinct()) { var p = m_v[i]; if (!byVertex.TryGetValue(p, out var l)) byVertex[p] = l = new List<int>(); l.Add(k); }
             foreach (var l in byVertex.Values)
-                for (int a = 1; a < l.Count; a++) if (cls[l[a]] == cls[l[0]]) parent[Find(l[a])] = Find(l[0]);
-                    else { int j = l.FindIndex(x => cls[x] == cls[l[a]]); if (j >= 0 && j < a) parent[Find(l[a])] = Find(l[j]); }
+                foreach (var g in l.GroupBy(f => cls[f]))
+                {
+                    int first = -1;
+                    foreach (var f in g) { if (first < 0) first = f; else parent[Find(f)] = Find(first); }
+                }
             var groups = new Dictionary<int, Mesh>();
             for (int k = 0; k < n; k++)
             {
