@@ -316,6 +316,8 @@ namespace Rhino.Geometry
                 }
                 tris = nextTris; codes = nextCodes;
             }
+            // a cutter that runs along triangle edges splits nothing but still separates the sides
+            if (!cut && codes.Distinct().Count() > 1) cut = true;
             var all = new Mesh();
             foreach (var t in tris) all.AddTriangle(t[0], t[1], t[2]);
             return all.ConnectedPieces(codes.ToArray());
