@@ -336,6 +336,14 @@ namespace Rhino.Input.Custom
                     if (m_picked.Count > 0 && m_picked.Count >= minimumNumber) return Done();
                     return m_result = m_acceptNothing ? GetResult.Nothing : GetResult.Cancel;
                 }
+                // SelId: the next answer is an object id (as macros select by id)
+                var word = t.TrimStart('_', '-');
+                if (word.StartsWith("SelId", StringComparison.OrdinalIgnoreCase))
+                {
+                    string rest = word.Substring(5).Trim();
+                    if (rest.Length == 0) { rest = HostIO.Ask("Object ID to select"); if (rest == null || HostIO.IsCancel(rest)) { m_picked.Clear(); return m_result = GetResult.Cancel; } }
+                    t = "#" + rest.Trim().TrimStart('#');
+                }
                 var found = Pick(doc, t, out string error);
                 if (found == null) { HostIO.WriteLine(error); continue; }
                 if (found.Count == 0) { HostIO.WriteLine("No object found that can be selected here."); continue; }

@@ -44,6 +44,7 @@ namespace RhinoStandIn
             Add("Delete", (d, m) => Delete(d));
             Add("Undo", (d, m) => { d.EndActiveRecord(true); bool ok = d.Undo(); HostIO.WriteLine(ok ? "Undone." : "Nothing to undo."); return ok ? Result.Success : Result.Nothing; });
             Add("Toolbar", (d, m) => Toolbar());
+            Add("MeshSplit", (d, m) => MeshSplit(d));
             Add("Commands", (d, m) => { HostIO.WriteLine(string.Join(" ", Command.s_registry.Select(c => c.EnglishName).OrderBy(n => n))); return Result.Success; });
         }
 
@@ -203,6 +204,36 @@ namespace RhinoStandIn
             HostIO.WriteLine($"{n} object(s) deleted.");
             doc.Views.Redraw();
             return Result.Success;
+        }
+
+        static List<RhinoObject> GetObjects(string prompt, ObjectType filter)
+        {
+            using (var go = new GetObject())
+            {
+                go.SetCommandPrompt(prompt); go.GeometryFilter = filter;
+                if (go.GetMultiple(1, 0) != GetResult.Object) return null;
+                return Enumerable.Range(0, go.ObjectCount).Select(i => go.Object(i).Object()).ToList();
+            }
+        }
+
+        /// <summary>Splits meshes with cutting meshes; the pieces replace each split mesh and stay selected.</summary>
+        static Result MeshSplit(RhinoDoc doc)
+        {
+            var targets = GetObjects("Select meshes to split", ObjectType.Mesh);
+            if (targets == null) return Result.Cancel;
+            var cutters = GetObjects("Select cutting meshes", ObjectType.Mesh);
+            if (cutters == null) return Result.Cancel;
+            doc.Objects.UnselectAll();
+            int made = 0;
+            foreach (var t in targets)
+            {
+                var pieces = ((Mesh)t.Geometry).Split(cutters.Where(c => c != t).Select(c => (Mesh)c.Geometry));
+                if (pieces == null || pieces.Length < 2) continue;
+                foreach (var p in pieces) { var id = doc.Objects.AddMesh(p, t.Attributes); doc.Objects.Select(id, true); made++; }
+                doc.Objects.Delete(t, true);
+            }
+            HostIO.WriteLine(made == 0 ? "The meshes were not split." : $"{made} pieces.");
+            return made == 0 ? Result.Nothing : Result.Success;
         }
 
         static Result Toolbar()
