@@ -240,12 +240,54 @@ namespace Rhino.Geometry
             return m;
         }
 
-        /// <summary>The stand-in keeps the shape and its faces: a remesh that changes the layout of faces only.</summary>
+        /// <summary>A remesh with edges near the target length: the triangles are subdivided down to that length, then
+        /// the vertices are clustered on a grid of that size (each cluster at the mean of its vertices). The faces come
+        /// out as triangles; without a target length the edge count follows TargetQuadCount.</summary>
         public Mesh QuadRemesh(QuadRemeshParameters parameters)
         {
             if (parameters == null || m_f.Count == 0) return null;
-            var m = DuplicateMesh(); m.Weld(1e-9);
-            return m;
+            var src = DuplicateMesh(); src.Weld(1e-9);
+            double area = src.Area();
+            double target = parameters.TargetEdgeLength > 0 ? parameters.TargetEdgeLength : Math.Sqrt(area / Math.Max(1, parameters.TargetQuadCount));
+            if (!(target > 0)) return src;
+            // subdivide long triangles (bounded work)
+            var tris = src.Triangles().Select(t => new[] { t.a, t.b, t.c }).ToList();
+            for (int pass = 0; pass < 12; pass++)
+            {
+                var next = new List<Point3d[]>(); bool split = false;
+                foreach (var t in tris)
+                {
+                    double l0 = t[0].DistanceTo(t[1]), l1 = t[1].DistanceTo(t[2]), l2 = t[2].DistanceTo(t[0]);
+                    double lmax = Math.Max(l0, Math.Max(l1, l2));
+                    if (lmax <= target || tris.Count + next.Count > 400000) { next.Add(t); continue; }
+                    split = true;
+                    int k = l0 >= l1 && l0 >= l2 ? 0 : l1 >= l2 ? 1 : 2;
+                    Point3d a = t[k], b = t[(k + 1) % 3], c = t[(k + 2) % 3], m = Point3d.Interpolate(a, b, 0.5);
+                    next.Add(new[] { a, m, c }); next.Add(new[] { m, b, c });
+                }
+                tris = next;
+                if (!split) break;
+            }
+            // cluster the vertices on a grid of the target size
+            var cells = new Dictionary<(long, long, long), (Vector3d sum, int n, int index)>();
+            (long, long, long) Key(Point3d p) => ((long)Math.Floor(p.X / target), (long)Math.Floor(p.Y / target), (long)Math.Floor(p.Z / target));
+            foreach (var t in tris) foreach (var p in t)
+                {
+                    var k = Key(p);
+                    cells[k] = cells.TryGetValue(k, out var c) ? (c.sum + new Vector3d(p), c.n + 1, -1) : (new Vector3d(p), 1, -1);
+                }
+            var res = new Mesh(); var keys = cells.Keys.ToList();
+            foreach (var k in keys) { var c = cells[k]; cells[k] = (c.sum, c.n, res.m_v.Count); var mean = new Point3d(c.sum / c.n); res.m_v.Add(src.m_f.Count <= 5000 ? src.ClosestPoint(mean) : mean); }
+            var seen = new HashSet<(int, int, int)>();
+            foreach (var t in tris)
+            {
+                int a = cells[Key(t[0])].index, b = cells[Key(t[1])].index, c = cells[Key(t[2])].index;
+                if (a == b || b == c || a == c) continue;
+                var sorted = new[] { a, b, c }.OrderBy(x => x).ToArray();
+                if (!seen.Add((sorted[0], sorted[1], sorted[2]))) continue;
+                res.AddFace(a, b, c, c);
+            }
+            return res;
         }
 
         /// <summary>Splits this mesh where it crosses the other meshes: triangles that straddle a cutter are cut along it
