@@ -39,6 +39,24 @@ Namespace JobsTests
             Assert.Equal(0, axis.PointAtEnd.Y, 6)
         End Sub
 
+        <Fact>
+        Public Sub SurfaceFromBottom_PatchesTheLastsBottomInsideTheCurve()
+            NewDoc()
+            ' A last whose bottom face is the plane z = 5, and a bottom curve lying on it.
+            Dim last As Guid = AddBox(New Point3d(-160, -70, 5), New Point3d(160, 70, 45))
+            Dim cp As New obj_SurfaceFromBottom(True) With {.Bottom = AddCurve(BottomPoints(New Point3d(0, 0, 5)), True)}
+            cp.ObjsToEnclosure.Add(last)
+
+            Dim patch As Brep = go_SurfaceFromBottom.SurfaceFromBottom(cp, 0.01, 1)
+
+            Assert.NotNull(patch)
+            Dim box As BoundingBox = patch.GetBoundingBox(True)
+            Assert.Equal(5, box.Min.Z, 1)
+            Assert.Equal(5, box.Max.Z, 1)
+            Assert.InRange(box.Max.X - box.Min.X, 250, 262)
+            Assert.InRange(box.Max.Y - box.Min.Y, 80, 98)
+        End Sub
+
     End Class
 
 End Namespace
