@@ -169,6 +169,7 @@ namespace Rhino.DocObjects
                 case PointCloud pc: return new List<Point3d>(pc.m_points);
                 case PointGeometry pg: return new List<Point3d> { pg.Location };
                 case TextDot td: return new List<Point3d> { td.Point };
+                case RhinoStandIn.CageGeometry cg: return cg.GripPoints();
                 default: return null;
             }
         }
@@ -188,6 +189,7 @@ namespace Rhino.DocObjects
                 case PointCloud pc: for (int i = 0; i < p.Count; i++) pc.m_points[i] = p[i]; return pc;
                 case PointGeometry pg: pg.Location = p[0]; return pg;
                 case TextDot td: td.Point = p[0]; return td;
+                case RhinoStandIn.CageGeometry cg: return cg.WithGrips(p);
                 default: return g;
             }
         }

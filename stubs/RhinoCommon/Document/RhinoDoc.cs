@@ -328,7 +328,10 @@ namespace Rhino.DocObjects.Tables
             if (deleteOriginal)
             {
                 if (!ReplaceGeometry(obj, g, false)) return null;
-                return FindId(obj.Id);
+                var updated = FindId(obj.Id);
+                // a cage carries its captives along
+                if (updated?.Geometry is RhinoStandIn.CageGeometry) RhinoStandIn.Cages.Apply(m_doc, updated);
+                return updated;
             }
             var id = AddObject(g, obj.Attributes, false);
             return FindId(id);

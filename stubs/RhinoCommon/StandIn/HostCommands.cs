@@ -27,9 +27,15 @@ namespace RhinoStandIn
         static string F(double x) => x.ToString("0.######", CultureInfo.InvariantCulture);
         static string F(Point3d p) => $"{F(p.X)},{F(p.Y)},{F(p.Z)}";
 
+        internal static void AddCommand(string name, Func<RhinoDoc, RunMode, Result> run)
+        {
+            if (Command.Find(name) == null) Command.s_registry.Add(new HostCommand(name, run));
+        }
+
         internal static void Register()
         {
-            void Add(string name, Func<RhinoDoc, RunMode, Result> run) { if (Command.Find(name) == null) Command.s_registry.Add(new HostCommand(name, run)); }
+            void Add(string name, Func<RhinoDoc, RunMode, Result> run) => AddCommand(name, run);
+            Cages.Register();
             Add("Line", (d, m) => Line(d));
             Add("Polyline", (d, m) => Points(d, false));
             Add("InterpCrv", (d, m) => Points(d, true));
@@ -276,7 +282,7 @@ namespace RhinoStandIn
             return Result.Success;
         }
 
-        static string TypeName(RhinoObject o) => o.Geometry is PointGeometry ? "Point" : o.Geometry.GetType().Name;
+        static string TypeName(RhinoObject o) => o.Geometry is PointGeometry ? "Point" : o.Geometry is CageGeometry ? "Cage" : o.Geometry.GetType().Name;
 
         internal static string Summary(GeometryBase g)
         {
@@ -297,6 +303,7 @@ namespace RhinoStandIn
                 case PointCloud pc: return $"points {pc.Count}";
                 case TextDot td: return $"text \"{td.Text}\" at {F(td.Point)}";
                 case AnnotationBase a: return $"text \"{a.PlainText}\"";
+                case CageGeometry cg: return $"cage points {cg.Count[0]}x{cg.Count[1]}x{cg.Count[2]}, degrees {cg.Degree[0]},{cg.Degree[1]},{cg.Degree[2]}";
                 default: return g.GetType().Name;
             }
         }
