@@ -199,6 +199,7 @@ namespace RhinoStandIn
         /// <summary>Runs lines as typed at the command line (commands and the answers to their prompts); returns what was printed.</summary>
         public static string Run(string script)
         {
+            if (RhinoDoc.ActiveDoc == null) Start(null);
             var lines = (script ?? "").Replace("\r\n", "\n").Replace('\r', '\n').Split('\n').ToList();
             if (lines.Count > 0 && lines[lines.Count - 1].Length == 0 && (script ?? "").EndsWith("\n")) lines.RemoveAt(lines.Count - 1);
             var src = new HostIO.QueueSource(lines);
