@@ -381,9 +381,26 @@ namespace Rhino.Geometry.Morphs
                     return true;
                 case Curve c:
                     {
-                        var ts = Curve.Densify(c.SampleParameters(), c.Degree > 1 ? 2 : 4);
-                        var pts = ts.Select(t => MorphPoint(c.PointAt(t))).ToList();
-                        Curve m = c.Degree > 1 ? Curve.CreateInterpolatedCurve(pts, 3, CurveKnotStyle.Chord) : new PolylineCurve(pts);
+                        // the curve is resampled (four points for each control point, within bounds), morphed and refitted
+                        Curve m;
+                        if (c.Degree > 1)
+                        {
+                            int cvs = (c as NurbsCurve)?.PointCount ?? c.SampleParameters().Count / 8;
+                            int n = Math.Max(24, Math.Min(200, 4 * cvs));
+                            bool closed = c.IsClosed;
+                            var pts = new List<Point3d>();
+                            for (int i = 0; i <= n; i++)
+                            {
+                                if (closed && i == n) break;
+                                if (c.NormalizedLengthParameter((double)i / n, out double t)) pts.Add(MorphPoint(c.PointAt(t)));
+                            }
+                            m = Curve.CreateInterpolatedCurve(pts, 3, closed ? CurveKnotStyle.ChordPeriodic : CurveKnotStyle.Chord);
+                        }
+                        else
+                        {
+                            var ts = Curve.Densify(c.SampleParameters(), 4);
+                            m = new PolylineCurve(ts.Select(t => MorphPoint(c.PointAt(t))).ToList());
+                        }
                         return m != null && c.SetFrom(m);
                     }
                 case Surface s:
