@@ -17,13 +17,10 @@ Namespace [lib].net
 #Region "Fields"
         Private _Type As eAppType = eAppType.plugIn
         Private _Id As Guid = Guid.Empty
-        Private _Organization As String
         Private _Name As String
-        Private _Copyright As String
         Private _AppVersion As Version
         Private _Location As DirectoryInfo
         Private _AppData As DirectoryInfo
-        Private _Website As String
 #End Region
 
 #Region "Properties"
@@ -37,19 +34,9 @@ Namespace [lib].net
                 Return _Id
             End Get
         End Property
-        Public ReadOnly Property Organization As String
-            Get
-                Return _Organization
-            End Get
-        End Property
         Public ReadOnly Property Name As String
             Get
                 Return _Name
-            End Get
-        End Property
-        Public ReadOnly Property Copyright As String
-            Get
-                Return _Copyright
             End Get
         End Property
         Public ReadOnly Property AppVersion As Version
@@ -73,11 +60,6 @@ Namespace [lib].net
                 Return _AppData
             End Get
         End Property
-        Public ReadOnly Property Website As String
-            Get
-                Return _Website
-            End Get
-        End Property
 
         ''' <summary>
         ''' The product's help pages: &lt;server&gt;/files/help. A page is
@@ -98,8 +80,9 @@ Namespace [lib].net
 #End Region
 
         ''' <summary>
-        ''' Reads entries "Key=Value" (keys in any case; Type, Id, Organization, Name, Copyright,
-        ''' AppVersion, Location, AppData, Website). Unknown keys are ignored. It fails, leaving
+        ''' Reads entries "Key=Value" (keys in any case; Type, Id, Name, AppVersion, Location,
+        ''' AppData). Other keys (Organization, Copyright, Website…) are not needed here and are
+        ''' ignored. It fails, leaving
         ''' item Nothing, when an entry has no "=", a known value does not parse, or Name, Id or
         ''' Location is missing.
         ''' </summary>
@@ -118,16 +101,13 @@ Namespace [lib].net
                             If Not [Enum].TryParse(value, True, rc._Type) Then GoTo Fail
                         Case "id"
                             If Not Guid.TryParse(value, rc._Id) Then GoTo Fail
-                        Case "organization" : rc._Organization = value
                         Case "name" : rc._Name = value
-                        Case "copyright" : rc._Copyright = value
                         Case "appversion"
                             If Not Version.TryParse(value, rc._AppVersion) Then GoTo Fail
                         Case "location"
                             If Not lib_Parse.DirectoryInfoTryParse(value, rc._Location) Then GoTo Fail
                         Case "appdata"
                             If Not lib_Parse.DirectoryInfoTryParse(value, rc._AppData) Then GoTo Fail
-                        Case "website" : rc._Website = value
                     End Select
                 Next
                 If String.IsNullOrWhiteSpace(rc._Name) OrElse rc._Id = Guid.Empty OrElse rc._Location Is Nothing Then GoTo Fail

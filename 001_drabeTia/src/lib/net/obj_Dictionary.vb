@@ -12,19 +12,10 @@ Namespace [lib].net
     ''' </summary>
     Public Class obj_Dictionary
 
-        Public Const FileName As String = "Dictionary.xml"
+        Private Const FileName As String = "Dictionary.xml"
 
         Private ReadOnly _Items As New Dictionary(Of String, String)(StringComparer.Ordinal)
         Private _Language As String = "en"
-
-        ''' <summary>
-        ''' The two-letter code of the language the texts are translated to.
-        ''' </summary>
-        Public ReadOnly Property Language As String
-            Get
-                Return _Language
-            End Get
-        End Property
 
         ''' <summary>
         ''' The translation of ivEnglish, or ivEnglish itself when there is none (or the
