@@ -371,7 +371,8 @@ namespace Rhino.Geometry
             }
             pos = pos.OrderBy(p => p.s).ToList();
             int nv = Math.Max(12, 6 * pos.Count), nu = 24;
-            var grid = new Point3d[nu, nv];
+            // u runs along the rails and v along the shapes (an isocurve at constant u spans rail to rail)
+            var grid = new Point3d[nv, nu];
             for (int j = 0; j < nv; j++)
             {
                 double s = (double)j / (nv - 1);
@@ -384,7 +385,7 @@ namespace Rhino.Geometry
                 {
                     double u = (double)i / (nu - 1);
                     Point3d p0 = Carry(pos[k0].c, u, rail1, rail2, A, B), p1 = Carry(pos[k1].c, u, rail1, rail2, A, B);
-                    grid[i, j] = Point3d.Interpolate(p0, p1, RhinoMath.Clamp(w, 0, 1));
+                    grid[j, i] = Point3d.Interpolate(p0, p1, RhinoMath.Clamp(w, 0, 1));
                 }
             }
             var srf = NurbsSurface.InterpolateGrid(grid, 3, 3);
