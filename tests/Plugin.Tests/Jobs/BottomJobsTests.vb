@@ -57,6 +57,43 @@ Namespace JobsTests
             Assert.InRange(box.Max.Y - box.Min.Y, 80, 98)
         End Sub
 
+        <Fact>
+        Public Sub WrapConeTop_BuildsRingsBetweenTheConeCurves_AndLoftsThem()
+            Dim doc As Rhino.RhinoDoc = NewDoc()
+            ' The last's top: a ball; the cone top ring near its pole, the cone bottom ring lower down.
+            Dim last As Guid = AddSphere(New Point3d(0, 0, 0), 100)
+            Dim cp As New obj_WrapConeTop(True) With {.ConeTop = AddCurve(Ring(50, 35), True), .ConeBottom = AddCurve(Ring(85, 70), True), .ControlStep = 10}
+            cp.ObjsToEnclosure.Add(last)
+            Dim before As Integer = doc.Objects.Count
+
+            Dim wrap As Brep = go_WrapConeTop.BlendStart_Cone_End_Transform_Cylinder(cp, 0.01, 1)
+
+            Assert.NotNull(wrap)
+            ' The wrap lies on the last's mesh (in the frame the build works in) and spans the band between the rings.
+            Dim face As Surface = wrap.Faces(0)
+            For Each u As Double In {0.1, 0.5, 0.9}
+                For Each v As Double In {0.1, 0.5, 0.9}
+                    Dim pt As Point3d = face.PointAt(face.Domain(0).ParameterAt(u), face.Domain(1).ParameterAt(v))
+                    Assert.InRange(pt.DistanceTo(cp.Cache_Mesh.ClosestPoint(pt)), 0, cp.ControlStep)
+                Next
+            Next
+            Dim box As BoundingBox = wrap.GetBoundingBox(True)
+            Assert.InRange(box.Max.Z - box.Min.Z, 10, 50)
+            ' The construction geometry stays in the document: the mesh, the wall, the rings.
+            Assert.True(doc.Objects.Count > before + 3)
+        End Sub
+
+        ''' <summary>A ring on the ball of radius 100 about the origin, with half-axes ivA along X and ivB along Y.</summary>
+        Private Shared Function Ring(ByVal ivA As Double, ByVal ivB As Double) As List(Of Point3d)
+            Dim pts As New List(Of Point3d)
+            For i As Integer = 0 To 36
+                Dim t As Double = 2 * Math.PI * (i Mod 36) / 36
+                Dim x As Double = ivA * Math.Cos(t), y As Double = ivB * Math.Sin(t)
+                pts.Add(New Point3d(x, y, Math.Sqrt(100 * 100 - x * x - y * y)))
+            Next
+            Return pts
+        End Function
+
     End Class
 
 End Namespace
