@@ -98,7 +98,7 @@ namespace Rhino.Geometry
             get
             {
                 if (m_faces.Count == 0) return false;
-                if (m_faces.Any(f => f.m_trim != null)) return ToMesh(8).IsClosedWelded();
+                if (m_faces.Any(f => f.m_trim != null)) return ToMesh(8).IsClosedGeometrically(EdgeTolerance() * 10);
                 return ComputeEdges().All(e => e.count == 2);
             }
         }
@@ -134,15 +134,15 @@ namespace Rhino.Geometry
         /// <summary>Triangles of every face of a, classified against the closed brep b: kept when inside == keepInside.</summary>
         static IEnumerable<(NurbsSurface, Mesh)> Classify(Brep a, Brep b, bool keepInside, bool flip)
         {
-            var bm = b.ToMesh(2);
+            // b's mesh is the one its own kept triangles come from, so both cut lines run on the same polygon
+            var bm = b.ToMesh(24);
             foreach (var f in a.m_faces)
             {
+                // the face's triangles are cut along b, then kept by their side of it (inside: against b's normals)
                 var fm = f.Tessellate(24); var keep = new Mesh();
-                foreach (var (p, q, r, _) in fm.Triangles())
-                {
-                    var c = (p + q + r) / 3;
-                    if (bm.IsPointInside(c) == keepInside) keep.AddTriangle(p, q, r);
-                }
+                var tris = fm.CutBy(new List<Mesh> { bm }, out var codes, out _);
+                for (int i = 0; i < tris.Count; i++)
+                    if (((codes[i] & 1) == 0) == keepInside) keep.AddTriangle(tris[i][0], tris[i][1], tris[i][2]);
                 keep.Weld(1e-12);
                 var srf = f.m_srf.Copy();
                 if (flip) { keep.Flip(); srf.ReverseDirection(0); }

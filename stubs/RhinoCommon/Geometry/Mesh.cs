@@ -140,6 +140,34 @@ namespace Rhino.Geometry
             return m.NakedEdges().Count == 0 && m.m_f.Count > 0;
         }
 
+        /// <summary>Closed up to the cut lines: every boundary loop of the welded mesh runs along another loop (two cut lines
+        /// of one crossing, made on different tessellations, lie within about an edge of each other).</summary>
+        internal bool IsClosedGeometrically(double tol)
+        {
+            if (m_f.Count == 0) return false;
+            var loops = BoundaryLoops();
+            if (loops.Count == 0) return true;
+            double Dist(Point3d p, Polyline pl)
+            {
+                double best = double.MaxValue;
+                for (int i = 1; i < pl.Count; i++) best = Math.Min(best, new Line(pl[i - 1], pl[i]).ClosestPoint(p, true).DistanceTo(p));
+                return best;
+            }
+            double MaxSeg(Polyline pl) { double m = 0; for (int i = 1; i < pl.Count; i++) m = Math.Max(m, pl[i - 1].DistanceTo(pl[i])); return m; }
+            for (int i = 0; i < loops.Count; i++)
+            {
+                bool matched = false;
+                for (int j = 0; j < loops.Count && !matched; j++)
+                {
+                    if (i == j) continue;
+                    double t = Math.Max(tol, 0.75 * Math.Max(MaxSeg(loops[i]), MaxSeg(loops[j])));
+                    matched = loops[i].All(p => Dist(p, loops[j]) <= t);
+                }
+                if (!matched) return false;
+            }
+            return true;
+        }
+
         internal List<(int, int)> NakedEdges()
         {
             var count = new Dictionary<(int, int), int>(); var dir = new Dictionary<(int, int), (int, int)>();
@@ -304,6 +332,18 @@ namespace Rhino.Geometry
 
         internal List<Mesh> SplitPieces(List<Mesh> cutters, out bool cut)
         {
+            var tris = CutBy(cutters, out var codes, out cut);
+            // a cutter that runs along triangle edges splits nothing but still separates the sides
+            if (!cut && codes.Distinct().Count() > 1) cut = true;
+            var all = new Mesh();
+            foreach (var t in tris) all.AddTriangle(t[0], t[1], t[2]);
+            return all.ConnectedPieces(codes.ToArray());
+        }
+
+        /// <summary>The triangles of this mesh cut along each cutter, with a code per triangle whose bit i is set on the
+        /// positive side (along the normals) of cutter i.</summary>
+        internal List<Point3d[]> CutBy(List<Mesh> cutters, out List<int> codesOut, out bool cut)
+        {
             var tris = Triangles().Select(t => new[] { t.a, t.b, t.c }).ToList();
             var codes = new List<int>(new int[tris.Count]);
             cut = false;
@@ -358,35 +398,68 @@ namespace Rhino.Geometry
                 }
                 tris = nextTris; codes = nextCodes;
             }
-            // a cutter that runs along triangle edges splits nothing but still separates the sides
-            if (!cut && codes.Distinct().Count() > 1) cut = true;
-            var all = new Mesh();
-            foreach (var t in tris) all.AddTriangle(t[0], t[1], t[2]);
-            return all.ConnectedPieces(codes.ToArray());
+            codesOut = codes;
+            return tris;
         }
 
-        /// <summary>Distance to a mesh, signed by the side of the nearest face (positive along its normal).</summary>
+        /// <summary>Distance to a mesh, signed by the side of the nearest face (positive along its normal). The faces
+        /// sit in a uniform grid searched ring by ring around the point.</summary>
         sealed class SignedDistance
         {
-            readonly List<(Point3d a, Point3d b, Point3d c, Vector3d n, BoundingBox box)> m_tris;
+            readonly List<(Point3d a, Point3d b, Point3d c, Vector3d n)> m_tris;
+            readonly Dictionary<(int, int, int), List<int>> m_grid = new Dictionary<(int, int, int), List<int>>();
             readonly Dictionary<Point3d, double> m_cache = new Dictionary<Point3d, double>();
+            readonly BoundingBox m_box; readonly double m_cell; readonly int m_maxRing;
+
             public SignedDistance(Mesh m)
             {
-                m_tris = m.Triangles().Select(t => { var n = Vector3d.CrossProduct(t.b - t.a, t.c - t.a); n.Unitize(); return (t.a, t.b, t.c, n, new BoundingBox(new[] { t.a, t.b, t.c })); }).Where(t => !t.n.IsZero).ToList();
+                m_tris = m.Triangles().Select(t => { var n = Vector3d.CrossProduct(t.b - t.a, t.c - t.a); n.Unitize(); return (t.a, t.b, t.c, n); }).Where(t => !t.n.IsZero).ToList();
+                m_box = new BoundingBox(m_tris.SelectMany(t => new[] { t.a, t.b, t.c }));
+                double avg = m_tris.Count == 0 ? 1 : m_tris.Average(t => new BoundingBox(new[] { t.a, t.b, t.c }).Diagonal.Length);
+                m_cell = Math.Max(avg * 2, m_box.IsValid ? m_box.Diagonal.Length / 200 : 1);
+                if (!(m_cell > 0)) m_cell = 1;
+                for (int k = 0; k < m_tris.Count; k++)
+                {
+                    var t = m_tris[k]; var bb = new BoundingBox(new[] { t.a, t.b, t.c });
+                    var c0 = Cell(bb.Min); var c1 = Cell(bb.Max);
+                    for (int x = c0.Item1; x <= c1.Item1; x++) for (int y = c0.Item2; y <= c1.Item2; y++) for (int z = c0.Item3; z <= c1.Item3; z++)
+                            { if (!m_grid.TryGetValue((x, y, z), out var l)) m_grid[(x, y, z)] = l = new List<int>(); l.Add(k); }
+                }
+                m_maxRing = m_box.IsValid ? (int)Math.Ceiling(m_box.Diagonal.Length / m_cell) + 2 : 0;
             }
+
+            (int, int, int) Cell(Point3d p) => ((int)Math.Floor((p.X - m_box.Min.X) / m_cell), (int)Math.Floor((p.Y - m_box.Min.Y) / m_cell), (int)Math.Floor((p.Z - m_box.Min.Z) / m_cell));
+
             public double At(Point3d p)
             {
                 if (m_cache.TryGetValue(p, out double v)) return v;
-                double best = double.MaxValue; double sgn = 0;
-                foreach (var t in m_tris)
+                double best = double.MaxValue, sgn = 0;
+                void Test(int k)
                 {
-                    // skip triangles whose box is farther than the best distance so far
-                    var bp = t.box.ClosestPoint(p); if (bp.DistanceTo(p) > best) continue;
+                    var t = m_tris[k];
                     var q = GeomUtil.ClosestOnTriangle(p, t.a, t.b, t.c);
                     double dist = q.DistanceTo(p);
                     if (dist < best - 1e-12) { best = dist; sgn = (p - q) * t.n; }
                     else if (Math.Abs(dist - best) <= 1e-12) sgn += (p - q) * t.n;
                 }
+                var c = Cell(p);
+                // the point may be far outside the grid: start from the ring that reaches it
+                int start = Math.Max(0, Math.Max(Math.Max(-c.Item1, c.Item1 - m_maxRing), Math.Max(Math.Max(-c.Item2, c.Item2 - m_maxRing), Math.Max(-c.Item3, c.Item3 - m_maxRing))) - 1);
+                var seen = new HashSet<int>();
+                for (int r = start; r <= start + m_maxRing + 1; r++)
+                {
+                    for (int x = c.Item1 - r; x <= c.Item1 + r; x++)
+                        for (int y = c.Item2 - r; y <= c.Item2 + r; y++)
+                            for (int z = c.Item3 - r; z <= c.Item3 + r; z++)
+                            {
+                                if (Math.Max(Math.Abs(x - c.Item1), Math.Max(Math.Abs(y - c.Item2), Math.Abs(z - c.Item3))) != r) continue;
+                                if (!m_grid.TryGetValue((x, y, z), out var l)) continue;
+                                foreach (var k in l) if (seen.Add(k)) Test(k);
+                            }
+                    // every face not yet seen lies at least r cells away
+                    if (best <= r * m_cell) break;
+                }
+                if (best == double.MaxValue) for (int k = 0; k < m_tris.Count; k++) Test(k);
                 v = best == double.MaxValue ? 0 : (sgn >= 0 ? best : -best);
                 m_cache[p] = v;
                 return v;
