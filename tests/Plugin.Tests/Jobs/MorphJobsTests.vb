@@ -1,0 +1,68 @@
+Imports drabeTia
+Imports gartatro.Core
+Imports Rhino.Commands
+Imports Rhino.Geometry
+Imports Xunit
+
+Namespace JobsTests
+
+    ''' <summary>
+    ''' The licensed morph commands' work, from behind the licence check: bottom flow and unroll
+    ''' add morphed copies, curve and project morph deform the objects in place.
+    ''' </summary>
+    <Collection("rhino")>
+    Public Class MorphJobsTests
+
+        ''' <summary>A side view in the plane y = 0: the bottom's profile, rising 20 towards heel and toe.</summary>
+        Private Shared Function SideView() As List(Of Point3d)
+            Return Enumerable.Range(0, 15).Select(Function(i) New Point3d(-140 + 20 * i, 0, 20 * ((-140 + 20 * i) / 140.0) ^ 2)).ToList
+        End Function
+
+        <Fact>
+        Public Sub BottomFlow_AddsACopyOfTheBottomFollowingTheSideView()
+            Dim doc As Rhino.RhinoDoc = NewDoc()
+            Dim cp As New obj_BottomFlow(True) With {
+                .Bottom = AddCurve(BottomPoints(New Point3d(0, 0, 0)), True), .BottomDir = Vector3d.ZAxis,
+                .SideView = AddCurve(SideView(), True), .SideViewDir = Vector3d.YAxis}
+            Dim err As String = Nothing
+
+            Assert.Equal(Result.Success, go_BottomFlow.bg(cp, 0.01, 1, err))
+
+            Assert.Equal(3, doc.Objects.Count)
+            Dim flowed As Curve = CType(doc.Objects.Last.Geometry, Curve)
+            ' Each point of the copy lies on the side view's height at its X; the original stays flat.
+            For k As Integer = 0 To 23
+                Dim pt As Point3d = flowed.PointAt(flowed.Domain.ParameterAt(k / 24.0))
+                Assert.Equal(20 * (pt.X / 140) ^ 2, pt.Z, 0.05)
+            Next
+            Assert.Equal(0, Geometry(cp.Bottom).GetBoundingBox(True).Max.Z, 6)
+        End Sub
+
+        <Fact>
+        Public Sub BottomUnroll_AddsAFlatCopyOfTheBottom_AsLongAsItsProfile()
+            Dim doc As Rhino.RhinoDoc = NewDoc()
+            ' A bottom with its toe along +Y, curved across its width as the profile across it (plane y = 0) shows.
+            Dim curved As List(Of Point3d) = BottomPoints(New Point3d(0, 0, 0), 90).Select(Function(p) New Point3d(p.X, p.Y, Across(p.X))).ToList
+            Dim profile As List(Of Point3d) = Enumerable.Range(0, 13).Select(Function(i) New Point3d(-60 + 10 * i, 0, Across(-60 + 10 * i))).ToList
+            Dim cp As New obj_BottomUnroll(True) With {
+                .Bottom = AddCurve(curved, True), .SideView = AddCurve(profile, True), .SideViewDir = Vector3d.YAxis}
+            Dim err As String = Nothing
+
+            Assert.True(go_BottomUnroll.bh(cp, 0.01, 1, err) = Result.Success, err)
+
+            Assert.Equal(3, doc.Objects.Count)
+            Dim unrolled As Curve = CType(doc.Objects.Last.Geometry, Curve)
+            ' Flat, as long as before, and as wide as the profile's arc across the bottom's 88.4 (91.95).
+            Dim box As BoundingBox = unrolled.GetBoundingBox(True)
+            Assert.InRange(box.Max.Z - box.Min.Z, 0, 0.1)
+            Assert.Equal(260, box.Max.Y - box.Min.Y, 0.1)
+            Assert.Equal(91.95, box.Max.X - box.Min.X, 0.5)
+        End Sub
+
+        Private Shared Function Across(ByVal ivX As Double) As Double
+            Return 20 * (ivX / 60) ^ 2
+        End Function
+
+    End Class
+
+End Namespace
