@@ -89,7 +89,9 @@ namespace RhinoStandIn
             var pts = new List<Point3d>();
             while (GetPoint(pts.Count == 0 ? "Start of curve" : "Next point (Enter when done)", pts.Count > 0, out Point3d p)) pts.Add(p);
             if (pts.Count < 2) return Result.Cancel;
-            Curve c = interpolate ? Curve.CreateInterpolatedCurve(pts, 3, CurveKnotStyle.Chord) : new PolylineCurve(pts);
+            // ending on the start point closes the curve (an interpolated one smoothly, through the seam)
+            bool closed = pts.Count > 3 && pts[0].DistanceTo(pts[pts.Count - 1]) <= RhinoMath.ZeroTolerance;
+            Curve c = interpolate ? Curve.CreateInterpolatedCurve(pts, 3, closed ? CurveKnotStyle.ChordPeriodic : CurveKnotStyle.Chord) : new PolylineCurve(pts);
             var id = c == null ? Guid.Empty : doc.Objects.AddCurve(c);
             if (id == Guid.Empty) return Result.Failure;
             HostIO.WriteLine("Added " + id); doc.Views.Redraw();
