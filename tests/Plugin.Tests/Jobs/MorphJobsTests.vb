@@ -59,6 +59,32 @@ Namespace JobsTests
             Assert.Equal(91.95, box.Max.X - box.Min.X, 0.5)
         End Sub
 
+        <Fact>
+        Public Sub CurveMorph_DeformsTheObjectsInPlace_FromTheOriginToTheDestinationCurve()
+            Dim doc As Rhino.RhinoDoc = NewDoc()
+            Dim origin As List(Of Point3d) = BottomPoints(New Point3d(0, 0, 0))
+            Dim destination As Guid = AddCurve(origin.Select(Function(p) New Point3d(p.X * 1.1, p.Y * 1.05, 0)), True)
+            Dim cp As New obj_CurveMorph(True) With {.Destination = destination, .Origin = AddCurve(origin, True), .ControlStep = 20, .Tolerance = 0.5}
+            ' The object: the origin's own outline, drawn again.
+            Dim shape As Guid = AddCurve(origin, True)
+            cp.ObjsToMorph.Add(shape)
+            Dim err As String = Nothing
+
+            Assert.True(gartatro.Core.go_CurveMorph.bi(cp, 0.01, err) = Result.Success, err)
+
+            Dim target As Curve = CType(Geometry(destination), Curve), morphed As Curve = CType(Geometry(shape), Curve)
+            Dim worst As Double = 0
+            For k As Integer = 0 To 47
+                Dim pt As Point3d = morphed.PointAt(morphed.Domain.ParameterAt(k / 48.0)), t As Double
+                target.ClosestPoint(pt, t)
+                worst = Math.Max(worst, pt.DistanceTo(target.PointAt(t)))
+            Next
+            Assert.InRange(worst, 0, 1)
+            ' The cage is gone and the names are back.
+            Assert.Equal(3, doc.Objects.Count)
+            Assert.DoesNotContain(doc.Objects, Function(o) o.Name.Contains("@"))
+        End Sub
+
         Private Shared Function Across(ByVal ivX As Double) As Double
             Return 20 * (ivX / 60) ^ 2
         End Function
