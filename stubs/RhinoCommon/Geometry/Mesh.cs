@@ -225,7 +225,6 @@ namespace Rhino.Geometry
             Vector3d v0 = bb - ba, v1 = bc - ba, v2 = bp - ba;
             double d00 = v0 * v0, d01 = v0 * v1, d11 = v1 * v1, d20 = v2 * v0, d21 = v2 * v1, den = d00 * d11 - d01 * d01;
             double wv = den != 0 ? (d11 * d20 - d01 * d21) / den : 0, ww = den != 0 ? (d00 * d21 - d01 * d20) / den : 0, wu = 1 - wv - ww;
-            int[] idx = { Array.IndexOf(f, m_v.IndexOf(ba)), 0, 0 };
             // map the triangle corners back to the face corners
             int ia = FaceCorner(f, ba), ib = FaceCorner(f, bb), ic = FaceCorner(f, bc);
             t[ia] += wu; t[ib] += wv; t[ic] += ww;
@@ -616,7 +615,7 @@ namespace Rhino.Geometry.Collections
         public int Add(double x, double y, double z) { m_mesh.m_v.Add(new Point3d(x, y, z)); return m_mesh.m_v.Count - 1; }
         public int Add(Point3d vertex) { m_mesh.m_v.Add(vertex); return m_mesh.m_v.Count - 1; }
         public Point3d[] ToPoint3dArray() => m_mesh.m_v.ToArray();
-        public bool CombineIdentical(bool ignoreNormals, bool ignoreAdditional) { int before = Count; m_mesh.Weld(1e-12); return true; }
+        public bool CombineIdentical(bool ignoreNormals, bool ignoreAdditional) => m_mesh.Weld(1e-12);
     }
 
     public class MeshFaceNormalList
