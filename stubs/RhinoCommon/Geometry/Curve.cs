@@ -439,8 +439,8 @@ namespace Rhino.Geometry
                 best = c;
                 double dev = 0;
                 foreach (var t in dense) { var p = PointAt(t); c.ClosestPoint(p, out double u); dev = Math.Max(dev, p.DistanceTo(c.PointAt(u))); }
-                if (dev <= fitTolerance) break;
-                count = count * 2;
+                if (dev <= fitTolerance || count >= 512) break;
+                count = Math.Min(512, count * 2);
             }
             return best;
         }
@@ -625,6 +625,14 @@ namespace Rhino.Geometry
             if (closed) res.Add(res[0]);
             var world = res.Select(p => back * p).ToList();
             if (world.Count < 2) return null;
+            if (Degree > 1 && world.Count > 300)
+            {
+                // a smooth offset is fitted through at most about 300 of its points
+                int k = (int)Math.Ceiling(world.Count / 300.0);
+                var thin = world.Where((p, i) => i % k == 0).ToList();
+                if (thin[thin.Count - 1] != world[world.Count - 1]) thin.Add(world[world.Count - 1]);
+                world = thin;
+            }
             Curve outc = Degree > 1 && world.Count >= 4 ? (Curve)Nurbs.Interpolate(world, 3, Nurbs.ChordParameters(world), Vector3d.Unset, Vector3d.Unset) : new PolylineCurve(world);
             if (outc == null) outc = new PolylineCurve(world);
             return new[] { outc };
