@@ -85,6 +85,27 @@ Namespace JobsTests
             Assert.DoesNotContain(doc.Objects, Function(o) o.Name.Contains("@"))
         End Sub
 
+        <Fact>
+        Public Sub ProjectMorph_LiftsTheObjectsInPlace_ByTheHeightFromOriginToDestination()
+            NewDoc()
+            ' Origin: a block whose top is z = 0. Destination: a ball whose cap rises to z = 10.
+            Dim cp As New obj_ProjectMorph(True) With {.Direction = obj_ProjectMorph.eMorphDirection.Project, .ControlStep = 10, .Tolerance = 0.5}
+            cp.Origin.Add(AddBox(New Point3d(-60, -60, -20), New Point3d(60, 60, 0)))
+            cp.Destination.Add(AddSphere(New Point3d(0, 0, -90), 100))
+            ' A zigzag standing on the origin: its lowest points at x = -40 and 40, its highest (z = 2) at x = -30, -10, 10, 30.
+            Dim zigzag As Guid = AddCurve(Enumerable.Range(0, 9).Select(Function(i) New Point3d(-40 + 10 * i, 4 * (i Mod 2), 2 * (i Mod 2))))
+            cp.ObjsToMorph.Add(zigzag)
+            Dim err As String = Nothing
+
+            Assert.True(go_ProjectMorph.MorphObjects(cp, 0.01, err) = Result.Success, err)
+
+            ' Each point rises by the cap's height above it: 1.65 at x = 40, 9.42 at x = 10, y = 4.
+            Dim box As BoundingBox = Geometry(zigzag).GetBoundingBox(True)
+            Assert.Equal(1.65, box.Min.Z, 0.5)
+            Assert.Equal(2 + 9.42, box.Max.Z, 0.5)
+            Assert.Equal(80, box.Max.X - box.Min.X, 0.01)
+        End Sub
+
         Private Shared Function Across(ByVal ivX As Double) As Double
             Return 20 * (ivX / 60) ^ 2
         End Function
