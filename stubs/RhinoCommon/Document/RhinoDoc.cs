@@ -106,15 +106,22 @@ namespace Rhino
         public bool EndUndoRecord(uint undoRecordSerialNumber)
         {
             if (m_active == null || m_active.Serial != undoRecordSerialNumber) return false;
-            m_undo.Add(m_active); m_active = null;
+            AddRecord(m_active); m_active = null;
             return true;
+        }
+
+        /// <summary>Keeps the last 50 undo steps (each holds a copy of the document).</summary>
+        void AddRecord(UndoRecord r)
+        {
+            m_undo.Add(r);
+            if (m_undo.Count > 50) m_undo.RemoveAt(0);
         }
 
         /// <summary>Ends the active record; it is dropped when nothing changed since it began (or when drop is set).</summary>
         internal void EndActiveRecord(bool drop)
         {
             if (m_active == null) return;
-            if (!drop && m_active.ChangeCount != m_changes) m_undo.Add(m_active);
+            if (!drop && m_active.ChangeCount != m_changes) AddRecord(m_active);
             m_active = null;
         }
 
