@@ -31,7 +31,7 @@ Namespace JobsTests
             Assert.Contains(ivCommand & ": Failure", output)
             Assert.DoesNotContain(MyPlugin.d.Get("Select"), output)
             Assert.Equal(obj_License.eValidationState.Refused, MyPlugin.License.ValidationState)
-            Assert.DoesNotContain(shown, Function(f) f <> "wf_About")
+            Assert.All(shown, Sub(f) Assert.StartsWith("wf_About:", f))
             Assert.Equal(1, doc.Objects.Count)
         End Sub
 

@@ -90,7 +90,7 @@ Namespace JobsTests
                 Sub(s, e)
                     For Each f As Form In Application.OpenForms.Cast(Of Form).ToList
                         If f.Modal AndAlso f.Visible Then
-                            shown.Add(f.GetType.Name)
+                            shown.Add(f.GetType.Name & ": " & Texts(f))
                             f.DialogResult = DialogResult.Cancel
                         End If
                     Next
@@ -102,6 +102,11 @@ Namespace JobsTests
                 RemoveHandler Application.Idle, closer
                 iovShown = shown
             End Try
+        End Function
+
+        ''' <summary>The texts a window shows, its own and its controls'.</summary>
+        Private Function Texts(ByVal ivControl As Control) As String
+            Return String.Join(" | ", {ivControl.Text}.Concat(ivControl.Controls.Cast(Of Control).Select(AddressOf Texts)))
         End Function
 
 #Region "Input drawn with the host's own commands"
