@@ -28,7 +28,9 @@ namespace RhinoStandIn
         internal sealed class ReaderSource : ISource
         {
             readonly TextReader m_r;
-            public ReaderSource(TextReader r) { m_r = r; }
+            public ReaderSource(TextReader r, bool echo) { m_r = r; Echo = echo; }
+            /// <summary>False for a person typing at a terminal, who already sees the answer.</summary>
+            public bool Echo { get; }
             public string Next() => m_r.ReadLine();
         }
 
@@ -36,7 +38,6 @@ namespace RhinoStandIn
         internal static TextWriter Output = Console.Out;
         internal static StringBuilder Capture;
         internal static string Prompt = "Command";
-        internal static bool Echo = true;
 
         public static void Write(string text)
         {
@@ -51,8 +52,10 @@ namespace RhinoStandIn
         public static string Ask(string prompt)
         {
             Write(prompt + ": ");
-            string line = Sources.Count > 0 ? Sources.Peek().Next() : null;
-            WriteLine(line == null ? "<end of input: cancel>" : line);
+            var src = Sources.Count > 0 ? Sources.Peek() : null;
+            string line = src?.Next();
+            if (line == null) WriteLine("<end of input: cancel>");
+            else if (!(src is ReaderSource r) || r.Echo) WriteLine(line);
             return line;
         }
     }
@@ -218,7 +221,7 @@ namespace RhinoStandIn
                 HostIO.Write("Command: ");
                 var line = src.Next();
                 if (line == null) { HostIO.WriteLine(""); break; }
-                HostIO.WriteLine(line);
+                if (!(src is HostIO.ReaderSource r) || r.Echo) HostIO.WriteLine(line);
                 if (line.Trim().Length == 0 || HostIO.IsCancel(line)) continue;
                 var words = HostEngine.Tokenize(line);
                 // words after the command name answer its first prompts
@@ -242,7 +245,9 @@ namespace RhinoStandIn
         /// <summary>Runs the host on a reader (standard input or a script file) until its end.</summary>
         public static void RunReader(TextReader reader)
         {
-            var src = new HostIO.ReaderSource(reader);
+            // a person typing at the console sees the answers already; redirected input and files are echoed
+            bool typed = ReferenceEquals(reader, Console.In) && !Console.IsInputRedirected;
+            var src = new HostIO.ReaderSource(reader, !typed);
             HostIO.Sources.Push(src);
             try { RunFrom(src); } finally { HostIO.Sources.Pop(); }
         }
