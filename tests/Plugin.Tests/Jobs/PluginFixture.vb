@@ -85,23 +85,55 @@ Namespace JobsTests
 
         ''' <summary>Runs the script through the host; modal windows are closed as they appear. Returns what was printed.</summary>
         Friend Function RunClosingDialogs(ByVal ivScript As String, Optional ByRef iovShown As List(Of String) = Nothing) As String
+            Return RunWithDialogs(ivScript, Sub(f, n) f.DialogResult = DialogResult.Cancel, iovShown)
+        End Function
+
+        ''' <summary>
+        ''' Runs the script through the host while a user answers each modal window as it appears:
+        ''' ivUser gets the window and how many times a window of its type has been shown, and must
+        ''' close it (a click, a DialogResult). Returns what was printed.
+        ''' </summary>
+        Friend Function RunWithDialogs(ByVal ivScript As String, ByVal ivUser As Action(Of Form, Integer), Optional ByRef iovShown As List(Of String) = Nothing) As String
             Dim shown As New List(Of String)
-            Dim closer As EventHandler =
+            Dim busy As Boolean = False
+            Dim answered As New HashSet(Of Form)
+            Dim user As EventHandler =
                 Sub(s, e)
-                    For Each f As Form In Application.OpenForms.Cast(Of Form).ToList
-                        If f.Modal AndAlso f.Visible Then
-                            shown.Add(f.GetType.Name & ": " & Texts(f))
-                            f.DialogResult = DialogResult.Cancel
-                        End If
-                    Next
+                    If busy Then Return
+                    busy = True
+                    Try
+                        For Each f As Form In Application.OpenForms.Cast(Of Form).ToList
+                            ' Each showing of a window is answered once.
+                            If f.Modal AndAlso f.Visible AndAlso answered.Add(f) Then
+                                Dim window As Form = f
+                                AddHandler f.VisibleChanged, Sub() If Not window.Visible Then answered.Remove(window)
+                                shown.Add(f.GetType.Name & ": " & Texts(f))
+                                Dim n As Integer = shown.Where(Function(x) x.StartsWith(f.GetType.Name & ":")).Count
+                                ' A user who is not done after 8 showings gives up, so no test waits for ever.
+                                If n > 8 Then f.DialogResult = DialogResult.Cancel Else ivUser(f, n)
+                            End If
+                        Next
+                    Finally
+                        busy = False
+                    End Try
                 End Sub
-            AddHandler Application.Idle, closer
+            AddHandler Application.Idle, user
             Try
                 Return RhinoHost.Run(ivScript)
             Finally
-                RemoveHandler Application.Idle, closer
+                RemoveHandler Application.Idle, user
                 iovShown = shown
             End Try
+        End Function
+
+        ''' <summary>Clicks a control of the window (a label or picture that starts a pick, a button).</summary>
+        Friend Sub Click(ByVal ivForm As Form, ByVal ivName As String)
+            Dim c As Control = ivForm.Controls.Find(ivName, True).Single
+            GetType(Control).GetMethod("OnClick", Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic).Invoke(c, {EventArgs.Empty})
+        End Sub
+
+        Friend Function Find(Of T As Control)(ByVal ivForm As Form, ByVal ivName As String) As T
+            Return CType(ivForm.Controls.Find(ivName, True).Single, T)
         End Function
 
         ''' <summary>The texts a window shows, its own and its controls'.</summary>
