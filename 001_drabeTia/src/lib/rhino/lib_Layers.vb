@@ -36,7 +36,8 @@ Namespace [lib].rhino.net
 
         ''' <summary>
         ''' The index of the layer with this full path ("Parent::Child") or, failing that, the
-        ''' first layer with this name; -1 when there is none.
+        ''' first layer with this name; a missing layer is added at the top level (LastTemplate's
+        ''' "size foot" assembly layer); -1 when it cannot be.
         ''' </summary>
         Public Function IndexOf(ByVal ivName As String) As Integer
             If String.IsNullOrEmpty(ivName) OrElse RhinoDoc.ActiveDoc Is Nothing Then Return -1
@@ -45,7 +46,7 @@ Namespace [lib].rhino.net
             For Each layer As Layer In RhinoDoc.ActiveDoc.Layers
                 If layer IsNot Nothing AndAlso String.Equals(layer.Name, ivName, StringComparison.OrdinalIgnoreCase) Then Return layer.Index
             Next
-            Return -1
+            Return RhinoDoc.ActiveDoc.Layers.Add(ivName, Drawing.Color.Black)
         End Function
 
         ''' <summary>
