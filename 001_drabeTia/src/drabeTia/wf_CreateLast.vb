@@ -209,6 +209,7 @@ Friend Class wf_CreateLast
     End Sub
     Private Sub btOK_Click(sender As Object, e As EventArgs) Handles btOK.Click
         If (Me.Menu_CheckData()) Then
+            Me._OutputFlag = DialogResult.OK.ToString
             Me.DialogResult = DialogResult.OK
             Me.Close()
         End If
