@@ -111,6 +111,8 @@ Namespace JobsTests
                                 Dim n As Integer = shown.Where(Function(x) x.StartsWith(f.GetType.Name & ":")).Count
                                 ' A user who is not done after 8 showings gives up, so no test waits for ever.
                                 If n > 8 Then f.DialogResult = DialogResult.Cancel Else ivUser(f, n)
+                                ' A window the answer did not close (an OK it refused) is cancelled, so the test fails instead of waiting.
+                                If f.Visible AndAlso f.DialogResult = DialogResult.None Then f.DialogResult = DialogResult.Cancel
                             End If
                         Next
                     Finally
