@@ -143,6 +143,19 @@ Friend Class obj_CreateLast
     End Function
 
     ''' <summary>
+    ''' The XML ParseXML reads back: the version, the base item as obj_lsLastItem, then ChangeLayers.
+    ''' </summary>
+    Friend Shadows Function ToXML(ByVal ivDecimalResolution As Integer) As String
+        Dim xLastItem As System.Xml.Linq.XElement = ToXElement(ivDecimalResolution)
+        If xLastItem Is Nothing Then Return Nothing
+        xLastItem.Name = NameOf(obj_lsLastItem)
+        Return New System.Xml.Linq.XElement(NameOf(obj_CreateLast),
+                                            New System.Xml.Linq.XElement(NameOf(Version), Version.ToString),
+                                            xLastItem,
+                                            New System.Xml.Linq.XElement(NameOf(ChangeLayers), ChangeLayers.ToString)).ToString
+    End Function
+
+    ''' <summary>
     ''' Empty or malformed XML text returns False with item set to Nothing.
     ''' </summary>
     Friend Shared Function ParseXML(ByVal ivXMLContent As String, ByRef item As obj_CreateLast) As Boolean

@@ -38,6 +38,16 @@ Namespace JobsTests
                 .Dimensions = New obj_LWH(260, 240, 0), .Range = New obj_GradingRange With {.Reference = 40, .Start = 38, .End = 42, .Step = 0.5}}
             grading.ObjsToGrade.Add(Guid.NewGuid)
             AssertRoundTrip(grading.ToXML(3), Function(x) If(obj_Grading.ParseXML(x, grading), grading, Nothing), Function(o) o.ToXML(3))
+
+            Dim last As New obj_CreateLast(True) With {.Id = Guid.NewGuid, .Size = 41, .Foot = eFootSide.Sx, .Last = Guid.NewGuid, .ChangeLayers = True}
+            last.Objects.Add(Guid.NewGuid)
+            last.Parts.Add(New obj_LastPartItem(True) With {.Id = Guid.NewGuid, .Name = "Heel", .Part = Guid.NewGuid})
+            ' CreateLast's options come back with the last, its size, foot and objects and ChangeLayers.
+            Dim lastXml As String = last.ToXML(3)
+            Dim parsedLast As obj_CreateLast = Nothing
+            Assert.True(obj_CreateLast.ParseXML(lastXml, parsedLast))
+            Assert.Equal({last.Last, CObj(last.Size), last.Foot, last.Objects(0), True}, {parsedLast.Last, CObj(parsedLast.Size), parsedLast.Foot, parsedLast.Objects(0), parsedLast.ChangeLayers})
+            Assert.False(obj_CreateLast.ParseXML(lastXml.Replace("<Version>5.", "<Version>4."), parsedLast))
         End Sub
 
     End Class
