@@ -112,9 +112,10 @@ namespace Rhino.DocObjects
         public virtual ObjectType ObjectType => m_geometry is Brep b && b.m_faces.Count == 1 ? ObjectType.Surface : m_geometry?.ObjectType ?? ObjectType.None;
         public override Guid Id { get => base.Id; set { } }
         public override string Name { get => m_attributes.Name; set => m_attributes.Name = value; }
+        /// <summary>As in Rhino, a copy: changes reach the document only through ModifyAttributes or the setter.</summary>
         public ObjectAttributes Attributes
         {
-            get => m_attributes;
+            get => m_attributes.Duplicate();
             set { if (value == null) return; m_attributes = value.Duplicate(); m_attributes.ObjectId = Id; }
         }
         public bool IsHidden => m_hidden;

@@ -462,7 +462,7 @@ namespace Rhino.DocObjects.Tables
         public int Add(string groupName, IEnumerable<Guid> objectIds)
         {
             int i = Add(groupName);
-            if (i >= 0) foreach (var id in objectIds) { var o = m_doc.Objects.FindId(id); if (o != null) o.Attributes.AddToGroup(i); }
+            if (i >= 0) foreach (var id in objectIds) { var o = m_doc.Objects.FindId(id); if (o != null) o.m_attributes.AddToGroup(i); }
             return i;
         }
         public Group FindIndex(int groupIndex) => groupIndex >= 0 && groupIndex < m_doc.m_groups.Count ? m_doc.m_groups[groupIndex] : null;

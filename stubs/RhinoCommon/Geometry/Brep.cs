@@ -134,6 +134,8 @@ namespace Rhino.Geometry
         /// <summary>Triangles of every face of a, classified against the closed brep b: kept when inside == keepInside.</summary>
         static IEnumerable<(NurbsSurface, Mesh)> Classify(Brep a, Brep b, bool keepInside, bool flip)
         {
+            // inside and outside are read from b's normals, and the kept faces keep a's: both made to point out first
+            a = Outward(a); b = Outward(b);
             // b's mesh is the one its own kept triangles come from, so both cut lines run on the same polygon
             var bm = b.ToMesh(24);
             foreach (var f in a.m_faces)
@@ -148,6 +150,19 @@ namespace Rhino.Geometry
                 if (flip) { keep.Flip(); srf.ReverseDirection(0); }
                 yield return (srf, keep);
             }
+        }
+
+        /// <summary>A copy of the closed brep whose faces all point out: a face is flipped when a point just off it along its normal lies inside.</summary>
+        static Brep Outward(Brep b)
+        {
+            var r = b.DuplicateBrep(); var whole = r.ToMesh(8); double eps = 1e-4 * r.GetBoundingBox(false).Diagonal.Length;
+            foreach (var f in r.m_faces)
+                foreach (var (p, q, s, _) in f.Tessellate(8).Triangles().OrderByDescending(t => Vector3d.CrossProduct(t.b - t.a, t.c - t.a).Length).Take(1))
+                {
+                    var n = Vector3d.CrossProduct(q - p, s - p); n.Unitize();
+                    if (whole.IsPointInside((p + q + s) / 3 + n * eps)) f.FlipInPlace();
+                }
+            return r;
         }
 
         public static Brep[] CreateBooleanUnion(IEnumerable<Brep> breps, double tolerance) => CreateBooleanUnion(breps, tolerance, true);

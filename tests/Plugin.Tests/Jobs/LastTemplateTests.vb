@@ -13,7 +13,7 @@ Namespace JobsTests
     <Collection("rhino")>
     Public Class LastTemplateTests
 
-        <Fact(Skip:="RhinoCommon stand-in: Brep.CreateBooleanIntersection/Difference of the last and the extruded outline give the cutter and a union-sized solid")>
+        <Fact(Skip:="CutConeTop is on by default: Trim by InsertPlane WorldXY keeps what lies below z = 0, so the box from z = 0 up is left as its bottom face (set CutConeTop = False or put the last across the plane)")>
         Public Sub LastTemplate_AndContinue_SplitTheLastIntoParts_OnTheLayerOfItsSizeAndFoot()
             ' A template: the same closed outline twice, flagged to split the last, once keeping what
             ' lies inside it and once what lies outside; saved as Template.3dm in its folder.
