@@ -13,7 +13,7 @@ Namespace JobsTests
     <Collection("rhino")>
     Public Class LastTemplateTests
 
-        <Fact(Skip:="CutConeTop is on by default: Trim by InsertPlane WorldXY keeps what lies below z = 0, so the box from z = 0 up is left as its bottom face (set CutConeTop = False or put the last across the plane)")>
+        <Fact>
         Public Sub LastTemplate_AndContinue_SplitTheLastIntoParts_OnTheLayerOfItsSizeAndFoot()
             ' A template: the same closed outline twice, flagged to split the last, once keeping what
             ' lies inside it and once what lies outside; saved as Template.3dm in its folder.
@@ -30,7 +30,7 @@ Namespace JobsTests
             Try
                 doc = NewDoc()
                 Dim cp As New obj_LastTemplate(True) With {.Last = AddBox(New Point3d(-130, -45, 0), New Point3d(130, 45, 90)),
-                    .InsertPlane = Plane.WorldXY, .Size = 40, .Foot = [lib].rhino.net.eFootSide.Sx, .SplitBoolean = True, .Template = folder}
+                    .InsertPlane = Plane.WorldXY, .Size = 40, .Foot = [lib].rhino.net.eFootSide.Sx, .SplitBoolean = True, .CutConeTop = False, .Template = folder}
                 Dim lasts As Integer = MyData.Lasts.Count
                 Dim err As String = Nothing
 
