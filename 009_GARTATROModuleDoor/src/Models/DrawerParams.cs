@@ -1,25 +1,15 @@
 using System.Collections.Generic;
-using System.ComponentModel;
-using System.Runtime.CompilerServices;
+using GARTATRO.Common;
 
 namespace GARTATRO.Module.Door.Models
 {
     /// <summary>
     /// 抽面参数 (单例)。GARTATRO-CTRL-DRAWER 读取；DrawerConfigManager 存为 Modules\DrawerConfig.json。
     /// </summary>
-    public class DrawerParams : INotifyPropertyChanged
+    public class DrawerParams : ObservableObject
     {
         private static DrawerParams _instance;
         public static DrawerParams Instance => _instance ?? (_instance = new DrawerParams());
-
-        public event PropertyChangedEventHandler PropertyChanged;
-        protected bool Set<T>(ref T field, T value, [CallerMemberName] string name = null)
-        {
-            if (EqualityComparer<T>.Default.Equals(field, value)) return false;
-            field = value;
-            PropertyChanged?.Invoke(this, new PropertyChangedEventArgs(name));
-            return true;
-        }
 
         /// <summary>
         /// DrawerConfigManager.LoadConfig 期间为 true，面板据此不回写文件
@@ -31,51 +21,51 @@ namespace GARTATRO.Module.Door.Models
         /// <summary>
         /// 排数；预览中 +/- 调整后写回
         /// </summary>
-        public int Rows { get => _rows; set => Set(ref _rows, value); }
+        public int Rows { get => _rows; set => SetProperty(ref _rows, value); }
 
         private int _cols = 1;
-        public int Cols { get => _cols; set => Set(ref _cols, value); }
+        public int Cols { get => _cols; set => SetProperty(ref _cols, value); }
 
         private double _gap = 3.0;
-        public double Gap { get => _gap; set => Set(ref _gap, value); }
+        public double Gap { get => _gap; set => SetProperty(ref _gap, value); }
 
         public List<string> AvoidModes { get; } = new List<string> { "无", "单边", "双边" };
         private string _avoidMode = "无";
         /// <summary>
         /// 避让墙体："无" / "单边" (随两点方向靠左或靠右) / "双边"
         /// </summary>
-        public string AvoidMode { get => _avoidMode; set => Set(ref _avoidMode, value); }
+        public string AvoidMode { get => _avoidMode; set => SetProperty(ref _avoidMode, value); }
 
         private double _avoidWidth = 20.0;
-        public double AvoidWidth { get => _avoidWidth; set => Set(ref _avoidWidth, value); }
+        public double AvoidWidth { get => _avoidWidth; set => SetProperty(ref _avoidWidth, value); }
 
         private bool _isWipeoutEnabled;
-        public bool IsWipeoutEnabled { get => _isWipeoutEnabled; set => Set(ref _isWipeoutEnabled, value); }
+        public bool IsWipeoutEnabled { get => _isWipeoutEnabled; set => SetProperty(ref _isWipeoutEnabled, value); }
 
         private bool _isHandleless;
-        public bool IsHandleless { get => _isHandleless; set => Set(ref _isHandleless, value); }
+        public bool IsHandleless { get => _isHandleless; set => SetProperty(ref _isHandleless, value); }
 
         private double _handlelessGap = 25.0;
-        public double HandlelessGap { get => _handlelessGap; set => Set(ref _handlelessGap, value); }
+        public double HandlelessGap { get => _handlelessGap; set => SetProperty(ref _handlelessGap, value); }
 
         public List<string> HandleTypes { get; } = new List<string> { "标准", "无" };
         private string _handleType = "标准";
         /// <summary>
         /// "无" 不插入拉手
         /// </summary>
-        public string HandleType { get => _handleType; set => Set(ref _handleType, value); }
+        public string HandleType { get => _handleType; set => SetProperty(ref _handleType, value); }
 
         public List<string> HandleLayerTypes { get; } = new List<string> { "明拉手", "暗拉手" };
         private string _handleLayerType = "明拉手";
         /// <summary>
         /// "暗拉手" 放入暗拉手图层，其他放拉手图层
         /// </summary>
-        public string HandleLayerType { get => _handleLayerType; set => Set(ref _handleLayerType, value); }
+        public string HandleLayerType { get => _handleLayerType; set => SetProperty(ref _handleLayerType, value); }
 
         private string _selectedDrawerHandleName = string.Empty;
-        public string SelectedDrawerHandleName { get => _selectedDrawerHandleName; set => Set(ref _selectedDrawerHandleName, value); }
+        public string SelectedDrawerHandleName { get => _selectedDrawerHandleName; set => SetProperty(ref _selectedDrawerHandleName, value); }
 
         private double _handleRotation;
-        public double HandleRotation { get => _handleRotation; set => Set(ref _handleRotation, value); }
+        public double HandleRotation { get => _handleRotation; set => SetProperty(ref _handleRotation, value); }
     }
 }
