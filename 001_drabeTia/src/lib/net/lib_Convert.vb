@@ -28,7 +28,7 @@ Namespace [lib].net
             If String.IsNullOrWhiteSpace(ivText) Then Return rc
             For Each part As String In ivText.Split(New Char() {","c, ";"c, " "c, ControlChars.Tab, ControlChars.Cr, ControlChars.Lf}, StringSplitOptions.RemoveEmptyEntries)
                 Dim g As Guid
-                If Guid.TryParse(part.Trim, g) Then rc.Add(g)
+                If lib_Parse.GuidTryParse(part, g) Then rc.Add(g)
             Next
             Return rc
         End Function
@@ -41,7 +41,7 @@ Namespace [lib].net
             If ivCollection Is Nothing Then Return rc
             For Each s As String In ivCollection
                 Dim v As Integer
-                If Integer.TryParse(s, NumberStyles.Integer, CultureInfo.InvariantCulture, v) Then rc.Add(v)
+                If lib_Parse.IntegerTryParse(s, v) Then rc.Add(v)
             Next
             Return rc
         End Function
