@@ -16,7 +16,6 @@ namespace Rhino.Runtime
     public abstract class CommonObject : IDisposable
     {
         public virtual bool IsValid => true;
-        public bool IsDocumentControlled => false;
         public string ToJSON(FileIO.SerializationOptions options) => Json.Write(ArchiveFormat.Write(this));
         public static CommonObject FromJSON(string json)
         {
@@ -33,8 +32,6 @@ namespace Rhino.FileIO
     public class SerializationOptions
     {
         public SerializationOptions() { }
-        public int RhinoVersion { get; set; } = 8;
-        public bool WriteUserData { get; set; } = true;
     }
 
     public class FileReadOptions
@@ -43,16 +40,11 @@ namespace Rhino.FileIO
         public bool ImportMode { get; set; }
         public bool ImportReferenceMode { get; set; }
         public bool OpenMode { get; set; }
-        public bool NewMode { get; set; }
-        public bool InsertMode { get; set; }
     }
 
     public class FileWriteOptions
     {
         public FileWriteOptions() { }
-        public bool WriteSelectedObjectsOnly { get; set; }
-        public bool IncludePreviewImage { get; set; } = true;
-        public int FileVersion { get; set; } = 8;
     }
 
     /// <summary>Reads the plug-in data chunks of a document file: version pairs and dictionaries, in the order written.</summary>
@@ -71,11 +63,6 @@ namespace Rhino.FileIO
             var d = Json.O(Next()); if (d == null || (string)Json.Get(d, "t") != "dict") throw new IOException("A dictionary was expected.");
             return ArchiveFormat.ReadDictionary(Json.O(d["v"]));
         }
-        public string ReadString() => (string)ArchiveFormat.ReadValue(Next());
-        public int ReadInt() => (int)ArchiveFormat.ReadValue(Next());
-        public double ReadDouble() => (double)ArchiveFormat.ReadValue(Next());
-        public bool ReadBool() => (bool)ArchiveFormat.ReadValue(Next());
-        public Guid ReadGuid() => (Guid)ArchiveFormat.ReadValue(Next());
     }
 
     /// <summary>Writes plug-in data chunks of a document file.</summary>
@@ -85,11 +72,6 @@ namespace Rhino.FileIO
         internal BinaryArchiveWriter() { }
         public void Write3dmChunkVersion(int major, int minor) => m_items.Add(new Dict { ["t"] = "version", ["major"] = major, ["minor"] = minor });
         public void WriteDictionary(ArchivableDictionary dictionary) => m_items.Add(new Dict { ["t"] = "dict", ["v"] = ArchiveFormat.WriteDictionary(dictionary) });
-        public void WriteString(string value) => m_items.Add(ArchiveFormat.WriteValue(value));
-        public void WriteInt(int value) => m_items.Add(ArchiveFormat.WriteValue(value));
-        public void WriteDouble(double value) => m_items.Add(ArchiveFormat.WriteValue(value));
-        public void WriteBool(bool value) => m_items.Add(ArchiveFormat.WriteValue(value));
-        public void WriteGuid(Guid value) => m_items.Add(ArchiveFormat.WriteValue(value));
     }
 
     /// <summary>The document file of the stand-in: JSON with layers, groups, objects, plug-in data and a preview image.</summary>
