@@ -51,12 +51,7 @@ Namespace [lib].net
         Public Function DecimalTryParse(ByVal ivValue As Object, ByRef result As Decimal) As Boolean
             Try
                 If ivValue Is Nothing Then Return False
-                Dim d As Double
-                If TypeOf ivValue Is String Then
-                    If Not DoubleTryParse(CStr(ivValue), d) Then Return False
-                Else
-                    d = Convert.ToDouble(ivValue, CultureInfo.InvariantCulture)
-                End If
+                Dim d As Double = Convert.ToDouble(ivValue, CultureInfo.InvariantCulture)
                 If Not lib_Math.DoubleIsValid(d) Then Return False
                 result = CDec(d)
                 Return True
