@@ -8,7 +8,6 @@ namespace Autodesk.AutoCAD.DatabaseServices
 {
     public enum PlotType { Display = 0, Extents = 1, Limits = 2, View = 3, Window = 4, Layout = 5 }
     public enum PlotRotation { Degrees000 = 0, Degrees090 = 1, Degrees180 = 2, Degrees270 = 3 }
-    public enum PlotPaperUnit { Inches = 0, Millimeters = 1, Pixels = 2 }
 
     public enum StdScaleType
     {
@@ -32,7 +31,6 @@ namespace Autodesk.AutoCAD.DatabaseServices
         internal bool useStandardScale = true, plotCentered;
         internal StdScaleType stdScaleType = StdScaleType.ScaleToFit;
         internal Point2d plotOrigin;
-        internal PlotPaperUnit paperUnits = PlotPaperUnit.Millimeters;
 
         public PlotSettings(bool modelType) { this.modelType = modelType; }
 
@@ -48,8 +46,6 @@ namespace Autodesk.AutoCAD.DatabaseServices
         public StdScaleType StdScaleType => stdScaleType;
         public bool PlotCentered => plotCentered;
         public Point2d PlotOrigin => plotOrigin;
-        public PlotPaperUnit PlotPaperUnits => paperUnits;
-        public Point2d PlotPaperSize { get { var s = AcStandIn.Internals.Media.SizeMm(canonicalMediaName); return new Point2d(s.Item1, s.Item2); } }
 
         public void CopyFrom(RXObject other)
         {
@@ -66,7 +62,6 @@ namespace Autodesk.AutoCAD.DatabaseServices
             plotCentered = o.plotCentered;
             stdScaleType = o.stdScaleType;
             plotOrigin = o.plotOrigin;
-            paperUnits = o.paperUnits;
         }
     }
 
@@ -117,14 +112,6 @@ namespace Autodesk.AutoCAD.DatabaseServices
             if (dict != null && dict.Contains(name)) return dict.GetAt(name);
             throw new Runtime.Exception(ErrorStatus.KeyNotFound, "eKeyNotFound");
         }
-
-        public bool LayoutExists(string name)
-        {
-            var dict = Db.Store.Get<DBDictionary>(Db.Store.LayoutDictionary);
-            return dict != null && dict.Contains(name);
-        }
-
-        public int LayoutCount => Db.Store.Get<DBDictionary>(Db.Store.LayoutDictionary)?.Count ?? 0;
     }
 
     public class PlotSettingsValidator : RXObject
@@ -132,13 +119,6 @@ namespace Autodesk.AutoCAD.DatabaseServices
         private static readonly PlotSettingsValidator _current = new PlotSettingsValidator();
 
         public static PlotSettingsValidator Current => _current;
-
-        public StringCollection GetPlotDeviceList()
-        {
-            var r = new StringCollection();
-            r.AddRange(new[] { "None", "DWG To PDF.pc3", "AutoCAD PDF (General Documentation).pc3" });
-            return r;
-        }
 
         public StringCollection GetCanonicalMediaNameList(PlotSettings plotSet)
         {
@@ -148,13 +128,6 @@ namespace Autodesk.AutoCAD.DatabaseServices
         }
 
         public string GetLocaleMediaName(PlotSettings plotSet, string canonicalName) => AcStandIn.Internals.Media.LocaleName(canonicalName);
-
-        public StringCollection GetPlotStyleSheetList()
-        {
-            var r = new StringCollection();
-            r.AddRange(new[] { "acad.ctb", "monochrome.ctb", "Grayscale.ctb" });
-            return r;
-        }
 
         public void RefreshLists(PlotSettings plotSet) { }
 
@@ -183,8 +156,6 @@ namespace Autodesk.AutoCAD.DatabaseServices
         public void SetPlotWindowArea(PlotSettings plotSet, Extents2d window) => With(plotSet, () => plotSet.plotWindowArea = window);
         public void SetStdScaleType(PlotSettings plotSet, StdScaleType scaleType) => With(plotSet, () => plotSet.stdScaleType = scaleType);
         public void SetUseStandardScale(PlotSettings plotSet, bool useStandard) => With(plotSet, () => plotSet.useStandardScale = useStandard);
-        public void SetPlotPaperUnits(PlotSettings plotSet, PlotPaperUnit units) => With(plotSet, () => plotSet.paperUnits = units);
-        public void SetZoomToPaperOnUpdate(PlotSettings plotSet, bool zoom) { }
 
         private static void With(PlotSettings ps, Action change)
         {
