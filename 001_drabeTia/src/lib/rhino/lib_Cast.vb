@@ -30,9 +30,6 @@ Namespace [lib].rhino.net
         <Extension> Public Function SubD(ByVal ivObject As RhinoObject) As SubD
             Return SubD(ivObject?.Geometry)
         End Function
-        <Extension> Public Function TextDot(ByVal ivObject As RhinoObject) As TextDot
-            Return TextDot(ivObject?.Geometry)
-        End Function
         <Extension> Public Function Annotation(ByVal ivObject As RhinoObject) As AnnotationBase
             Return Annotation(ivObject?.Geometry)
         End Function
