@@ -118,6 +118,13 @@ namespace Autodesk.AutoCAD.DatabaseServices
         internal override void RemapIds(AcStandIn.Internals.IdMap map) { if (dimStyle != 0) dimStyle = map.Handle(dimStyle); }
 
 
+        /// <summary>The unit direction from one point to another, or the X axis where they coincide.</summary>
+        internal static Vector3d Direction(Point3d from, Point3d to)
+        {
+            var d = to - from;
+            return d.Length < 1e-15 ? Vector3d.XAxis : d.GetNormal();
+        }
+
         internal static Point3d Project(Point3d p, Point3d onLine, Vector3d dir)
         {
             var d = dir.GetNormal();
@@ -201,7 +208,7 @@ namespace Autodesk.AutoCAD.DatabaseServices
         public Point3d DimLinePoint { get => dimLine; set => Set(ref dimLine, value); }
         public double Oblique { get => oblique; set => Set(ref oblique, value); }
 
-        private Vector3d Dir { get { var d = xLine2 - xLine1; return d.Length < 1e-15 ? Vector3d.XAxis : d.GetNormal(); } }
+        private Vector3d Dir => Direction(xLine1, xLine2);
 
         public override double Measurement => xLine1.DistanceTo(xLine2);
 
@@ -266,16 +273,12 @@ namespace Autodesk.AutoCAD.DatabaseServices
 
         internal override Point3d DefaultTextPosition()
         {
-            var d = chordPoint - center;
-            var u = d.Length < 1e-15 ? Vector3d.XAxis : d.GetNormal();
-            return chordPoint + u * (leaderLength + TextHeight);
+            return chordPoint + Direction(center, chordPoint) * (leaderLength + TextHeight);
         }
 
         internal override List<Seg> LineSegs()
         {
-            var d = chordPoint - center;
-            var u = d.Length < 1e-15 ? Vector3d.XAxis : d.GetNormal();
-            return new List<Seg> { Seg.Line(center, chordPoint + u * leaderLength) };
+            return new List<Seg> { Seg.Line(center, chordPoint + Direction(center, chordPoint) * leaderLength) };
         }
 
         internal override void TransformCore(Matrix3d m)
@@ -311,16 +314,12 @@ namespace Autodesk.AutoCAD.DatabaseServices
 
         internal override Point3d DefaultTextPosition()
         {
-            var d = chordPoint - farChordPoint;
-            var u = d.Length < 1e-15 ? Vector3d.XAxis : d.GetNormal();
-            return chordPoint + u * (leaderLength + TextHeight);
+            return chordPoint + Direction(farChordPoint, chordPoint) * (leaderLength + TextHeight);
         }
 
         internal override List<Seg> LineSegs()
         {
-            var d = chordPoint - farChordPoint;
-            var u = d.Length < 1e-15 ? Vector3d.XAxis : d.GetNormal();
-            return new List<Seg> { Seg.Line(farChordPoint, chordPoint + u * leaderLength) };
+            return new List<Seg> { Seg.Line(farChordPoint, chordPoint + Direction(farChordPoint, chordPoint) * leaderLength) };
         }
 
         internal override void TransformCore(Matrix3d m)
