@@ -22,10 +22,7 @@ namespace Autodesk.AutoCAD.DatabaseServices
             return tr;
         }
 
-        public virtual Transaction StartOpenCloseTransaction() => StartTransaction();
-
         public Transaction TopTransaction => Db.TopTransaction;
-        public int NumberOfActiveTransactions => Db.TxStack.Count;
 
         public DBObject GetObject(ObjectId id, OpenMode mode) => GetObject(id, mode, false);
         public DBObject GetObject(ObjectId id, OpenMode mode, bool openErased)
@@ -41,7 +38,6 @@ namespace Autodesk.AutoCAD.DatabaseServices
         }
 
         public void QueueForGraphicsFlush() { }
-        public void FlushGraphics() { }
     }
 
     public class Transaction : RXObject
@@ -174,7 +170,5 @@ namespace Autodesk.AutoCAD.DatabaseServices
         {
             if (!_ended) Abort();
         }
-
-        internal bool IsEnded => _ended;
     }
 }
