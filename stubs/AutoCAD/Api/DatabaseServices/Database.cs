@@ -70,8 +70,6 @@ namespace Autodesk.AutoCAD.DatabaseServices
         }
 
         public TransactionManager TransactionManager => _transactionManager;
-        public string Filename => _filename;
-        public string OriginalFileName => _filename;
 
         public ObjectId BlockTableId => Store.Id(Store.BlockTable);
         public ObjectId LayerTableId => Store.Id(Store.LayerTable);
@@ -79,13 +77,8 @@ namespace Autodesk.AutoCAD.DatabaseServices
         public ObjectId RegAppTableId => Store.Id(Store.RegAppTable);
         public ObjectId DimStyleTableId => Store.Id(Store.DimStyleTable);
         public ObjectId TextStyleTableId => Store.Id(Store.TextStyleTable);
-        public ObjectId NamedObjectsDictionaryId => Store.Id(Store.NamedObjects);
-        public ObjectId LayoutDictionaryId => Store.Id(Store.LayoutDictionary);
         public ObjectId ContinuousLinetype => Store.Id(Store.Continuous);
-        public ObjectId ByLayerLinetype => Store.Id(Store.ByLayer);
-        public ObjectId ByBlockLinetype => Store.Id(Store.ByBlock);
         public ObjectId CurrentSpaceId => Store.Id(Store.TileMode ? Store.ModelSpace : Store.PaperSpace);
-        public ObjectId PaperSpaceVportId => ObjectId.Null;
 
         public ObjectId Clayer
         {
@@ -122,8 +115,6 @@ namespace Autodesk.AutoCAD.DatabaseServices
 
         // ---- objects of this database ----
 
-        internal DBObject Lookup(long handle) => Store.Objects.TryGetValue(handle, out var o) ? o : null;
-
         internal Transaction TopTransaction => TxStack.Count > 0 ? TxStack[TxStack.Count - 1] : null;
 
         // Makes a new object database-resident, owned by ownerHandle; a transaction in progress undoes it on abort.
@@ -158,7 +149,6 @@ namespace Autodesk.AutoCAD.DatabaseServices
         internal void RaiseErased(DBObject obj) => ObjectErased?.Invoke(this, new ObjectEventArgs(obj));
 
         internal BlockTable BlockTableObject => Store.Get<BlockTable>(Store.BlockTable);
-        internal LayerTable LayerTableObject => Store.Get<LayerTable>(Store.LayerTable);
         internal LinetypeTable LinetypeTableObject => Store.Get<LinetypeTable>(Store.LinetypeTable);
         internal BlockTableRecord ModelSpaceRecord => Store.Get<BlockTableRecord>(Store.ModelSpace);
 
@@ -257,8 +247,6 @@ namespace Autodesk.AutoCAD.DatabaseServices
         public void ReadDwgFile(string fileName, FileOpenMode mode, bool allowCPConversion, string password) =>
             ReadDwgFile(fileName, FileShare.Read, allowCPConversion, password);
 
-        public void CloseInput(bool closeFile) { }
-
         // ---- linetypes ----
 
         public void LoadLineTypeFile(string ltName, string filename)
@@ -303,22 +291,12 @@ namespace Autodesk.AutoCAD.DatabaseServices
         public void Insert(Matrix3d transform, Database fromDatabase, bool preserveSourceDatabase) =>
             AcStandIn.Internals.Cloner.InsertModelSpace(this, transform, fromDatabase);
 
-        public Database Wblock() => AcStandIn.Internals.Cloner.WblockAll(this);
-
         // Keeps in the collection only the objects nothing refers to (and that the drawing does not need).
         public void Purge(ObjectIdCollection ids)
         {
             var used = AcStandIn.Internals.References.Used(Store);
             for (int i = ids.Count - 1; i >= 0; i--)
                 if (ids[i].Store != Store || used.Contains(ids[i].HandleValue) || ids[i].IsErased) ids.RemoveAt(i);
-        }
-
-        public ObjectId TryGetObjectId(Handle handle) => Store.Objects.ContainsKey(handle.Value) ? Store.Id(handle.Value) : ObjectId.Null;
-
-        public ObjectId GetObjectId(bool createIfNotFound, Handle objHandle, int identifier)
-        {
-            if (Store.Objects.ContainsKey(objHandle.Value)) return Store.Id(objHandle.Value);
-            throw new Runtime.Exception(ErrorStatus.KeyNotFound, "eUnknownHandle");
         }
 
         protected override void Dispose(bool disposing)
@@ -355,15 +333,5 @@ namespace Autodesk.AutoCAD.DatabaseServices
     public static class SymbolUtilityServices
     {
         public static ObjectId GetBlockModelSpaceId(Database db) => db.Store.Id(db.Store.ModelSpace);
-        public static ObjectId GetBlockPaperSpaceId(Database db) => db.Store.Id(db.Store.PaperSpace);
-        public static ObjectId GetLinetypeContinuousId(Database db) => db.ContinuousLinetype;
-        public static bool IsBlockModelSpaceName(string name) => string.Equals(name, BlockTableRecord.ModelSpace, StringComparison.OrdinalIgnoreCase);
-        public static string BlockModelSpaceName => BlockTableRecord.ModelSpace;
-
-        public static void ValidateSymbolName(string name, bool allowVerticalBar)
-        {
-            if (string.IsNullOrEmpty(name) || name.IndexOfAny("<>/\\\":;?*=`".ToCharArray()) >= 0 || (!allowVerticalBar && name.Contains("|")))
-                throw new Runtime.Exception(ErrorStatus.InvalidInput, "eInvalidSymbolTableName");
-        }
     }
 }

@@ -187,15 +187,6 @@ namespace AcStandIn.Internals
                 }
             }
         }
-
-        internal static Database WblockAll(Database db)
-        {
-            var target = new Database(true, true);
-            var map = new IdMap(db.Store, target.Store, new IdMapping(), DuplicateRecordCloning.Ignore);
-            using (WriteChecks.Suspend())
-                foreach (var e in new List<Entity>(db.ModelSpaceRecord.LiveEntities())) map.CloneEntity(e, target.ModelSpaceRecord, true);
-            return target;
-        }
     }
 
     // Line patterns for LoadLineTypeFile: a few common names; any other name gets a plain dashed pattern.
