@@ -64,7 +64,6 @@ namespace Rhino.Commands
         internal UndoRedoEventArgs(uint serial, bool isUndo) { UndoSerialNumber = serial; IsBeginUndo = isUndo; }
         public uint UndoSerialNumber { get; }
         public bool IsBeginUndo { get; }
-        public bool IsEndUndo => !IsBeginUndo;
     }
 
     public abstract class Command
@@ -102,7 +101,6 @@ namespace Rhino.Commands
 
         public static Guid[] GetCommandStack() => s_stack.Select(c => c.Id).ToArray();
         public static bool InCommand() => s_stack.Count > 0;
-        public static bool IsCommand(string name) => Find(name) != null;
         public static string LookupCommandName(Guid commandId, bool englishName)
         {
             var c = s_registry.FirstOrDefault(x => x.Id == commandId);
@@ -123,7 +121,6 @@ namespace Rhino.Commands
 namespace Rhino.PlugIns
 {
     public enum LoadReturnCode { ErrorNoDialog = -1, ErrorShowDialog = 0, Success = 1 }
-    public enum PlugInLoadTime { Disabled = 0, AtStartup = 1, WhenNeeded = 2, WhenNeededIgnoreDockingBars = 6, WhenNeededOrOptionsDialog = 10, WhenNeededOrTabbedDockBar = 18 }
     public enum DescriptionType { Organization = 0, Address = 1, Country = 2, Phone = 3, WebSite = 4, Email = 5, UpdateUrl = 6, Fax = 7, Icon = 8 }
 
     [AttributeUsage(AttributeTargets.Assembly, AllowMultiple = true)]
@@ -168,8 +165,6 @@ namespace Rhino.PlugIns
                 return dir;
             }
         }
-        public string SettingsDirectory => SettingsDirectoryAllUsers;
-        public virtual PlugInLoadTime LoadTime => PlugInLoadTime.WhenNeeded;
 
         public Command[] GetCommands() => Command.s_registry.Where(c => c.PlugIn == this).ToArray();
 
@@ -210,9 +205,6 @@ namespace Rhino.Display
         public void DrawBrepWires(Brep brep, Color color, int wireDensity) => Add("brep wires", brep.BoxPoints());
         public void DrawMeshShaded(Mesh mesh, DisplayMaterial material) => Add("mesh", mesh.m_v);
         public void DrawMeshWires(Mesh mesh, Color color) => Add("mesh wires", mesh.m_v);
-        public void DrawSurface(Surface surface, Color wireColor, int wireDensity) => Add("surface", surface.BoxPoints());
-        public void DrawPointCloud(PointCloud cloud, float size, Color color) => Add("points", cloud.m_points);
-        public void DrawTextDot(TextDot dot, Color fillColor, Color textColor, Color borderColor) => Add("dot", new[] { dot.Point });
     }
 
     public class DrawEventArgs : EventArgs
@@ -260,14 +252,7 @@ namespace Rhino.Display
         public DisplayMaterial(Color diffuse) { Diffuse = diffuse; }
         public DisplayMaterial(Color diffuse, double transparency) { Diffuse = diffuse; Transparency = transparency; }
         public Color Diffuse { get; set; } = Color.White;
-        public Color Specular { get; set; } = Color.White;
-        public Color Ambient { get; set; } = Color.Black;
-        public Color Emission { get; set; } = Color.Black;
-        public double Shine { get; set; } = 0.5;
         public double Transparency { get; set; }
-        public bool IsTwoSided { get; set; }
-        public Color BackDiffuse { get; set; } = Color.White;
-        public double BackTransparency { get; set; }
     }
 
     public class RhinoViewport
@@ -275,9 +260,7 @@ namespace Rhino.Display
         internal RhinoViewport() { }
         public string Name { get; internal set; } = "Perspective";
         public bool IsParallelProjection { get; private set; }
-        public bool IsPerspectiveProjection => !IsParallelProjection;
         public bool ChangeToParallelProjection(bool symmetricFrustum) { IsParallelProjection = true; return true; }
-        public bool ChangeToPerspectiveProjection(bool symmetricFrustum, double lensLength) { IsParallelProjection = false; return true; }
     }
 
     public class RhinoView
@@ -287,7 +270,6 @@ namespace Rhino.Display
         internal RhinoView(RhinoDoc doc) { m_doc = doc; ActiveViewport = new RhinoViewport(); }
         public RhinoDoc Document => m_doc;
         public RhinoViewport ActiveViewport { get; }
-        public RhinoViewport MainViewport => ActiveViewport;
         /// <summary>What the last redraw drew: the kinds and the box of the conduits' drawing.</summary>
         internal List<(string kind, BoundingBox box)> LastFrame { get; private set; } = new List<(string, BoundingBox)>();
 
@@ -313,7 +295,6 @@ namespace Rhino.ApplicationSettings
     {
         public static Color FeedbackColor { get; set; } = Color.Black;
         public static Color TrackingColor { get; set; } = Color.White;
-        public static Color SelectedObjectColor { get; set; } = Color.Yellow;
         public static Color WorldCoordIconXAxisColor { get; set; } = Color.FromArgb(150, 0, 0);
         public static Color WorldCoordIconYAxisColor { get; set; } = Color.FromArgb(0, 150, 0);
         public static Color WorldCoordIconZAxisColor { get; set; } = Color.FromArgb(0, 0, 150);
