@@ -86,7 +86,6 @@ namespace Autodesk.AutoCAD.DatabaseServices
         public double Radius { get => radius; set => Set(ref radius, value); }
         public double StartAngle { get => startAngle; set => Set(ref startAngle, Geo.Norm(value)); }
         public double EndAngle { get => endAngle; set => Set(ref endAngle, Geo.Norm(value)); }
-        public double TotalAngle { get { double s = Sweep; return s; } }
         public double Length => radius * Sweep;
         public Vector3d Normal { get => normal; set => Set(ref normal, value); }
         public double Thickness { get => thickness; set => Set(ref thickness, value); }
@@ -171,7 +170,6 @@ namespace Autodesk.AutoCAD.DatabaseServices
         public Point3d Center { get => center; set => Set(ref center, value); }
         public double Radius { get => radius; set => Set(ref radius, value); }
         public double Diameter { get => 2 * radius; set => Set(ref radius, value / 2); }
-        public double Circumference { get => 2 * Math.PI * radius; set => Set(ref radius, value / (2 * Math.PI)); }
         public Vector3d Normal { get => normal; set => Set(ref normal, value); }
         public double Thickness { get => thickness; set => Set(ref thickness, value); }
         public override double Area => Math.PI * radius * radius;
@@ -294,7 +292,6 @@ namespace Autodesk.AutoCAD.DatabaseServices
 
         public Point3d BasePoint { get => basePoint; set => Set(ref basePoint, value); }
         public Vector3d UnitDir { get => unitDir; set => Set(ref unitDir, value.GetNormal()); }
-        public Point3d SecondPoint { get => basePoint + unitDir; set => Set(ref unitDir, (value - basePoint).GetNormal()); }
 
         internal override List<Seg> Segs() => new List<Seg> { Seg.Line(basePoint, basePoint + unitDir * Reach) };
         internal override double ParamOf(int seg, double fraction) => fraction * Reach;
@@ -340,7 +337,6 @@ namespace Autodesk.AutoCAD.DatabaseServices
         public bool Plinegen { get => plinegen; set => Set(ref plinegen, value); }
         public double Length => CurveLength;
         public bool IsOnlyLines { get { foreach (var v in vertices) if (v.Bulge != 0) return false; return true; } }
-        public bool HasBulges => !IsOnlyLines;
 
         public double ConstantWidth
         {
@@ -365,23 +361,11 @@ namespace Autodesk.AutoCAD.DatabaseServices
             vertices.Insert(index, new PolyVertex { Pt = pt, Bulge = bulge, StartWidth = startWidth, EndWidth = endWidth });
         }
 
-        public void RemoveVertexAt(int index)
-        {
-            AssertWriteEnabled();
-            CheckIndex(index, vertices.Count - 1);
-            vertices.RemoveAt(index);
-        }
-
         public Point2d GetPoint2dAt(int index) { CheckIndex(index, vertices.Count - 1); return vertices[index].Pt; }
         public Point3d GetPoint3dAt(int value) { var p = GetPoint2dAt(value); return new Point3d(p.X, p.Y, elevation); }
         public double GetBulgeAt(int index) { CheckIndex(index, vertices.Count - 1); return vertices[index].Bulge; }
-        public double GetStartWidthAt(int index) { CheckIndex(index, vertices.Count - 1); return vertices[index].StartWidth; }
-        public double GetEndWidthAt(int index) { CheckIndex(index, vertices.Count - 1); return vertices[index].EndWidth; }
 
         public void SetPointAt(int index, Point2d pt) => Change(index, v => { v.Pt = pt; return v; });
-        public void SetBulgeAt(int index, double bulge) => Change(index, v => { v.Bulge = bulge; return v; });
-        public void SetStartWidthAt(int index, double startWidth) => Change(index, v => { v.StartWidth = startWidth; return v; });
-        public void SetEndWidthAt(int index, double endWidth) => Change(index, v => { v.EndWidth = endWidth; return v; });
 
         private void Change(int index, Func<PolyVertex, PolyVertex> f)
         {
@@ -417,26 +401,12 @@ namespace Autodesk.AutoCAD.DatabaseServices
             return new LineSegment3d(s.P0, s.P1);
         }
 
-        public LineSegment2d GetLineSegment2dAt(int index)
-        {
-            var l = GetLineSegmentAt(index);
-            return new LineSegment2d(new Point2d(l.StartPoint.X, l.StartPoint.Y), new Point2d(l.EndPoint.X, l.EndPoint.Y));
-        }
-
         public CircularArc3d GetArcSegmentAt(int index)
         {
             if (GetSegmentType(index) != SegmentType.Arc) throw new Runtime.Exception(ErrorStatus.InvalidIndex);
             var s = SegAt(index);
             var mid = s.At(0.5);
             return new CircularArc3d(s.P0, mid, s.P1);
-        }
-
-        public CircularArc2d GetArcSegment2dAt(int index)
-        {
-            if (GetSegmentType(index) != SegmentType.Arc) throw new Runtime.Exception(ErrorStatus.InvalidIndex);
-            var s = SegAt(index);
-            var mid = s.At(0.5);
-            return new CircularArc2d(new Point2d(s.P0.X, s.P0.Y), new Point2d(mid.X, mid.Y), new Point2d(s.P1.X, s.P1.Y));
         }
 
         internal override List<Seg> Segs()
