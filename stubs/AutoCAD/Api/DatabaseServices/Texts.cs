@@ -73,7 +73,6 @@ namespace Autodesk.AutoCAD.DatabaseServices
         internal AttachmentPoint justify = AttachmentPoint.BaseLeft;
         internal long textStyle;
         internal Vector3d normal = Vector3d.ZAxis;
-        internal bool mirroredInX, mirroredInY;
 
         public DBText() { }
 
@@ -98,9 +97,6 @@ namespace Autodesk.AutoCAD.DatabaseServices
         public double Thickness { get => thickness; set => Set(ref thickness, value); }
         public string TextString { get => textString; set => Set(ref textString, value ?? ""); }
         public Vector3d Normal { get => normal; set => Set(ref normal, value); }
-        public bool IsMirroredInX { get => mirroredInX; set => Set(ref mirroredInX, value); }
-        public bool IsMirroredInY { get => mirroredInY; set => Set(ref mirroredInY, value); }
-        public bool IsDefaultAlignment => justify == AttachmentPoint.BaseLeft;
 
         public AttachmentPoint Justify { get => justify; set => Set(ref justify, value); }
 
@@ -153,12 +149,6 @@ namespace Autodesk.AutoCAD.DatabaseServices
         }
 
         public string TextStyleName => (TextStyleId.Resolve() as TextStyleTableRecord)?.Name ?? "Standard";
-
-        public void AdjustAlignment(Database alignmentDatabase)
-        {
-            AssertWriteEnabled();
-            position = Position;
-        }
 
         internal double Width => TextBox.Width(textString, height, widthFactor);
 
@@ -353,8 +343,6 @@ namespace Autodesk.AutoCAD.DatabaseServices
         public double ArrowSize { get => arrowSize; set => Set(ref arrowSize, value); }
         public double DoglegLength { get => doglegLength; set => Set(ref doglegLength, value); }
         public double LandingGap { get => landingGap; set => Set(ref landingGap, value); }
-        public int LeaderCount => leaders;
-        public int LeaderLineCount => leaderLines.Count;
 
         public MText MText
         {
@@ -389,11 +377,8 @@ namespace Autodesk.AutoCAD.DatabaseServices
 
         public void AddFirstVertex(int leaderLineIndex, Point3d point) { AssertWriteEnabled(); LineAt(leaderLineIndex).Insert(0, point); }
         public void AddLastVertex(int leaderLineIndex, Point3d point) { AssertWriteEnabled(); LineAt(leaderLineIndex).Add(point); }
-        public Point3d GetFirstVertex(int leaderLineIndex) => LineAt(leaderLineIndex)[0];
-        public Point3d GetLastVertex(int leaderLineIndex) { var l = LineAt(leaderLineIndex); return l[l.Count - 1]; }
         public int VerticesCount(int leaderLineIndex) => LineAt(leaderLineIndex).Count;
         public Point3d GetVertex(int leaderLineIndex, int index) => LineAt(leaderLineIndex)[index];
-        public void SetVertex(int leaderLineIndex, int index, Point3d position) { AssertWriteEnabled(); LineAt(leaderLineIndex)[index] = position; }
 
         internal override List<Seg> OutlineSegs()
         {
