@@ -42,8 +42,6 @@ namespace Autodesk.AutoCAD.GraphicsInterface
         internal WorldDraw() { Geometry = new WorldGeometry(); }
 
         public WorldGeometry Geometry { get; }
-        public bool RegenAbort => false;
-        public bool IsDragging => true;
     }
 
     public enum TransientDrawingMode
@@ -66,8 +64,6 @@ namespace Autodesk.AutoCAD.GraphicsInterface
 
         public static TransientManager CurrentTransientManager => _current;
 
-        internal IReadOnlyList<Drawable> Transients => _transients;
-
         public bool AddTransient(Drawable drawable, TransientDrawingMode mode, int subDrawingMode, IntegerCollection viewportNumbers)
         {
             if (drawable == null || _transients.Contains(drawable)) return false;
@@ -76,9 +72,5 @@ namespace Autodesk.AutoCAD.GraphicsInterface
         }
 
         public bool EraseTransient(Drawable drawable, IntegerCollection viewportNumbers) => _transients.Remove(drawable);
-
-        public void EraseTransients(TransientDrawingMode mode, int subDrawingMode, IntegerCollection viewportNumbers) => _transients.Clear();
-
-        public void UpdateTransient(Drawable drawable, IntegerCollection viewportNumbers) { }
     }
 }
