@@ -22,6 +22,8 @@ namespace GARTATRO.Module.Cabinet
 
         public void Initialize()
         {
+            // Labels follow STRETCH, SCALE and text edits of the cabinets.
+            Drawings.AutoRefreshManager.StartListening();
         }
 
         public void Execute()

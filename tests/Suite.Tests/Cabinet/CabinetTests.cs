@@ -260,7 +260,8 @@ namespace Suite.Tests.Cabinet
         public void Editing_the_depth_in_a_cabinet_label_is_kept_by_the_auto_refresh()
         {
             AcadHost.Run("DG\n0,0\n");
-            GARTATRO.Module.Cabinet.Drawings.AutoRefreshManager.StartListening();
+            // The core starts every loaded module; the stand-in host cannot run it under Mono.
+            new GARTATRO.Module.Cabinet.CabinetPlugin().Initialize();
             ObjectId labelId = DrawKit.Each<DBText, ObjectId>(t => t.ObjectId).Single();
             // The label is edited as TEXTEDIT does; the refresh runs as the command ends.
             Autodesk.AutoCAD.Internal.Utils.AddCommand("TESTS", "TEXTEDIT", "TEXTEDIT", Autodesk.AutoCAD.Runtime.CommandFlags.Modal, () =>
