@@ -250,7 +250,7 @@ namespace GARTATRO.Module.Isometric.Drawings
                                 btr.AppendEntity(isoPl);
                                 tr.AddNewlyCreatedDBObject(isoPl, true);
                             }
-                            else if (bo is Curve lineCur)
+                            else if (bo is Line lineCur)
                             {
                                 // Straight lines only need their start and end points mapped.
                                 Point3d p1 = CalculateIsoPoint(lineCur.StartPoint, basePt, shiftedInsPt, mode, scale);

@@ -339,7 +339,7 @@ Friend Class wf_WrapConeTop_Preview
             ' The result list holds the bottom Plane at index 0 and the Mesh at index 1.
             Dim knownObjects As List(Of Object) = Await Threading.Tasks.Task.Run(Function() go_WrapConeTop.WrapConeTop_ExtractMesh(_WrapConeTop, MyPlugin.ToleranceMillimeters, MyPlugin.AngleToleranceDegrees))
 
-            If knownObjects IsNot Nothing AndAlso TypeOf knownObjects Is List(Of Object) Then
+            If knownObjects IsNot Nothing Then
 
                 '--- Set result
                 _WrapConeTop.Cache_BottomPlane = CType(knownObjects(0), Plane)
