@@ -89,6 +89,7 @@ Namespace drabeTia
                         If TypeOf iObjToDraw Is Guid Then
                             Dim iObjId As Guid = DirectCast(iObjToDraw, Guid)
                             Dim iRef = Rhino.RhinoDoc.ActiveDoc.Objects.FindGeometry(iObjId)
+                            If iRef Is Nothing Then Continue For
                             iObjToDraw = iRef.Duplicate
 
                         ElseIf iovDrawObjs.Item(i) Is Nothing = False AndAlso
