@@ -622,7 +622,7 @@ Module go_BottomFlow
       ' The widths of the edge outline are measured at the first and second division points.
       ' Dividing by a third of the length gives those points at about L/3 and 2L/3 from the start.
       Dim _TrimZones() As Double = {0, 0}
-      For _i As Integer = 1 To _Pts.Length - 1
+      For _i As Integer = 1 To Math.Min(_Pts.Length - 1, _TrimZones.Length)
 
         If Not _SrfExtSide.ClosestPoint(_Pts(_i), _U1, _V) Then Throw New Exception("601233dc-72fe-463e-81b2-85c0d81b9f82; Curve.ClosestPoints = False")
 
@@ -975,14 +975,14 @@ Module go_BottomFlow
         With _Strut0.ToBrep
 
           .Flip()
-          _Strut0 = .Faces.Item(0).DuplicateSurface
+          _Strut0 = .Faces.Item(0).DuplicateSurface.Reverse(0)
 
         End With
 
         With _SrfExtSide.ToBrep
 
           .Flip()
-          _SrfExtSide = .Faces.Item(0).DuplicateSurface
+          _SrfExtSide = .Faces.Item(0).DuplicateSurface.Reverse(0)
 
         End With
 

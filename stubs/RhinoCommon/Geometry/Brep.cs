@@ -429,13 +429,14 @@ namespace Rhino.Geometry
         internal NurbsSurface m_srf;
         internal Mesh m_trim;          // kept part of a trimmed face, null for an untrimmed face
         internal List<Curve> m_loops;  // boundary curves of a trimmed face, outer first
+        internal bool m_reversed;      // Flip reverses the face, not the surface it is based on
 
         internal BrepFace(Brep brep, NurbsSurface srf, Mesh trim, List<Curve> loops) { m_brep = brep; m_srf = srf; m_trim = trim; m_loops = loops; }
         internal override NurbsSurface Nurbs => m_srf;
         public Brep Brep => m_brep;
         public int FaceIndex => m_brep.m_faces.IndexOf(this);
         public bool IsTrimmed => m_trim != null;
-        public Surface DuplicateSurface() => m_srf.Copy();
+        public Surface DuplicateSurface() { var s = m_srf.Copy(); if (m_reversed) s.ReverseDirection(0); return s; }
         public Brep DuplicateFace(bool duplicateMeshes) => Brep.CreateFromSurface(this);
         public BrepLoopList Loops
         {
@@ -450,7 +451,7 @@ namespace Rhino.Geometry
         public override bool Transform(Transform xform) => false;
         internal override IEnumerable<Point3d> BoxPoints() => Tessellate(4).m_v;
 
-        internal void FlipInPlace() { m_srf.ReverseDirection(0); m_trim?.Flip(); }
+        internal void FlipInPlace() { m_srf.ReverseDirection(0); m_trim?.Flip(); m_reversed = !m_reversed; }
 
         /// <summary>Untrimmed: the four sides of the parameter rectangle (degenerate sides left out). Trimmed: the loops, or the mesh boundary.</summary>
         internal List<Curve> BoundaryCurves()
