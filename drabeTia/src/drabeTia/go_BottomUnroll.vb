@@ -171,6 +171,8 @@ Quit:
             'ObjsToMorph_Select is modeless so that the user can manipulate the model view without having to close the dialog.
             ldDialog.BottomUnroll.ObjsToMorph_Select(RunMode.Interactive, iovErrorDescription)
           Case Else
+            ' A pick error left in the description is not raised on a cancel.
+            iovErrorDescription = Nothing
             Return Result.Cancel
         End Select
 
@@ -209,7 +211,7 @@ Quit:
     Dim ldCrvs As Curve()
     Dim ldDir1 As Vector3d
     Dim ldFootDir As eFootDirection
-    Dim ldMorph As SporphSpaceMorph
+    Dim ldMorph As SporphSpaceMorph = Nothing
     Dim ldObject As RhinoObject       'Rhino object
     Dim ldPla As Plane
     Dim ldPlaClean As Plane
@@ -400,6 +402,8 @@ Quit:
     Catch ex As Exception
       iovErrorDescription = ex.Message
       Return Result.Failure
+    Finally
+      If ldMorph IsNot Nothing Then ldMorph.Dispose()
     End Try
 
   End Function
