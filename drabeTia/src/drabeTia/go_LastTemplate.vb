@@ -149,6 +149,7 @@ Friend Module go_LastTemplate
   Friend Function go_LastTemplate_ImportTemplate(ByVal ivCP As obj_LastTemplate, ByRef iovUserError As String) As String
     'iovUserError must contain a user friendly message
     Dim sRes As String = Nothing
+    Dim iUndoRec As UInteger = 0
     Try
       _LastTemplateContinue = New LastTemplateContinue
       _LastTemplateContinue.LastTemplate = New obj_LastTemplate(ivCP)
@@ -166,7 +167,7 @@ Friend Module go_LastTemplate
       ' record started here.
       RhinoDoc.ActiveDoc.EndUndoRecord(RhinoDoc.ActiveDoc.CurrentUndoRecordSerialNumber)
       RhinoDoc.ActiveDoc.ClearUndoRecords(RhinoDoc.ActiveDoc.CurrentUndoRecordSerialNumber, True)
-      Dim iUndoRec As UInteger = RhinoDoc.ActiveDoc.BeginUndoRecord("Import")
+      iUndoRec = RhinoDoc.ActiveDoc.BeginUndoRecord("Import")
 
       ' Layers present before the import; any layer not in this list was brought in by the
       ' template.
@@ -230,6 +231,11 @@ Friend Module go_LastTemplate
       RhinoDoc.ActiveDoc.ClearUndoRecords(iUndoRec, True)
     Catch ex As Exception
       MyPlugin.LogEvent(ex.Message, "go_LastTemplate_ImportTemplate")
+      If iUndoRec <> 0 Then
+        RhinoDoc.ActiveDoc.EndUndoRecord(iUndoRec)
+        RhinoDoc.ActiveDoc.Undo()
+        RhinoDoc.ActiveDoc.ClearUndoRecords(iUndoRec, True)
+      End If
       If String.IsNullOrWhiteSpace(sRes) Then sRes = MyPlugin.d.Get("Unable to execute the command")
     End Try
     ' Redraw is enabled again on both success and failure.
@@ -514,7 +520,11 @@ Friend Module go_LastTemplate
                   Dim tLayer As Layer
                   '1. Check if need to create it
                   iLayerIndex = exLayer.IndexOf(_LastTemplateContinue.TemplateLayers, sPath)
-                  tLayer = Rhino.Runtime.CommonObject.FromJSON(_LastTemplateContinue.TemplateLayers(iLayerIndex).JSON)
+                  If iLayerIndex < 0 Then
+                    tLayer = New Layer With {.Name = iFullPathElement(k), .ParentLayerId = iParentId}
+                  Else
+                    tLayer = Rhino.Runtime.CommonObject.FromJSON(_LastTemplateContinue.TemplateLayers(iLayerIndex).JSON)
+                  End If
                   iLayerIndex = RhinoDoc.ActiveDoc.Layers.Add(tLayer)
                   tLayer = RhinoDoc.ActiveDoc.Layers(iLayerIndex)
                   tLayer.ParentLayerId = iParentId
