@@ -77,6 +77,9 @@ Module go_ProductionHub
 
             Catch ex As Exception
 
+                MyPlugin.LogEvent(ex.Message, NameOf(cmd_OLP))
+                Rhino.RhinoApp.WriteLine(ErrMsg)
+
             End Try
 
             ' Disposal sits after the inner Try so it runs whether or not the prompt threw.
