@@ -66,25 +66,25 @@ Partial Module go_ROpsInsertHelicoids
       End If
 
       'Save the file:
-      Dim dia As New SaveFileDialog
-      If lorCP.OutputFile IsNot Nothing Then
-        dia.InitialDirectory = lorCP.OutputFile.DirectoryName
-      End If
-      If Not String.IsNullOrEmpty(RhinoDoc.ActiveDoc.Path) Then
-        Dim fiRH As New IO.FileInfo(RhinoDoc.ActiveDoc.Path)
-        ' Removes the extension so the proposed name follows the document, e.g. "part.3dm" gives
-        ' "part".
-        Dim strFile As String = fiRH.Name.Substring(0, fiRH.Name.Length - fiRH.Extension.Length)
-        dia.FileName = strFile
-      End If
-      Dim strFilter As String = "Screw Numeric Command (*.snc)|*.snc"
-      strFilter &= "|All files (*.*)|*.*"
+      Using dia As New SaveFileDialog
+        If lorCP.OutputFile IsNot Nothing Then
+          dia.InitialDirectory = lorCP.OutputFile.DirectoryName
+        End If
+        If Not String.IsNullOrEmpty(RhinoDoc.ActiveDoc.Path) Then
+          Dim fiRH As New IO.FileInfo(RhinoDoc.ActiveDoc.Path)
+          ' Removes the extension so the proposed name follows the document, e.g. "part.3dm" gives
+          ' "part".
+          Dim strFile As String = fiRH.Name.Substring(0, fiRH.Name.Length - fiRH.Extension.Length)
+          dia.FileName = strFile
+        End If
+        Dim strFilter As String = "Screw Numeric Command (*.snc)|*.snc"
+        strFilter &= "|All files (*.*)|*.*"
 
-      dia.Filter = strFilter
-      dia.FilterIndex = 0
-      If dia.ShowDialog(MyPlugin.RhinoWindow) <> DialogResult.OK Then GoTo Exit_Function
-      lorCP.OutputFile = New IO.FileInfo(dia.FileName)
-      dia.Dispose()
+        dia.Filter = strFilter
+        dia.FilterIndex = 0
+        If dia.ShowDialog(MyPlugin.RhinoWindow) <> DialogResult.OK Then GoTo Exit_Function
+        lorCP.OutputFile = New IO.FileInfo(dia.FileName)
+      End Using
 
       ' Checked after OutputFile is set, because the file is part of the task being validated.
       If lorCP Is Nothing OrElse Not lorCP.IsValid(0.01, True) Then
@@ -131,8 +131,6 @@ Exit_Function:
 
       'Create the dialog window.
       dia = New wf_ScrewTask(iovCP, ivScrewDevices)
-
-      Stop
 
       'Display the dialog, note that this function halts until the Rhinoceros does not receive the input.
       Do While True
