@@ -62,7 +62,7 @@ Public Module md_Plugin
             Return LoadReturnCode.Success
 
         Catch ex As Exception
-            Declares.MyPlugin.LogEvent(ex.Message, "OnLoad")
+            Declares.MyPlugin?.LogEvent(ex.Message, "OnLoad")
             errorMessage = ex.Message
             Return LoadReturnCode.ErrorShowDialog
         End Try
