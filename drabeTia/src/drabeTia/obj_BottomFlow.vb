@@ -675,6 +675,24 @@ Friend Class obj_BottomFlow
 
                     Continue Do
 
+                ElseIf go_res = GetResult.Number Then
+
+                    Dim tmpInteger As Integer
+                    If IntegerTryParse(CStr(go.Number), tmpInteger) Then
+
+                        If tmpInteger >= _VPoints_MinValue Then
+
+                            _VPoints_OptInteger.CurrentValue = tmpInteger
+
+                            Me._ControlPoints = tmpInteger
+                        Else
+                            RhinoApp.WriteLine(String.Format(Declares.MyPlugin.d.Get("Number must be bigger than or equal to {0}"), _VPoints_MinValue))
+                        End If
+
+                    End If
+
+                    Continue Do
+
                 End If
 
                 Exit Do
