@@ -104,7 +104,7 @@ Friend Class obj_Data : Implements IDisposable
     Try
       ToDefault(Me)
 
-      If Me._Version.Major <= 5 Then
+      If Me._Version Is Nothing OrElse Me._Version.Major <= 5 Then
         strError = Nothing
       Else
         Throw New NotImplementedException
@@ -337,6 +337,7 @@ Friend Class obj_LastPartList : Implements IDisposable
       For i As Integer = 0 To ivItems.Count - 1
         ' Unlike Add, items are appended without the duplicate check.
         _objlist.Add(ivItems(i))
+        intAdded += 1
       Next
 
     Catch ex As Exception
@@ -350,6 +351,7 @@ Friend Class obj_LastPartList : Implements IDisposable
 
       For i As Integer = 0 To ivItems.Count - 1
         _objlist.Add(ivItems(i))
+        intAdded += 1
       Next
 
     Catch ex As Exception
