@@ -209,6 +209,9 @@ Friend Class obj_LastPartItem
                 If Not Global.[lib].net.lib_Parse.GuidTryParse(ioxNode.Element("Id")?.Value?.Trim(), item.Id) Then GoTo errExit
                 item.Name = ioxNode.Element("Name")?.Value?.Trim()
                 If String.IsNullOrWhiteSpace(item.Name) Then GoTo errExit
+                Global.[lib].net.lib_Parse.GuidTryParse(ioxNode.Element("Part")?.Value?.Trim(), item.Part)
+                item.Objects = Global.[lib].net.lib_Convert.ToGuidList(ioxNode.Element("Objects")?.Value)
+                Global.[lib].net.lib_Parse.GuidTryParse(ioxNode.Element("Stock")?.Value?.Trim(), item.Stock)
                 If Not item.IsValid() Then GoTo errExit
                 Return True
 
