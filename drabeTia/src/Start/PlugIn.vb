@@ -9,7 +9,7 @@ Imports Rhino.PlugIns
 <Assembly: AssemblyVersion("5.0.0.0")>
 <Assembly: AssemblyFileVersion("5.0.0.0")>
 <Assembly: Guid("6f0b6c56-43a1-4e0a-9a7e-2f3a8c1d5b10")>
-<Assembly: PlugInDescription(DescriptionType.Address, "drabeTia")>
+<Assembly: PlugInDescription(DescriptionType.Organization, "drabeTia")>
 <Assembly: System.Runtime.CompilerServices.InternalsVisibleTo("Plugin.Tests")>
 
 Namespace drabeTia

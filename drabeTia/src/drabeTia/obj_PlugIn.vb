@@ -461,7 +461,7 @@ Fatal:      LoadCode = eLoadCode.Error
 #Region "Shared"
 
         Private Function Organization() As String
-            Return _PlugIn.Assembly.GetCustomAttributes(Of PlugInDescriptionAttribute)().FirstOrDefault(Function(a) a.DescriptionType = DescriptionType.Address).Value
+            Return _PlugIn.Assembly.GetCustomAttributes(Of PlugInDescriptionAttribute)().FirstOrDefault(Function(a) a.DescriptionType = DescriptionType.Organization).Value
         End Function
 
         Private Function Copyright() As String
@@ -571,7 +571,7 @@ Fatal:      LoadCode = eLoadCode.Error
 
                             ' Example: with UpdateTimeSpan_Days = 15, a LastCheck 14.9 days old
                             ' returns without downloading, while at 15.0 days it downloads again.
-                            Dim doUpdate As Boolean = (DateTime.Now - manifestCreated).TotalDays >= UpdateTimeSpan_Days
+                            Dim doUpdate As Boolean = (DateTime.UtcNow - manifestCreated).TotalDays >= UpdateTimeSpan_Days
                             If Not doUpdate Then Return True
                         End If
                     Catch
