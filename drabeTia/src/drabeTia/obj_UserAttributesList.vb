@@ -314,9 +314,9 @@ exit_sub:
             If userStrings IsNot Nothing AndAlso userStrings.Count > 0 Then
                 For i = 0 To userStrings.Count - 1
                     Dim key As String = userStrings.GetKey(i)
-                    If Not ("-_.0123456789abcdefghijklmnopqrstuvwxyz[]".Contains(key.ToLower)) Then
+                    If Not String.IsNullOrEmpty(key) Then
                         Dim values As String() = userStrings.GetValues(i)
-                        If Not ("!#$%&'()*+,-./0123456789:;<=>?@abcdefghijklmnopqrstuvwxyz[\]^_`{|}~".Contains(values(0).ToLower)) Then
+                        If values(0) IsNot Nothing Then
                             Dim newItem As New [lib].net.obj_RuntimeVariableItem(key, values(0), False)
                             output.Add(newItem)
                         End If
