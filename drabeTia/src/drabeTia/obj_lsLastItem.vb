@@ -288,7 +288,7 @@ Namespace drabeTia
                         If Not [lib].net.lib_Parse.GuidTryParse(s, item.Last) Then GoTo errExit
 
                         ' Cleared first so that only the XML decides Objects.
-                        item.Objects = Nothing
+                        item.Objects = New List(Of Guid)
                         s = iClassNode.Element(NameOf(Objects))?.Value?.Trim
                         If Not String.IsNullOrWhiteSpace(s) Then
                             item.Objects = [lib].net.lib_Convert.ToGuidList(s)
