@@ -415,7 +415,7 @@ Finally_Exit:
             MyPlugin.LogEvent(ex.Message, "Objects_Objects_MouseHover")
         End Try
     End Sub
-    Private Sub Objects_MouseLeave(sender As Object, e As EventArgs) Handles pbObjects_Last.MouseLeave, lbObjects_Last.MouseLeave
+    Private Sub Objects_MouseLeave(sender As Object, e As EventArgs) Handles pbObjects_Last.MouseLeave, lbObjects_Last.MouseLeave, pbObjects_Objects.MouseLeave, lbObjects_Objects.MouseLeave
         ClearPreview()
     End Sub
     Private Sub ClearPreview()
