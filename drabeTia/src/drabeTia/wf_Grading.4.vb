@@ -583,28 +583,32 @@ ExitSub:
             End If
 
             If iDialogResult = System.Windows.Forms.DialogResult.OK Then
-                ' The old file is removed first, because a changed name gives a different file. If
-                ' it cannot be removed, the save is abandoned.
-                If iItem_Original.FilePath IsNot Nothing AndAlso iItem_Original.FilePath.Exists Then
-                    If Not DeleteFile(iItem_Original.FilePath) Then
-                        GoTo ExitSub
-                    End If
-                End If
-
                 Dim iNewFile As IO.FileInfo
                 ' The file name is built from the entry name, so an existing file with the same
                 ' name in the library is deleted and replaced.
                 iNewFile = New IO.FileInfo(Me._Grading.LibraryPath & "\" & iItem.Name & obj_GradingSystemItem.FileExtension)
-                If Not DeleteFile(iNewFile) Then
-                    GoTo ExitSub
-                End If
 
+                ' The entry is written to a temporary file first, so the old file stays until the
+                ' new data is on disk.
+                Dim iTempFile As New IO.FileInfo(iNewFile.FullName & ".tmp")
                 Dim iStr As String
                 ' WriteTextFile reports failure as a message string; empty or whitespace means the
                 ' file was written.
-                iStr = [lib].net.lib_FileIO.WriteTextFile(iItem.ToXML(6), iNewFile.FullName())
+                iStr = [lib].net.lib_FileIO.WriteTextFile(iItem.ToXML(6), iTempFile.FullName())
                 If Not String.IsNullOrWhiteSpace(iStr) Then
                     Throw New Exception(iStr)
+                End If
+
+                If Not DeleteFile(iNewFile) Then
+                    iTempFile.Delete()
+                    GoTo ExitSub
+                End If
+                iTempFile.MoveTo(iNewFile.FullName)
+
+                ' The old file is removed last, because a changed name gives a different file.
+                If iItem_Original.FilePath IsNot Nothing AndAlso iItem_Original.FilePath.Exists AndAlso
+                   Not String.Equals(iItem_Original.FilePath.FullName, iNewFile.FullName, StringComparison.OrdinalIgnoreCase) Then
+                    DeleteFile(iItem_Original.FilePath)
                 End If
 
                 ' The written file is read back, so the list holds what is actually on disk,
