@@ -663,7 +663,7 @@ Friend Class wf_LastTemplate
           Me.BringToFront()
         End If
         ' The thumbnail follows the cursor.
-        _ThumbnailDialog.Location = Me.PointToScreen(New System.Drawing.Point(e.X, e.Y))
+        _ThumbnailDialog.Location = tvTemplates.PointToScreen(New System.Drawing.Point(e.X, e.Y))
       End If
 
     Catch ex As Exception
