@@ -458,8 +458,9 @@ Friend Class wf_LastTemplate_Worker
 
   Private Sub TaskManager(sender As Object, e As System.Timers.ElapsedEventArgs)
     ' System.Timers.Timer raises Elapsed on the thread pool, so it is paused while one batch runs
-    ' to keep batches from overlapping; re-enabled at the end.
-    Me._TaskManagerTimer.Enabled = False
+    ' to keep batches from overlapping; re-enabled at the end unless the form has released it.
+    Dim ivTimer As System.Timers.Timer = DirectCast(sender, System.Timers.Timer)
+    ivTimer.Enabled = False
     Try
       ' Get data from queue
       Dim ivReports As New List(Of obj_String_AsyncReport_Info)
@@ -486,7 +487,10 @@ Friend Class wf_LastTemplate_Worker
       MyPlugin.LogEvent(ex.Message, "TaskManager")
     End Try
 
-    Me._TaskManagerTimer.Enabled = True
+    Try
+      If ivTimer Is Me._TaskManagerTimer Then ivTimer.Enabled = True
+    Catch ex As ObjectDisposedException
+    End Try
   End Sub
 
 
