@@ -663,7 +663,7 @@ Friend Class wf_OptimizeStock
                     _ThumbnailDialog.Show(Me)
                     Me.BringToFront()
                 End If
-                _ThumbnailDialog.Location = Me.PointToScreen(New Point(e.X, e.Y))
+                _ThumbnailDialog.Location = lvStocks.PointToScreen(New Point(e.X, e.Y))
             End If
 
 
@@ -720,17 +720,18 @@ Friend Class wf_OptimizeStock
 
     Private Sub tsStocks_Browse_Click(sender As Object, e As EventArgs) Handles tsStocks_Browse.Click
         Try
-            Dim fbdlg As New FolderBrowserDialog With {
+            Using fbdlg As New FolderBrowserDialog With {
                 .Description = MyPlugin.d.Get("Select stock library")
             }
-            Dim diag As DialogResult = fbdlg.ShowDialog(_Win32Handle)
-            If diag = Windows.Forms.DialogResult.OK Then
-                _OptimizeStock.LibraryPath = fbdlg.SelectedPath
-                ' Enabled before PerformClick, because the Refresh handler exits when the button
-                ' is disabled.
-                tsStocks_Refresh.Enabled = True
-                tsStocks_Refresh.PerformClick()
-            End If
+                Dim diag As DialogResult = fbdlg.ShowDialog(_Win32Handle)
+                If diag = Windows.Forms.DialogResult.OK Then
+                    _OptimizeStock.LibraryPath = fbdlg.SelectedPath
+                    ' Enabled before PerformClick, because the Refresh handler exits when the button
+                    ' is disabled.
+                    tsStocks_Refresh.Enabled = True
+                    tsStocks_Refresh.PerformClick()
+                End If
+            End Using
 
         Catch ex As Exception
             MyPlugin.LogEvent(ex.Message, NameOf(tsStocks_Browse_Click))
@@ -1046,21 +1047,28 @@ Friend Class wf_OptimizeStock
             If _Dialog_EditStock.DialogResult = Windows.Forms.DialogResult.OK Then
                 Dim locFileOG As FileInfo = Nothing
 
+                Dim locFile As New FileInfo(_OptimizeStock.LibraryPath & "\" & _Dialog_EditStock.Stock.Name & ".xml")
+                ' The stock is written to a temporary file beside it first, so a failed write
+                ' leaves the existing files in place.
+                Dim locFileTmp As New FileInfo(locFile.FullName & ".tmp")
+                Dim sErr As String = lib_FileIO.WriteTextFile(_Dialog_EditStock.Stock.ToXML(MyPlugin.ToleranceMillimetersResolution), locFileTmp.FullName)
+                If Not String.IsNullOrWhiteSpace(sErr) Then Throw New Exception(sErr)
+
+                ' Clears any file already at the new name before moving the written file there.
+                ' If the user declines, nothing is moved.
+                If Not DeleteFile(locFile) Then
+                    locFileTmp.Delete()
+                    Exit Try
+                End If
+                locFileTmp.MoveTo(locFile.FullName)
+
                 ' The stock file is "<LibraryPath>\<Name>.xml". The file under the original name
-                ' is removed first, so a renamed stock leaves no old file behind. A new stock has
+                ' is removed last, so a renamed stock leaves no old file behind. A new stock has
                 ' an empty original name, so nothing is deleted.
                 If Not String.IsNullOrWhiteSpace(_Dialog_EditStock.Stock_Original.Name) Then
                     locFileOG = New FileInfo(_OptimizeStock.LibraryPath & "\" & _Dialog_EditStock.Stock_Original.Name & ".xml")
-                    If Not DeleteFile(locFileOG) Then Exit Try
+                    If Not String.Equals(locFileOG.FullName, locFile.FullName, StringComparison.OrdinalIgnoreCase) Then DeleteFile(locFileOG)
                 End If
-
-                Dim locFile As New FileInfo(_OptimizeStock.LibraryPath & "\" & _Dialog_EditStock.Stock.Name & ".xml")
-                ' Clears any file already at the new name before writing. If the user declines,
-                ' nothing is written.
-                If Not DeleteFile(locFile) Then Exit Try
-
-                Dim sErr As String = lib_FileIO.WriteTextFile(_Dialog_EditStock.Stock.ToXML(MyPlugin.ToleranceMillimetersResolution), locFile.FullName)
-                If Not String.IsNullOrWhiteSpace(sErr) Then Throw New Exception(sErr)
 
                 ' Re-read from disk, so the list shows exactly what was saved.
                 Dim locStock As obj_StockItem = obj_StockItem.ParseFile(locFile)
@@ -1092,10 +1100,11 @@ Friend Class wf_OptimizeStock
                 Menu_CheckData()
             End If
 
-            _Dialog_EditStock.Dispose()
-            _Dialog_EditStock = Nothing
         Catch ex As Exception
             MyPlugin.LogEvent(ex.Message, NameOf(EditStock_FormClosed))
+        Finally
+            _Dialog_EditStock.Dispose()
+            _Dialog_EditStock = Nothing
         End Try
 
         ' Shows the dialog again if it was hidden for a pick.
@@ -1110,8 +1119,8 @@ Friend Class wf_OptimizeStock
 
     ''' <summary>
     ''' Returns True when the file is absent or was deleted, and False for Nothing. Retry loops;
-    ''' Abort and Ignore return False. An exception from Delete, such as a locked file, returns
-    ''' False without a prompt.
+    ''' Abort and Ignore return False. A failed Delete, such as a locked file, shows the same
+    ''' prompt.
     ''' </summary>
     Private Function DeleteFile(ivFileInf As FileInfo) As Boolean
         Try
@@ -1119,7 +1128,10 @@ Friend Class wf_OptimizeStock
             ivFileInf.Refresh()
             Do While True
                 If ivFileInf.Exists Then
-                    ivFileInf.Delete()
+                    Try
+                        ivFileInf.Delete()
+                    Catch
+                    End Try
                     ivFileInf.Refresh()
                 End If
                 If ivFileInf.Exists Then
