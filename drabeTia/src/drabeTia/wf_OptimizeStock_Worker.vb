@@ -249,14 +249,14 @@ Friend Class wf_OptimizeStock_Worker
                 If iStocksIndex < 0 Then Continue For
 
                 ' ANY ITEM => Group avaiable?
-                Dim iGroupIndex As Integer = lib_Forms.ListView_GroupIndexOf(Me.lvStocks.Groups, pStocksLibrary.Item(iStocksIndex).Group, True)
+                Dim iGroupIndex As Integer = lib_Forms.ListView_GroupIndexOf(Me.lvStocks.Groups, Me._Stocks.Item(iStocksIndex).Group, True)
                 If iGroupIndex < 0 Then
                     ' ANY ITEM => No #Group avaiable
-                    Dim objGroup As New ListViewGroup(pStocksLibrary.Item(iStocksIndex).Group)
-                    objGroup.Tag = pStocksLibrary.Item(iStocksIndex).Group
+                    Dim objGroup As New ListViewGroup(Me._Stocks.Item(iStocksIndex).Group)
+                    objGroup.Tag = Me._Stocks.Item(iStocksIndex).Group
                     Me.lvStocks.Groups.Add(objGroup)
                 End If
-                Dim objListViewItem As ListViewItem = GetListViewItem(pStocksLibrary.Item(iStocksIndex))
+                Dim objListViewItem As ListViewItem = GetListViewItem(Me._Stocks.Item(iStocksIndex))
                 If objListViewItem IsNot Nothing Then
                     Me.lvStocks.Items.Add(objListViewItem)
                 End If
@@ -647,13 +647,13 @@ NoItem:
 
                     ' Drops any queued progress for this stock so the timer does not overwrite the
                     ' final result text with a stale progress value.
-                    Dim idxProgress As Integer = obj_String_AsyncReport_Info.IndexOf(iOptimizeStockResultList.Id.ToString, _ProgressQueue)
-                    If idxProgress >= 0 Then
-                        SyncLock _ProgressLocker
+                    SyncLock _ProgressLocker
+                        Dim idxProgress As Integer = obj_String_AsyncReport_Info.IndexOf(iOptimizeStockResultList.Id.ToString, _ProgressQueue)
+                        If idxProgress >= 0 Then
                             ' Remove item
                             _ProgressQueue.RemoveAt(idxProgress)
-                        End SyncLock
-                    End If
+                        End If
+                    End SyncLock
 
                     ' Update #ListViewItem
                     UpdateListViewItem(iOptimizeStockResultList)
@@ -716,9 +716,9 @@ NoItem:
     ''' </summary>
     Private Sub String_AsyncReport(ivReport As obj_String_AsyncReport_Info)
         Try
-            Dim idxProgress As Integer = obj_String_AsyncReport_Info.IndexOf(ivReport.Id, Me._ProgressQueue)
             Dim iArgs As New obj_String_AsyncReport_Info(ivReport)
             SyncLock _ProgressLocker
+                Dim idxProgress As Integer = obj_String_AsyncReport_Info.IndexOf(ivReport.Id, Me._ProgressQueue)
                 If idxProgress >= 0 Then
                     Me._ProgressQueue.Item(idxProgress) = iArgs
                 Else
@@ -733,8 +733,10 @@ NoItem:
     ''' On every timer tick, moves the queued progress reports from #ProgressQueue into the list view
     ''' </summary>
     Private Sub TaskManager(ByVal sender As Object, ByVal e As Timers.ElapsedEventArgs)
-        ' Re-enabled at the end, so the next tick counts from the end of this run.
-        Me._TaskManagerTimer.Enabled = False
+        ' Re-enabled at the end, so the next tick counts from the end of this run, unless the form
+        ' has released the timer meanwhile.
+        Dim ivTimer As Timers.Timer = DirectCast(sender, Timers.Timer)
+        ivTimer.Enabled = False
         Try
             Dim iProgressQueue As New List(Of obj_String_AsyncReport_Info)
             SyncLock _ProgressLocker
@@ -751,7 +753,10 @@ NoItem:
             MyPlugin.LogEvent(ex.Message, "TaskManager")
         End Try
 
-        Me._TaskManagerTimer.Enabled = True
+        Try
+            If ivTimer Is Me._TaskManagerTimer Then ivTimer.Enabled = True
+        Catch ex As ObjectDisposedException
+        End Try
     End Sub
 
 End Class
