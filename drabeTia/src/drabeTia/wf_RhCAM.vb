@@ -23,6 +23,7 @@ Partial Friend Class wf_RhCAM
             If ivRhCAM Is Nothing Then Throw New Exception($"Argument '{NameOf(ivRhCAM)}'=Nothing")
 
             _OwnerWindow = ivOwnerWindow
+            _RhCAM = ivRhCAM
             Me.Text = "Production setup"
             Dim lsFootSide() = System.Enum.GetNames(GetType([lib].rhino.net.eFootSide))
             ' Starts at 1, so the enum member with the lowest value is never offered; GetNames
