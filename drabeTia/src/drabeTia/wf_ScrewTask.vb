@@ -14,6 +14,7 @@ Friend Class wf_ScrewTask
     Private _Win32Handle As [lib].net.lib_Forms.IntPrtToIWin32Window
     Private _IconSize As Size
     Private _ToolStripIconSize As Size
+    Private _ItemFont As Font
     ''' <summary>
     ''' Starts True so events raised while the constructor fills the combo box and sets the numeric
     ''' limits do not run Menu_CheckData before the form is shown.
@@ -216,6 +217,11 @@ Friend Class wf_ScrewTask
         End Try
     End Sub
 
+    Private Sub Me_Disposed(sender As Object, e As EventArgs) Handles Me.Disposed
+        If _ItemFont IsNot Nothing Then _ItemFont.Dispose()
+        _ItemFont = Nothing
+    End Sub
+
     Private Sub Me_HelpRequested(sender As Object, hlpevent As HelpEventArgs) Handles Me.HelpRequested
         RequestHelp()
     End Sub
@@ -386,10 +392,12 @@ Friend Class wf_ScrewTask
 
             If item Is Nothing Then Return Nothing
 
+            If _ItemFont Is Nothing Then _ItemFont = New Font(Font, FontStyle.Regular)
+
             ' Screw name
             Dim _item As ListViewItem = New ListViewItem(item.Tool.ScrewName) With
                                             {
-                                                .Font = New Font(Font, FontStyle.Regular),
+                                                .Font = _ItemFont,
                                                 .Tag = item
                                             }
             ' Tool
@@ -742,6 +750,8 @@ Friend Class wf_ScrewTask
             ToolGroup_Edit(_ToolGroupItem, ivMenuPosition)
 
         Catch ex As Exception
+            ' Log
+            Declares.MyPlugin.LogEvent(ex.Message, NameOf(ToolGroup_Add))
         End Try
     End Sub
 
