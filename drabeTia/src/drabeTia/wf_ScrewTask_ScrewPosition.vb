@@ -127,6 +127,10 @@ Friend Class wf_ScrewTask_ScrewPosition
 
     Catch ex As Exception
       Declares.MyPlugin.LogEvent(ex.Message, NameOf(Menu_ShowData))
+      ' The fields do not hold the item's depths, so they are not copied into it here.
+      _IsUpdating = False
+      btOK.Enabled = False
+      Exit Sub
     End Try
 
     ' Cleared outside the Try, so a failed load does not block every later check.
