@@ -88,8 +88,7 @@ Partial Friend Class wf_SurfaceFromBottom_Preview
                 Me.Menu_ShowData()
                 Me.ExtractMeshAsync()
             Else
-                _OutputFlag = DialogResult.OK.ToString
-                Me.Menu_CheckData()
+                Me.Menu_ShowData()
             End If
         Catch ex As Exception
             MyPlugin.LogEvent(ex.Message, NameOf(Me_Shown))
@@ -270,30 +269,33 @@ Partial Friend Class wf_SurfaceFromBottom_Preview
             _PreviewCancellationToken.Dispose()
         End If
 
+        Dim oCancellationToken As System.Threading.CancellationTokenSource = Nothing
+
         Try
             _PreviewBrep = Nothing
 
             Cursor = Cursors.WaitCursor
             btPreview.Enabled = False
 
-            _PreviewCancellationToken = New System.Threading.CancellationTokenSource
-            Dim ct As System.Threading.CancellationToken = _PreviewCancellationToken.Token
-            Dim ivSurfaceFromBottom As obj_SurfaceFromBottom = _SurfaceFromBottom
+            oCancellationToken = New System.Threading.CancellationTokenSource
+            _PreviewCancellationToken = oCancellationToken
+            Dim ct As System.Threading.CancellationToken = oCancellationToken.Token
+            Dim ivSurfaceFromBottom As obj_SurfaceFromBottom = New obj_SurfaceFromBottom(_SurfaceFromBottom)
             Dim ivTolerance As Double = _SurfaceFromBottom.Tolerance
             Dim ivAngleTolerance As Double = MyPlugin.AngleToleranceDegrees
-            ' The task runs off the UI thread. Tolerance and angle tolerance are read before it
-            ' starts.
-            _PreviewBrep = Await System.Threading.Tasks.Task.Run(Function() go_SurfaceFromBottom.SurfaceFromBottom(ivSurfaceFromBottom, ivTolerance, ivAngleTolerance, _PreviewCancellationToken), ct)
+            ' The task runs off the UI thread on a copy of the values. Tolerance and angle tolerance
+            ' are read before it starts.
+            _PreviewBrep = Await System.Threading.Tasks.Task.Run(Function() go_SurfaceFromBottom.SurfaceFromBottom(ivSurfaceFromBottom, ivTolerance, ivAngleTolerance, oCancellationToken), ct)
             ' This snapshot of the values used for the preview is what Menu_CheckData compares
             ' against.
-            _PreviewSurfaceFromBottom = New obj_SurfaceFromBottom(_SurfaceFromBottom)
+            _PreviewSurfaceFromBottom = New obj_SurfaceFromBottom(ivSurfaceFromBottom)
         Catch ex As System.OperationCanceledException ' nothing to do
         Catch ex As Exception
             MyPlugin.LogEvent(ex.Message, NameOf(btPreview_Click))
         End Try
 
         ' Clearing the field after disposal keeps FormClosing from cancelling a disposed source.
-        If _PreviewCancellationToken IsNot Nothing Then
+        If _PreviewCancellationToken IsNot Nothing AndAlso _PreviewCancellationToken Is oCancellationToken Then
             _PreviewCancellationToken.Dispose()
             _PreviewCancellationToken = Nothing
         End If
