@@ -12,7 +12,11 @@ Friend Class wf_Thumbnail
         Try
 
             If ivPreview Is Nothing Then
-                If _Preview IsNot Nothing Then pbPreview.Image = Nothing
+                If _Preview IsNot Nothing Then
+                    Dim oldImage As Drawing.Image = pbPreview.Image
+                    pbPreview.Image = Nothing
+                    If oldImage IsNot Nothing Then oldImage.Dispose()
+                End If
                 _Preview = Nothing
                 Exit Sub
             End If
@@ -34,7 +38,11 @@ Friend Class wf_Thumbnail
                 End If
                 ' An unsupported extension or an empty preview leaves the previous image on
                 ' screen.
-                If bmp IsNot Nothing Then pbPreview.Image = bmp
+                If bmp IsNot Nothing Then
+                    Dim oldImage As Drawing.Image = pbPreview.Image
+                    pbPreview.Image = bmp
+                    If oldImage IsNot Nothing Then oldImage.Dispose()
+                End If
 
             End If
 
@@ -42,7 +50,8 @@ Friend Class wf_Thumbnail
             Exit Sub
 
         Catch ex As Exception
-            Debugger.Break()
+            If Debugger.IsAttached Then Debugger.Break()
+            Throw
         End Try
     End Sub
 
