@@ -264,6 +264,9 @@ Friend Class wf_VariableIncrements_Edit
           Me.lbProperties_Name.ForeColor = SystemColors.ControlText
           Me.Tip.SetToolTip(Me.lbProperties_Name, "")
         End If
+      Else
+        Me.lbProperties_Name.ForeColor = SystemColors.ControlText
+        Me.Tip.SetToolTip(Me.lbProperties_Name, "")
       End If
 
       'tbProperties_Group
