@@ -125,7 +125,7 @@ Friend Class wf_WrapConeTop_Preview
                 ExtractMeshAsync()
             Else
                 _OutputFlag = DialogResult.Cancel.ToString
-                Menu_CheckData()
+                Menu_ShowData()
             End If
         Catch ex As Exception
             MyPlugin.LogEvent(ex.Message, "Me_Shown")
@@ -292,6 +292,8 @@ Friend Class wf_WrapConeTop_Preview
             _PreviewCancellationToken.Dispose()
         End If
 
+        Dim previewCancellation As New Threading.CancellationTokenSource()
+
         Try
             _PreviewBrep = Nothing
 
@@ -300,19 +302,19 @@ Friend Class wf_WrapConeTop_Preview
 
             btPreview.Enabled = False
 
-            _PreviewCancellationToken = New Threading.CancellationTokenSource()
-            Dim cancellationToken As Threading.CancellationToken = _PreviewCancellationToken.Token
+            _PreviewCancellationToken = previewCancellation
+            Dim cancellationToken As Threading.CancellationToken = previewCancellation.Token
 
             '--- Preview in async
-            Dim previewSource As obj_WrapConeTop = _WrapConeTop
+            Dim previewSource As obj_WrapConeTop = New obj_WrapConeTop(_WrapConeTop)
             Dim previewTolerance As Double = _WrapConeTop.Tolerance
             Dim previewAngleTolerance As Double = MyPlugin.AngleToleranceDegrees
             ' The token passed to Task.Run only prevents the task from starting; if it is already
             ' cancelled, an OperationCanceledException ends up in the Catch below.
-            _PreviewBrep = Await Threading.Tasks.Task.Run(Function() go_WrapConeTop.BlendStart_Cone_End_Transform_Cylinder(previewSource, previewTolerance, previewAngleTolerance, _PreviewCancellationToken), cancellationToken)
+            _PreviewBrep = Await Threading.Tasks.Task.Run(Function() go_WrapConeTop.BlendStart_Cone_End_Transform_Cylinder(previewSource, previewTolerance, previewAngleTolerance, previewCancellation), cancellationToken)
             ' Records the parameters this preview belongs to, for the comparison in
             ' Menu_CheckData.
-            _PreviewWrapConeTop = New obj_WrapConeTop(_WrapConeTop)
+            _PreviewWrapConeTop = New obj_WrapConeTop(previewSource)
         Catch ex As OperationCanceledException
             '--- Preview cancelled
         Catch ex As Exception
@@ -320,7 +322,7 @@ Friend Class wf_WrapConeTop_Preview
         End Try
 
         '--- Dispose and reset cancellation token
-        If _PreviewCancellationToken IsNot Nothing Then
+        If _PreviewCancellationToken IsNot Nothing AndAlso _PreviewCancellationToken Is previewCancellation Then
             _PreviewCancellationToken.Dispose()
             ' Cleared so FormClosing does not cancel a disposed source.
             _PreviewCancellationToken = Nothing
