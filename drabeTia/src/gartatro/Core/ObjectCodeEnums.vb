@@ -36,7 +36,7 @@ Friend Enum eValuesBooleanType
 End Enum
 
 Friend Enum eValuesCurveSide
-  Unset
+  Unset = -1
   Inside = 0
   Outside = 1
 End Enum
