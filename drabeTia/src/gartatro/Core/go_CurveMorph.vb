@@ -250,6 +250,7 @@ Friend Module go_CurveMorph
     iovErrorDescription = Nothing
 
     _RhMorphControl = Nothing
+    _UndoId = 0
     ' A new GUID per run makes the temporary names specific to this run.
     _CommandId = Guid.NewGuid.ToString
     _OriginalNames = New List(Of String)
@@ -337,6 +338,7 @@ Friend Module go_CurveMorph
         ' advances it to 1 and then 2.
         Dim MorphStep As Integer
         Dim BeginId As UInt32 = Rhino.RhinoDoc.ActiveDoc.BeginUndoRecord(String.Format("{0}_Ms{1}_Cy{2}", MyPlugin.LastCommand, MorphStep.ToString, MorphLoop.ToString))
+        _UndoId = BeginId
         MorphLoop += 1
 
         'Move geometry to match boundingbox corners.
@@ -564,6 +566,7 @@ Friend Module go_CurveMorph
         ' The record has to be closed before the comparison, so that the Undo call below reverts
         ' exactly this pass: the scale, the move, the cage and the deformation.
         Rhino.RhinoDoc.ActiveDoc.EndUndoRecord(BeginId)
+        _UndoId = 0
 
         'Check for the best solution.
         Dim CurDeviation As Double
@@ -590,6 +593,8 @@ Friend Module go_CurveMorph
             'Undo the last command.
             If CurDeviation > DeviationMinimum Then
               Rhino.RhinoDoc.ActiveDoc.Undo()
+              ErrorDescription = Nothing
+              If UpdateObjects(ivToleranceMillimeters, ErrorDescription) <> Rhino.Commands.Result.Success Then Throw New Exception("5d2f8c41-7a9e-4b63-9e0d-3c8a1f6b27e4; UpdateObjects: " & ErrorDescription)
             End If
 
             If OffsetLength = 0 Then
@@ -625,6 +630,11 @@ Friend Module go_CurveMorph
 
     'Unselect all objects.
     RestoreCommand(ivToleranceMillimeters)
+
+    If _UndoId <> 0 Then
+      Rhino.RhinoDoc.ActiveDoc.EndUndoRecord(_UndoId)
+      _UndoId = 0
+    End If
 
     'Return the status.
     Return rc
