@@ -173,8 +173,8 @@ Module go_OrientByBottom
         End If
 
         If iWF.OutputFlag = NameOf(iWF.OrientByBottom.Bottom_Select) Then
-          ' A selection error only fills the description and the loop continues. It is not raised
-          ' unless the dialog later fails.
+          ' A selection error only fills the description and the loop continues. It is not raised,
+          ' and a cancel clears it.
           iWF.OrientByBottom.Bottom_Select(RunMode.Interactive, iovErrorDescription)
         ElseIf iWF.OutputFlag = NameOf(iWF.OrientByBottom.ObjsToOrient_Select) Then
           iWF.OrientByBottom.ObjsToOrient_Select(RunMode.Interactive, iovErrorDescription)
@@ -185,6 +185,7 @@ Module go_OrientByBottom
       Loop
 
       ' Any exit from the loop other than OK counts as a cancel.
+      iovErrorDescription = Nothing
       dialog_OrientByBottom = Rhino.Commands.Result.Cancel
 
     Catch ex As Exception
