@@ -156,12 +156,16 @@ Friend Module go_RhCAM
                                     End If
                                  End If
                               Next
-                              If Not Rhino.RhinoDoc.ActiveDoc.Objects.Replace(rhObjIds(i), fragment) Then rc += 1
+                              If fragment Is Nothing Then
+                                 rc += 1
+                              ElseIf Not Rhino.RhinoDoc.ActiveDoc.Objects.Replace(rhObjIds(i), fragment) Then
+                                 rc += 1
+                              End If
                            End If
                         End If
 
                      Else
-                        System.Diagnostics.Debugger.Break()
+                        rc += 1
                      End If
 
                      '--- Key: RhCAM
@@ -179,18 +183,21 @@ Friend Module go_RhCAM
                         Else
 
                            Dim ces As Rhino.Geometry.CurveExtensionStyle
+                           Dim rcParse As Integer = rc
                            ' Parsing ignores case, so "smooth" and "Smooth" both match.
                            If Not System.Enum.TryParse(Of Rhino.Geometry.CurveExtensionStyle)(options(0), True, ces) Then rc += 1
 
                            Dim amount As Double = 0
                            If Not [lib].net.lib_Parse.DoubleTryParse(options(1), amount) Then rc += 1
 
-                           ' Only the end of the curve is extended; the start stays where it is.
-                           Dim rhCrvNew As Rhino.Geometry.Curve = rhCrv.Extend(Rhino.Geometry.CurveEnd.End, amount, ces)
-                           If rhCrvNew Is Nothing Then
-                              rc += 1
-                           Else
-                              If Not Rhino.RhinoDoc.ActiveDoc.Objects.Replace(rhObjIds(i), rhCrvNew) Then rc += 1
+                           If rc = rcParse Then
+                              ' Only the end of the curve is extended; the start stays where it is.
+                              Dim rhCrvNew As Rhino.Geometry.Curve = rhCrv.Extend(Rhino.Geometry.CurveEnd.End, amount, ces)
+                              If rhCrvNew Is Nothing Then
+                                 rc += 1
+                              Else
+                                 If Not Rhino.RhinoDoc.ActiveDoc.Objects.Replace(rhObjIds(i), rhCrvNew) Then rc += 1
+                              End If
                            End If
 
                         End If
@@ -260,6 +267,8 @@ Friend Module go_RhCAM
                            End If
                         End If
 
+                     Else
+                        rc += 1
                      End If
 
                      '--- unhandled (invalid) attribute key/value pair
