@@ -355,6 +355,16 @@ Friend Class obj_BottomUnroll
                 If gr = Rhino.Input.GetResult.Object Then Exit Do
                 If gr = GetResult.Option Then
                     If (go.OptionIndex = _VPoints_OptIndex) Then _ControlPoints = _VPoints_OptInteger.CurrentValue
+                ElseIf gr = GetResult.Number Then
+                    Dim lvNbr As Integer
+                    If lib_Parse.IntegerTryParse(CStr(go.Number()), lvNbr) Then
+                        If lvNbr >= _VPoints_MinValue Then
+                            _VPoints_OptInteger.CurrentValue = lvNbr
+                            _ControlPoints = lvNbr
+                        Else
+                            RhinoApp.WriteLine(String.Format(MyPlugin.d.Get("Number must be bigger than or equal to {0}"), _VPoints_MinValue))
+                        End If
+                    End If
                 Else
                     Exit Do
                 End If
