@@ -231,11 +231,11 @@ Friend Class obj_OptimizeStockResultList
                     mainRes = New obj_OptimizeStockResultItem(_objlist.Item(i))
                 Else
                     If _objlist.Item(i).Minimum > mainRes.Minimum Then mainRes = New obj_OptimizeStockResultItem(_objlist.Item(i))
-                    If _objlist.Item(i).Minimum - ivTolerance >= ivMinimumStock Then ovAcceptedList.Add(_objlist.Item(i))
                 End If
+                If _objlist.Item(i).Minimum - ivTolerance >= ivMinimumStock Then ovAcceptedList.Add(_objlist.Item(i))
             Next
             For i As Integer = 0 To ovAcceptedList.Count - 1
-                If Math.Abs(mainRes.RX) + Math.Abs(mainRes.RY) ^ 2 + Math.Abs(mainRes.RZ) ^ 2 > Math.Abs(ovAcceptedList.Item(i).RX) + Math.Abs(ovAcceptedList.Item(i).RY) ^ 2 + Math.Abs(ovAcceptedList.Item(i).RZ) ^ 2 Then
+                If Math.Abs(mainRes.RX) ^ 2 + Math.Abs(mainRes.RY) ^ 2 + Math.Abs(mainRes.RZ) ^ 2 > Math.Abs(ovAcceptedList.Item(i).RX) ^ 2 + Math.Abs(ovAcceptedList.Item(i).RY) ^ 2 + Math.Abs(ovAcceptedList.Item(i).RZ) ^ 2 Then
                     mainRes = New obj_OptimizeStockResultItem(ovAcceptedList.Item(i))
                 End If
             Next
@@ -405,9 +405,9 @@ Friend Class obj_OptimizeStockResultItem
             If Vector3d.VectorAngle(_OrientationPlane.YAxis, iovOtherObj.OrientationPlane.YAxis) > angleToleranceRad Then Return False
             If Vector3d.VectorAngle(_OrientationPlane.ZAxis, iovOtherObj.OrientationPlane.ZAxis) > angleToleranceRad Then Return False
 
-            If Math.Abs(_Minimum - iovOtherObj.Minimum) > ivDegreesToleranceAngle Then Return False
-            If Math.Abs(_Average - iovOtherObj.Average) > ivDegreesToleranceAngle Then Return False
-            If Math.Abs(_Maximum - iovOtherObj.Maximum) > ivDegreesToleranceAngle Then Return False
+            If Math.Abs(_Minimum - iovOtherObj.Minimum) > ivToleranceMillimeters Then Return False
+            If Math.Abs(_Average - iovOtherObj.Average) > ivToleranceMillimeters Then Return False
+            If Math.Abs(_Maximum - iovOtherObj.Maximum) > ivToleranceMillimeters Then Return False
 
             Return True
         Catch ex As Exception
