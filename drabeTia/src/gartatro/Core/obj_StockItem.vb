@@ -184,16 +184,17 @@ _Exit:  _Id = Guid.Empty
             If Not _Units = iovOtherObj.Units Then Return Nothing
 
             ' Vertices are compared by index, so the same shape with vertices in another order is
-            ' unequal. No unit conversion is applied: the tolerance is measured in the item's own
-            ' Units. A null Mesh on either side throws and yields False.
+            ' unequal. The tolerance is converted from millimetres into the item's own Units.
+            ' A null Mesh on either side throws and yields False.
             If Not _Mesh.Vertices.Count = iovOtherObj.Mesh.Vertices.Count Then Return Nothing
+            Dim tolModelUnits As Double = ivToleranceMillimeters * RhinoMath.UnitScale(UnitSystem.Millimeters, _Units)
             Dim tolAngleRadiant As Double = RhinoMath.ToRadians(ivAngleToleranceDegrees) : Dim pt3d As rg.Point3f
             For i As Integer = 0 To _Mesh.Vertices.Count - 1
                 pt3d = _Mesh.Vertices(i)
-                If pt3d.DistanceTo(iovOtherObj.Mesh.Vertices(i)) > ivToleranceMillimeters Then Return Nothing
+                If pt3d.DistanceTo(iovOtherObj.Mesh.Vertices(i)) > tolModelUnits Then Return Nothing
             Next
 
-            If Not _MassProperties.IsEqual(iovOtherObj.MassProperties, ivToleranceMillimeters) Then Return Nothing
+            If Not _MassProperties.IsEqual(iovOtherObj.MassProperties, tolModelUnits) Then Return Nothing
 
             Return True
         Catch ex As Exception
