@@ -15,7 +15,8 @@ Partial Friend Class wf_Grading
 
 	''' <summary>
 	''' Returns True when the file is gone, whether it was deleted or never existed. Returns False
-	''' for Nothing, for Abort or Ignore, and on any exception. Retry tries again.
+	''' for Nothing, for Abort or Ignore, and on any other exception. A failed Delete, such as a locked
+	''' file, shows the same prompt as a file that is still there. Retry tries again.
 	''' </summary>
 	Private Function DeleteFile(ivFileInf As IO.FileInfo) As Boolean
 
@@ -26,7 +27,10 @@ Partial Friend Class wf_Grading
 			ivFileInf.Refresh()
 try_again:
 			If ivFileInf.Exists = True Then
-				ivFileInf.Delete()
+				Try
+					ivFileInf.Delete()
+				Catch
+				End Try
 				ivFileInf.Refresh()
 			End If
 			If ivFileInf.Exists = True Then
@@ -336,8 +340,8 @@ Exit_Sub:
 						' Otherwise only the stepped value is kept.
 						Dim mLoFindIndex As Integer = mLoSizes.IndexOf(mLoItem.Size, 2)
 						If mLoFindIndex >= 0 Then mLoItem = New [lib].rhino.net.obj_SizeItem(mLoSizes(mLoFindIndex))
+						mLoSizes.Dispose()
 					End If
-					mLoSizes.Dispose()
 				End If
 			End If
 
