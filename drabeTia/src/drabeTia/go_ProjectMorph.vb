@@ -257,6 +257,7 @@ exit_function:
   Friend Function MorphObjects(ByVal ivCP As obj_ProjectMorph, ByVal ivToleranceMillimeters As Double, ByRef iovErrorDescription As String) As Rhino.Commands.Result
 
     Dim rc As Rhino.Commands.Result = Rhino.Commands.Result.Nothing : iovErrorDescription = Nothing : _RhMorphControl = Nothing
+    _UndoId = 0
 
     Try
 
@@ -402,6 +403,7 @@ exit_function:
       _UndoId = RhinoDoc.ActiveDoc.CurrentUndoRecordSerialNumber : Call RhinoDoc.ActiveDoc.EndUndoRecord(_UndoId)
       'INITIALIZE UNDO RECORD
       : Dim mu_id As UInteger = RhinoDoc.ActiveDoc.BeginUndoRecord($"{MyPlugin.LastCommand}_Cy{cnt.ToString}")
+      _UndoId = mu_id
       'OPERATION COUNTER
       : cnt += 1
 
@@ -581,6 +583,7 @@ exit_function:
       RhinoDoc.ActiveDoc.Views.Redraw()
       'END UNDO RECORD
       Call RhinoDoc.ActiveDoc.EndUndoRecord(mu_id)
+      _UndoId = 0
 
       'SUCCESS
       rc = Rhino.Commands.Result.Success
@@ -593,6 +596,12 @@ exit_function:
 log_and_exit:
 
     RestoreCommand()
+
+    ' After Esc or an error the morph's undo record is still open.
+    If _UndoId <> 0 Then
+      RhinoDoc.ActiveDoc.EndUndoRecord(_UndoId)
+      _UndoId = 0
+    End If
 
     Return rc
 
