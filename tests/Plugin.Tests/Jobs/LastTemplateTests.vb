@@ -32,11 +32,18 @@ Namespace JobsTests
                 attributes.SetUserString(eKeyNames.BooleanType.ToString, f.Kind.ToString)
                 doc.Objects.ModifyAttributes(f.Id, attributes, True)
             Next
+            ' A milling mark on a layer of its own, which the model has too, is inserted with the parts.
+            Dim mark As Guid = AddCurve({New Point3d(10, 0, 100), New Point3d(20, 0, 100)})
+            Dim markAttributes As ObjectAttributes = doc.Objects.FindId(mark).Attributes.Duplicate
+            markAttributes.SetUserString(eKeyNames.Flag.ToString, eValuesFlag.MillCrv.ToString)
+            markAttributes.LayerIndex = doc.Layers.Add(New Layer With {.Name = "Marks"})
+            doc.Objects.ModifyAttributes(mark, markAttributes, True)
             Dim folder As IO.DirectoryInfo = IO.Directory.CreateDirectory(IO.Path.Combine(IO.Path.GetTempPath, "templates-" & Guid.NewGuid.ToString("N"), "Split"))
             RhinoStandIn.RhinoHost.Run("SaveAs" & vbLf & IO.Path.Combine(folder.FullName, pTemplateName & ".3dm") & vbLf)
             Try
                 doc = NewDoc()
                 Dim last As Guid = AddBox(New Point3d(-130, -45, 0), New Point3d(130, 45, 90))
+                doc.Layers.Add(New Layer With {.Name = "Marks"})
                 ' The library was chosen on an earlier run (in the folder browser), whose options the window starts from.
                 My.MySettings.Default.obj_LastTemplate = New obj_LastTemplate(True) With {.LibraryPath = folder.Parent.FullName, .Last = Guid.NewGuid,
                     .InsertPlane = Plane.WorldXY, .Size = 40, .Foot = [lib].rhino.net.eFootSide.Sx, .Template = folder}.ToXML(3)
@@ -71,6 +78,7 @@ Namespace JobsTests
                                         Math.Round(VolumeMassProperties.Compute(CType(o.Geometry, Brep)).Volume / 1000))).OrderBy(Function(x) x.Item1)
                 Assert.Equal({(-130.0, 0.0, 945.0), (0.0, 130.0, 1053.0)}, parts)
                 Assert.Equal(lasts + 1, MyData.Lasts.Count)
+                Assert.Single(doc.Objects.Where(Function(o) doc.Layers(o.Attributes.LayerIndex).FullPath = "38.5 R::Marks"))
             Finally
                 folder.Parent.Delete(True)
             End Try

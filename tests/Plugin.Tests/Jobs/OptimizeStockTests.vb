@@ -33,6 +33,12 @@ Namespace JobsTests
             ' Turned, the stock's long side lies along the part's.
             Assert.Equal(0, Math.Abs(best.OrientationPlane.XAxis * Vector3d.XAxis), 6)
             Assert.InRange(best.Minimum, 0, 20)
+
+            ' Of the orientations that keep the minimum stock, the least turned one is kept, the first one found too.
+            Dim found As New obj_OptimizeStockResultList(True)
+            found.Add(New obj_OptimizeStockResultItem(True) With {.Minimum = 5})
+            found.Add(New obj_OptimizeStockResultItem(True) With {.RZ = 90, .Minimum = 8})
+            Assert.Equal(0.0, found.GetBestResult(1, 0.01).RZ)
         End Sub
 
 
