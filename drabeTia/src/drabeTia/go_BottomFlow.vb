@@ -180,7 +180,7 @@ Module go_BottomFlow
       ' Eseguo il comando...
       _ErrorDescription = Nothing
 
-      _Result = bg(_CP, MyPlugin.ToleranceMillimeters, MyPlugin.AngleToleranceDegrees, _ErrorDescription)
+      _Result = BottomFlow(_CP, MyPlugin.ToleranceMillimeters, MyPlugin.AngleToleranceDegrees, _ErrorDescription)
 
       If _Result <> Rhino.Commands.Result.Success Then
 
@@ -303,12 +303,12 @@ Module go_BottomFlow
   ''' adds them to the document. On any failure it returns Failure with the message and adds
   ''' nothing.
   ''' </summary>
-  Friend Function bg(ByVal ivCP As obj_BottomFlow,
+  Friend Function BottomFlow(ByVal ivCP As obj_BottomFlow,
                      ByVal ivToleranceMillimeters As Double,
                      ByVal ivAngleToleranceDegrees As Double,
                      ByRef iovErrorDescription As String) As Rhino.Commands.Result
 
-    bg = Rhino.Commands.Result.Nothing
+    BottomFlow = Rhino.Commands.Result.Nothing
 
     iovErrorDescription = Nothing
 
@@ -1048,13 +1048,13 @@ Module go_BottomFlow
 
       ' -----------------------------------------------------
 
-      bg = Rhino.Commands.Result.Success
+      BottomFlow = Rhino.Commands.Result.Success
 
     Catch ex As Exception
 
       iovErrorDescription = ex.Message
 
-      bg = Rhino.Commands.Result.Failure
+      BottomFlow = Rhino.Commands.Result.Failure
 
     End Try
 

@@ -103,7 +103,7 @@ Module go_BottomUnroll
       My.Settings.Save()
 
       ldErrorDesc = Nothing
-      Select Case bh(ldParameters, MyPlugin.ToleranceMillimeters, MyPlugin.AngleToleranceDegrees, ldErrorDesc)
+      Select Case BottomUnroll(ldParameters, MyPlugin.ToleranceMillimeters, MyPlugin.AngleToleranceDegrees, ldErrorDesc)
         Case Result.Success
           rc = Result.Success
         Case Else
@@ -191,13 +191,13 @@ Quit:
 
   End Function
 
-  Friend Function bh(ByVal ivCP As obj_BottomUnroll, _
+  Friend Function BottomUnroll(ByVal ivCP As obj_BottomUnroll, _
                      ByVal ivToleranceMillimeters As Double, _
                      ByVal ivAngleToleranceDegrees As Double, _
                      ByRef iovErrorDescription As String) _
                      As Result
 
-    bh = Result.Nothing
+    BottomUnroll = Result.Nothing
     iovErrorDescription = Nothing
 
     Dim arX As Double                 'Angle tolerance in radians

@@ -155,7 +155,7 @@ Module go_CreateLast
 
     End Function
 
-    Friend Function bl(ByVal ivCP As obj_CreateLast) As String
+    Friend Function CreateLast(ByVal ivCP As obj_CreateLast) As String
 
         Dim rc As String = Result.Failure.ToString
 

@@ -154,7 +154,7 @@ Friend Module go_OptimizeStock
   ''' <param name="ivStocks">ivStocks</param>
   ''' <param name="ivResultList">ivResultList</param>
   ''' <returns>Nothing if successful</returns>
-  Private Function bm(ByVal ivCP As obj_OptimizeStock, ByVal ivStocks As obj_StockList, ByVal ivResultList As obj_OptimizeStockResultList) As String
+  Private Function AddBestResult(ByVal ivCP As obj_OptimizeStock, ByVal ivStocks As obj_StockList, ByVal ivResultList As obj_OptimizeStockResultList) As String
 
     Dim rc As String = Nothing
 
@@ -598,8 +598,8 @@ Friend Module go_OptimizeStock
         Throw New Exception("3c223e59-3748-4e98-aa72-e6a0c54e641c; obj_OptimizeStockResultItem.IsValid = False")
       End If
 
-      Dim iResult_bm As String = bm(FO, iStocks, fr)
-      If String.IsNullOrWhiteSpace(iResult_bm) = False Then Throw New Exception(iResult_bm)
+      Dim iResult_AddBestResult As String = AddBestResult(FO, iStocks, fr)
+      If String.IsNullOrWhiteSpace(iResult_AddBestResult) = False Then Throw New Exception(iResult_AddBestResult)
 
     Catch ex As Exception
       MyPlugin.LogEvent(ex.Message, NameOf(DialogClosed))

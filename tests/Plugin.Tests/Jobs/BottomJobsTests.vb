@@ -22,7 +22,7 @@ Namespace JobsTests
             cp.ObjsToOrient.Add(onAxis)
             Dim err As String = Nothing
 
-            Assert.Equal(Result.Success, gartatro.Core.go_OrientByBottom.bb(cp, 0.01, 1, err))
+            Assert.Equal(Result.Success, gartatro.Core.go_OrientByBottom.OrientByBottom(cp, 0.01, 1, err))
 
             Dim curves As List(Of Curve) = doc.Objects.Select(Function(o) CType(o.Geometry, Curve)).ToList
             Assert.Equal(3, curves.Count)
@@ -103,7 +103,7 @@ Namespace JobsTests
             Dim cp As New obj_OrientByBottom(True) With {.Bottom = AddCurve(BottomPoints(New Point3d(-20, 40, 0), 50))}
             Dim err As String = Nothing
 
-            Assert.Equal(Result.Success, gartatro.Core.go_OrientByBottom.bb(cp, 0.01, 1, err))
+            Assert.Equal(Result.Success, gartatro.Core.go_OrientByBottom.OrientByBottom(cp, 0.01, 1, err))
 
             Dim curves As List(Of Curve) = doc.Objects.Select(Function(o) CType(o.Geometry, Curve)).ToList
             Dim box As BoundingBox = curves.Single(Function(c) c.IsClosed).GetBoundingBox(True)

@@ -26,7 +26,7 @@ Namespace JobsTests
                 .SideView = AddCurve(SideView(), True), .SideViewDir = Vector3d.YAxis}
             Dim err As String = Nothing
 
-            Assert.Equal(Result.Success, go_BottomFlow.bg(cp, 0.01, 1, err))
+            Assert.Equal(Result.Success, go_BottomFlow.BottomFlow(cp, 0.01, 1, err))
 
             Assert.Equal(3, doc.Objects.Count)
             Dim flowed As Curve = CType(doc.Objects.Last.Geometry, Curve)
@@ -48,7 +48,7 @@ Namespace JobsTests
                 .Bottom = AddCurve(curved, True), .SideView = AddCurve(profile, True), .SideViewDir = Vector3d.YAxis}
             Dim err As String = Nothing
 
-            Assert.True(go_BottomUnroll.bh(cp, 0.01, 1, err) = Result.Success, err)
+            Assert.True(go_BottomUnroll.BottomUnroll(cp, 0.01, 1, err) = Result.Success, err)
 
             Assert.Equal(3, doc.Objects.Count)
             Dim unrolled As Curve = CType(doc.Objects.Last.Geometry, Curve)
@@ -70,7 +70,7 @@ Namespace JobsTests
             cp.ObjsToMorph.Add(shape)
             Dim err As String = Nothing
 
-            Assert.True(gartatro.Core.go_CurveMorph.bi(cp, 0.01, err) = Result.Success, err)
+            Assert.True(gartatro.Core.go_CurveMorph.MorphObjects(cp, 0.01, err) = Result.Success, err)
 
             Dim target As Curve = CType(Geometry(destination), Curve), morphed As Curve = CType(Geometry(shape), Curve)
             Dim worst As Double = 0

@@ -136,7 +136,7 @@ Friend Module go_CurveMorph
       My.Settings.Save()
 
       ErrorDescription = Nothing
-      rcStep = bi(CurveMorph, MyPlugin.ToleranceMillimeters, ErrorDescription)
+      rcStep = MorphObjects(CurveMorph, MyPlugin.ToleranceMillimeters, ErrorDescription)
       If rcStep <> Rhino.Commands.Result.Success Then
         If String.IsNullOrWhiteSpace(ErrorDescription) = False Then
           Throw New Exception("b96a4068-20e7-4d85-af4e-dbebca934d93; go_CurveMorph: " & ErrorDescription)
@@ -242,7 +242,7 @@ Friend Module go_CurveMorph
 
 #Region "Command"
 
-  Friend Function bi(ByVal ivCP As obj_CurveMorph,
+  Friend Function MorphObjects(ByVal ivCP As obj_CurveMorph,
                      ByVal ivToleranceMillimeters As Double,
                      ByRef iovErrorDescription As String) As Rhino.Commands.Result
 

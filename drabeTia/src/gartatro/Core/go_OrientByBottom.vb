@@ -116,7 +116,7 @@ Module go_OrientByBottom
       My.Settings.Save()
 
       iErrorDescription = Nothing
-      Select Case bb(iOrientByBottom, MyPlugin.ToleranceMillimeters, MyPlugin.AngleToleranceDegrees, iErrorDescription)
+      Select Case OrientByBottom(iOrientByBottom, MyPlugin.ToleranceMillimeters, MyPlugin.AngleToleranceDegrees, iErrorDescription)
         Case Rhino.Commands.Result.Success
 
         Case Else
@@ -205,9 +205,9 @@ Module go_OrientByBottom
 
   End Function
 
-  Friend Function bb(ByVal ivCP As obj_OrientByBottom, ByVal ivToleranceMillimeters As Double, ByVal ivAngleToleranceDegrees As Double, ByRef iovErrorDescription As String) As Rhino.Commands.Result
+  Friend Function OrientByBottom(ByVal ivCP As obj_OrientByBottom, ByVal ivToleranceMillimeters As Double, ByVal ivAngleToleranceDegrees As Double, ByRef iovErrorDescription As String) As Rhino.Commands.Result
 
-    bb = Rhino.Commands.Result.[Nothing]
+    OrientByBottom = Rhino.Commands.Result.[Nothing]
 
     iovErrorDescription = Nothing
     Try
@@ -491,11 +491,11 @@ Module go_OrientByBottom
 
       iGUID = RhinoDoc.ActiveDoc.Objects.AddLine(iOrientAxis, iAttributes)
 
-      bb = Rhino.Commands.Result.Success
+      OrientByBottom = Rhino.Commands.Result.Success
 
     Catch ex As Exception
       iovErrorDescription = ex.Message
-      bb = Rhino.Commands.Result.Failure
+      OrientByBottom = Rhino.Commands.Result.Failure
     End Try
 
   End Function
