@@ -269,7 +269,7 @@ Partial Friend Class wf_SurfaceFromBottom_Preview
             _PreviewCancellationToken.Dispose()
         End If
 
-        Dim oCancellationToken As System.Threading.CancellationTokenSource = Nothing
+        Dim oCancellationToken As New System.Threading.CancellationTokenSource
 
         Try
             _PreviewBrep = Nothing
@@ -277,7 +277,6 @@ Partial Friend Class wf_SurfaceFromBottom_Preview
             Cursor = Cursors.WaitCursor
             btPreview.Enabled = False
 
-            oCancellationToken = New System.Threading.CancellationTokenSource
             _PreviewCancellationToken = oCancellationToken
             Dim ct As System.Threading.CancellationToken = oCancellationToken.Token
             Dim ivSurfaceFromBottom As obj_SurfaceFromBottom = New obj_SurfaceFromBottom(_SurfaceFromBottom)
@@ -295,7 +294,7 @@ Partial Friend Class wf_SurfaceFromBottom_Preview
         End Try
 
         ' Clearing the field after disposal keeps FormClosing from cancelling a disposed source.
-        If _PreviewCancellationToken IsNot Nothing AndAlso _PreviewCancellationToken Is oCancellationToken Then
+        If _PreviewCancellationToken Is oCancellationToken Then
             _PreviewCancellationToken.Dispose()
             _PreviewCancellationToken = Nothing
         End If

@@ -322,7 +322,7 @@ Friend Class wf_WrapConeTop_Preview
         End Try
 
         '--- Dispose and reset cancellation token
-        If _PreviewCancellationToken IsNot Nothing AndAlso _PreviewCancellationToken Is previewCancellation Then
+        If _PreviewCancellationToken Is previewCancellation Then
             _PreviewCancellationToken.Dispose()
             ' Cleared so FormClosing does not cancel a disposed source.
             _PreviewCancellationToken = Nothing
