@@ -10,7 +10,7 @@ using Integration = System.Windows.Forms.Integration; // 引入 Integration 用�
 namespace GARTATRO.Module.Ks
 {
     /// <summary>
-    /// Plugin entry for the stretch tool; Initialize seeds the shared parameter singletons, Execute
+    /// Plugin entry for the stretch tool; Initialize loads the shared parameter singletons, Execute
     /// starts the KS command and GetCustomControl builds the panel.
     /// </summary>
     public class KsPlugin : ILannofenPlugin
@@ -24,24 +24,16 @@ namespace GARTATRO.Module.Ks
         public bool AutoLoad => true;
 
         /// <summary>
-        /// Overwrites whatever values the singletons held, so it should run before any panel binds
-        /// to them.
+        /// Loads the singletons from the values saved in an earlier session; their defaults stand
+        /// where none were saved.
         /// </summary>
         public void Initialize()
         {
             // 初始化默认参数
             var ks = KsParams.Instance;
-            ks.TargetW = 1200;
-            ks.TargetH = 2400;
-            ks.TargetD = 500;
-            ks.AutoUpdateDim = true;
 
             // 初始化图形夹点参数
             var gg = GARTATRO.Module.Ks.Models.GraphicGripsParams.Instance;
-            gg.GripSize = 5;
-            gg.GripOffset = 100;
-            gg.EnableShiftCopy = true;
-            gg.EnableUniformScale = true;
         }
 
         public void Execute()

@@ -133,6 +133,9 @@ namespace GARTATRO.Module.Door.Commands
                         _vLines.Sort();
                         _hLines.Sort();
                         _useArbitraryStretch = (_vLines.Count > 0 || _hLines.Count > 0);
+                        // An axis without stretch lines stretches at the template's centre line.
+                        if (_useArbitraryStretch && _hasTemplate && _vLines.Count == 0) _vLines.Add((_templateExtents.MinPoint.X + _templateExtents.MaxPoint.X) / 2.0);
+                        if (_useArbitraryStretch && _hasTemplate && _hLines.Count == 0) _hLines.Add((_templateExtents.MinPoint.Y + _templateExtents.MaxPoint.Y) / 2.0);
                     }
                     trTemp.Commit();
                 }

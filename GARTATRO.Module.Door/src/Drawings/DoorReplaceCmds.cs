@@ -95,6 +95,9 @@ public class DoorReplaceCmds
             double tplHeight = tplBaseExtents.MaxPoint.Y - tplBaseExtents.MinPoint.Y;
             double tplBaseCenterX = (tplBaseExtents.MinPoint.X + tplBaseExtents.MaxPoint.X) / 2.0;
             double tplBaseCenterY = (tplBaseExtents.MinPoint.Y + tplBaseExtents.MaxPoint.Y) / 2.0;
+            // An axis without stretch lines stretches at the template's centre line.
+            if (isArbitraryStretch && vLines.Count == 0) vLines.Add(tplBaseCenterX);
+            if (isArbitraryStretch && hLines.Count == 0) hLines.Add(tplBaseCenterY);
 
             var matchIds = matchRes.Value.GetObjectIds().ToList();
             var targetFrames = GetOuterFrameIds(tr, matchIds);

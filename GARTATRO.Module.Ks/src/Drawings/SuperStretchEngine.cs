@@ -96,6 +96,8 @@ namespace GARTATRO.Module.Ks.Drawings {
             }
             // 4. 处理 Hatch（重建边界环）
             else if (ent is Hatch hatch) {
+                var oldLoops = new List<HatchLoop>();
+                bool loopsRemoved = false;
                 try {
                     // Association is cleared first. The new boundaries are free geometry, and the
                     // old boundary objects no longer match them.
@@ -111,6 +113,7 @@ namespace GARTATRO.Module.Ks.Drawings {
                     // 1. 先把全部的边界轮廓存下来，不要一边遍历一边删除！
                     for (int i = 0; i < numLoops; i++) {
                         HatchLoop loop = hatch.GetLoopAt(i);
+                        oldLoops.Add(loop);
                         HatchLoopTypes type = loop.LoopType;
                         // The Derived flag is cleared and the Polyline flag is set or cleared to
                         // match the data actually appended. AppendLoop takes vertices and bulges
@@ -166,6 +169,7 @@ namespace GARTATRO.Module.Ks.Drawings {
                     }
 
                     // 2. 安全的清理（遍历完毕后再删除）
+                    loopsRemoved = true;
                     for (int i = hatch.NumberOfLoops - 1; i >= 0; i--) {
                         hatch.RemoveLoopAt(i);
                     }
@@ -184,6 +188,13 @@ namespace GARTATRO.Module.Ks.Drawings {
                         hatch.EvaluateHatch(true);
                     }
                 } catch {
+                    // A rebuilt loop that cannot be appended or evaluated puts the original
+                    // boundary back, so the hatch keeps all its loops unstretched.
+                    if (loopsRemoved) {
+                        for (int i = hatch.NumberOfLoops - 1; i >= 0; i--) hatch.RemoveLoopAt(i);
+                        foreach (HatchLoop loop in oldLoops) hatch.AppendLoop(loop);
+                        if (hatch.NumberOfLoops > 0) hatch.EvaluateHatch(true);
+                    }
                 }
             }
             // 5. 处理 Wipeout（移动范围内的拉伸点）

@@ -216,10 +216,14 @@ namespace GARTATRO.Module.PdfTool.UI
             string finalPath = "";
             if (!string.IsNullOrEmpty(TxtOutputPath.Text))
             {
-                if (!Directory.Exists(TxtOutputPath.Text)) Directory.CreateDirectory(TxtOutputPath.Text);
-                // Name has minute resolution, so two merges within the same minute write to the
-                // same path and the second replaces the first.
-                finalPath = System.IO.Path.Combine(TxtOutputPath.Text, $"合并_{DateTime.Now:yyyyMMdd_HHmm}.pdf");
+                try
+                {
+                    if (!Directory.Exists(TxtOutputPath.Text)) Directory.CreateDirectory(TxtOutputPath.Text);
+                    // Name has minute resolution, so two merges within the same minute write to the
+                    // same path and the second replaces the first.
+                    finalPath = System.IO.Path.Combine(TxtOutputPath.Text, $"合并_{DateTime.Now:yyyyMMdd_HHmm}.pdf");
+                }
+                catch (Exception ex) { WinMessageBox.Show("合并失败: " + ex.Message); return; }
             }
             else
             {

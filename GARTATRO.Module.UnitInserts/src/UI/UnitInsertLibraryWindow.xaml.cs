@@ -41,6 +41,8 @@ namespace GARTATRO.Module.UnitInserts.UI
         public ObservableCollection<CategoryModel> Categories { get; set; } = new ObservableCollection<CategoryModel>();
         private string _rootPath;
         private Dictionary<string, ComponentConfig> _configs = new Dictionary<string, ComponentConfig>();
+        // The size slider's handlers for the gallery's current buttons, removed when the gallery is cleared.
+        private readonly List<RoutedPropertyChangedEventHandler<double>> _sizeHandlers = new List<RoutedPropertyChangedEventHandler<double>>();
 
         public UnitInsertLibraryWindow()
         {
@@ -165,6 +167,8 @@ namespace GARTATRO.Module.UnitInserts.UI
                 if (ComponentListBox?.SelectedItem is CategoryModel item) {
                     string folderName = item.Tag; CommandData.CurrentFolder = folderName;
                     PreviewGallery.Children.Clear();
+                    foreach (var handler in _sizeHandlers) SizeSlider.ValueChanged -= handler;
+                    _sizeHandlers.Clear();
 
                     if (item.Name.Contains("动态块")) {
                         ParamsBorder.Visibility = Visibility.Visible;
@@ -212,10 +216,10 @@ namespace GARTATRO.Module.UnitInserts.UI
                     var btn = new Button { Tag = Path.GetFileName(dwgPath), Width = baseSize, Height = baseSize + 30, Margin = new Thickness(4) };
                     var style = TryFindResource("PreviewButtonStyle") as Style; if (style != null) btn.Style = style;
                     else { btn.Background = Brushes.White; btn.BorderBrush = new SolidColorBrush(Color.FromRgb(220, 220, 220)); btn.BorderThickness = new Thickness(1); }
-                    if (SizeSlider != null) SizeSlider.ValueChanged += (s, ev) => { btn.Width = ev.NewValue; btn.Height = ev.NewValue + 30; };
+                    if (SizeSlider != null) { RoutedPropertyChangedEventHandler<double> h = (s, ev) => { btn.Width = ev.NewValue; btn.Height = ev.NewValue + 30; }; SizeSlider.ValueChanged += h; _sizeHandlers.Add(h); }
                     btn.ContextMenu = CreateDeleteMenu(dwgPath, fileName);
                     var stack = new StackPanel(); var imgGrid = new Grid { Height = baseSize, Margin = new Thickness(2), Background = new SolidColorBrush(Color.FromRgb(245, 245, 245)) };
-                    if (SizeSlider != null) SizeSlider.ValueChanged += (s, ev) => { imgGrid.Height = ev.NewValue; };
+                    if (SizeSlider != null) { RoutedPropertyChangedEventHandler<double> h = (s, ev) => { imgGrid.Height = ev.NewValue; }; SizeSlider.ValueChanged += h; _sizeHandlers.Add(h); }
                     var image = new Image { Stretch = Stretch.Uniform };
                     string previewPath = GetPreviewImage(targetPath, fileName); 
                     bool imageLoaded = false;

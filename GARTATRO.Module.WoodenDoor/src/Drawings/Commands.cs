@@ -108,10 +108,10 @@ namespace GARTATRO.Module.WoodenDoor.Drawings
                                     {
                                         string pName = prop.PropertyName.ToLowerInvariant();
                                         if (pName.Contains("门洞宽度") || pName.Contains("宽度") || pName.Contains("width")) prop.Value = w;
-                                        else if (pName.Contains("门洞高度") || pName.Contains("高度") || pName.Contains("height")) prop.Value = h;
-                                        else if (pName.Contains("门洞深度") || pName.Contains("深度") || pName.Contains("depth")) prop.Value = d;
                                         else if (pName.Contains("外高") || pName.Contains("outerheight") || pName.Contains("顶展") || pName.Contains("top")) prop.Value = outer;
                                         else if (pName.Contains("内高") || pName.Contains("innerheight") || pName.Contains("底展") || pName.Contains("bottom")) prop.Value = inner;
+                                        else if (pName.Contains("门洞高度") || pName.Contains("高度") || pName.Contains("height")) prop.Value = h;
+                                        else if (pName.Contains("门洞深度") || pName.Contains("深度") || pName.Contains("depth")) prop.Value = d;
                                     }
                                 }
                             }

@@ -481,8 +481,9 @@ exit_Function:
             Dim liNewList As New List(Of obj_lsLastItem)
 
 
-            ' Each pass takes the smallest remaining size out of _objlist, so the loop ends once
-            ' every item has been moved.
+            ' Each pass takes the smallest remaining size of a List or Rect foot out of _objlist.
+            ' Items with another foot side or no valid size follow in their order, so the loop ends
+            ' once every item has been moved.
             Do ' wenn Elemente vorhanden sind
 
                 Dim temp As obj_lsLastItem
@@ -491,7 +492,8 @@ exit_Function:
                 Dim vSizeMin As Double = Double.MaxValue
                 For i As Integer = 0 To _objlist.Count - 1
 
-                    If vSizeMin > _objlist(i).LastTemplate.Size Then vSizeMin = _objlist(i).LastTemplate.Size
+                    If (_objlist(i).LastTemplate.Foot = eFootSide.List Or _objlist(i).LastTemplate.Foot = eFootSide.Rect) And
+                       vSizeMin > _objlist(i).LastTemplate.Size Then vSizeMin = _objlist(i).LastTemplate.Size
 
                 Next
 
@@ -514,6 +516,11 @@ exit_Function:
                     End If
 
                 Next
+
+                If liItemList Is Nothing AndAlso liItemRect Is Nothing Then
+                    liNewList.AddRange(_objlist.Select(Function(x) New obj_lsLastItem(x)))
+                    Exit Do
+                End If
 
                 If liItemList IsNot Nothing Then
 

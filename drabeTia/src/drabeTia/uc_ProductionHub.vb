@@ -687,7 +687,7 @@ Public Class uc_ProductionHub
                     tvProductionHub.ContextMenuStrip = cmsLast
                 ElseIf TypeOf e.Node.Tag Is obj_LastPartItem Then
                     tvProductionHub.ContextMenuStrip = cmsLast
-                Else
+                ElseIf System.Diagnostics.Debugger.IsAttached Then
                     System.Diagnostics.Debugger.Break()
                 End If
             End If

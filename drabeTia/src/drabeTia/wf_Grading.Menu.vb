@@ -236,6 +236,7 @@ Namespace drabeTia
 
         ' The list view is the source for Sizes: each row's tag object is reused and its Enabled
         ' flag follows the check box.
+        If _Grading.Sizes Is Nothing Then _Grading.Sizes = New obj_SizeList
         _Grading.Sizes.Clear()
         For i = 0 To Me.lvSizes.Items.Count - 1
           If TypeOf Me.lvSizes.Items(i).Tag Is obj_SizeItem Then

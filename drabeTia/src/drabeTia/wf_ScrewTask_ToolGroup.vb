@@ -333,8 +333,9 @@ Friend Class wf_ScrewTask_ToolGroup
 
     ''' <summary>
     ''' Stored names that are not found in a combo fall back to index 0. The combos must therefore
-    ''' not be empty. The numeric values must lie within the device limits, or setting Value throws.
-    ''' Either failure skips the rest of the loading, including the position list.
+    ''' not be empty, or the rest of the loading is skipped. The numeric values must lie within the
+    ''' device limits, or setting Value throws and skips the remaining values; the position list
+    ''' still loads.
     ''' </summary>
     Private Sub Menu_ShowData()
 
@@ -355,16 +356,20 @@ Friend Class wf_ScrewTask_ToolGroup
             If ivToolIndex < 0 Then ivToolIndex = 0
             Me.cbTool_ScrewFeeder.SelectedIndex = ivToolIndex
             'Speed
-            Me.numFeedsAndSpindle_SafeFeed.Value = (Me._ToolGroup.Safe.Feed)
-            Me.numFeedsAndSpindle_SafeSpindle.Value = (Me._ToolGroup.Safe.Spindle)
-            Me.numFeedsAndSpindle_ApproachFeed.Value = (Me._ToolGroup.Approach.Feed)
-            Me.numFeedsAndSpindle_ApproachSpindle.Value = (Me._ToolGroup.Approach.Spindle)
-            Me.numFeedsAndSpindle_EngageFeed.Value = (Me._ToolGroup.Engage.Feed)
-            Me.numFeedsAndSpindle_EngageSpindle.Value = (Me._ToolGroup.Engage.Spindle)
-            Me.numFeedsAndSpindle_ThreadFeed.Value = (Me._ToolGroup.Thread.Feed)
-            Me.numFeedsAndSpindle_ThreadSpindle.Value = (Me._ToolGroup.Thread.Spindle)
-            Me.numFeedsAndSpindle_RetractFeed.Value = (Me._ToolGroup.Retract.Feed)
-            Me.numFeedsAndSpindle_RetractSpindle.Value = (Me._ToolGroup.Retract.Spindle)
+            Try
+                Me.numFeedsAndSpindle_SafeFeed.Value = (Me._ToolGroup.Safe.Feed)
+                Me.numFeedsAndSpindle_SafeSpindle.Value = (Me._ToolGroup.Safe.Spindle)
+                Me.numFeedsAndSpindle_ApproachFeed.Value = (Me._ToolGroup.Approach.Feed)
+                Me.numFeedsAndSpindle_ApproachSpindle.Value = (Me._ToolGroup.Approach.Spindle)
+                Me.numFeedsAndSpindle_EngageFeed.Value = (Me._ToolGroup.Engage.Feed)
+                Me.numFeedsAndSpindle_EngageSpindle.Value = (Me._ToolGroup.Engage.Spindle)
+                Me.numFeedsAndSpindle_ThreadFeed.Value = (Me._ToolGroup.Thread.Feed)
+                Me.numFeedsAndSpindle_ThreadSpindle.Value = (Me._ToolGroup.Thread.Spindle)
+                Me.numFeedsAndSpindle_RetractFeed.Value = (Me._ToolGroup.Retract.Feed)
+                Me.numFeedsAndSpindle_RetractSpindle.Value = (Me._ToolGroup.Retract.Spindle)
+            Catch ex As Exception
+                MyPlugin.LogEvent(ex.Message, NameOf(Menu_ShowData))
+            End Try
 
             'Screw Positions
             For fx As Integer = 0 To Me._ToolGroup.ScrewPositions.Count - 1 Step 1

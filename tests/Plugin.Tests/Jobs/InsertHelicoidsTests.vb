@@ -105,6 +105,26 @@ Namespace JobsTests
             End Try
         End Sub
 
+        <Fact>
+        Public Sub ToolGroup_OK_KeepsThePositions_OfAGroupWhoseStoredSpindleLiesBelowTheStations()
+            NewDoc()
+            Dim devices As New obj_ScrewDeviceList(True)
+            devices.Add(obj_ScrewDeviceItem.ParseFile(New IO.FileInfo(IO.Path.Combine(MyPlugin.AppData.FullName, "Screw station.sd.xml"))))
+            ' The station's spindle goes from 500; the safe move keeps spindle 0.
+            Dim group As New obj_ScrewTaskToolGroupItem(True) With {.Tool = devices(0).Tools(0), .Safe = New obj_FeedSpindle(3000, 0)}
+            group.ScrewPositions.Add(New obj_ScrewPositionItem(True) With {.Name = "P1", .Top = New Point3d(10, 20, 0), .Head = 2, .Thread = 8})
+
+            Using f As New wf_ScrewTask_ToolGroup(group, devices(0), Plane.WorldXY, Drawing.Point.Empty)
+                AddHandler f.Shown, Sub()
+                                        Find(Of Button)(f, "btOK").PerformClick()
+                                        If f.DialogResult <> DialogResult.OK Then f.Close()
+                                    End Sub
+                Assert.Equal(DialogResult.OK, f.ShowDialog())
+                Assert.Equal(1, f.ToolGroup.ScrewPositions.Count)
+                Assert.Equal("P1", f.ToolGroup.ScrewPositions(0).Name)
+            End Using
+        End Sub
+
     End Class
 
 End Namespace

@@ -69,6 +69,23 @@ Namespace JobsTests
             Assert.Equal({last, heel, heelMark, toe, toeMark}, {created.Last, created.Parts(0).Part, created.Parts(0).Objects.Single, created.Parts(1).Part, created.Parts(1).Objects.Single})
         End Sub
 
+        <Fact>
+        Public Sub LastList_Sorting_PutsALastOfAnotherFootSide_AfterTheSortedOnes()
+            ' Three lasts of size 40: Rect, Sx (neither List nor Rect) and List; adding them sorts the list.
+            Dim lasts As New obj_lsLastList
+            Dim items As New List(Of obj_lsLastItem)
+            For Each foot As [lib].rhino.net.eFootSide In {[lib].rhino.net.eFootSide.Rect, [lib].rhino.net.eFootSide.Sx, [lib].rhino.net.eFootSide.List}
+                Dim item As New obj_lsLastItem
+                item.LastTemplate.Size = 40
+                item.LastTemplate.Foot = foot
+                items.Add(item)
+            Next
+
+            Assert.True(Task.Run(Sub() lasts.AddRange(items, False)).Wait(TimeSpan.FromSeconds(20)))
+            Dim expected As [lib].rhino.net.eFootSide() = {[lib].rhino.net.eFootSide.List, [lib].rhino.net.eFootSide.Rect, [lib].rhino.net.eFootSide.Sx}
+            Assert.Equal(expected, Enumerable.Range(0, lasts.Count).Select(Function(i) lasts(i).LastTemplate.Foot).ToArray())
+        End Sub
+
     End Class
 
 End Namespace

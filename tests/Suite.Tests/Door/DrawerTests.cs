@@ -79,12 +79,26 @@ namespace Suite.Tests.Door
             DrawKit.Add(DrawKit.Rect(2000, 0, 2400, 200), "锁定");
             DrawKit.LockLayer("锁定");
 
+            Run_over_the_template_gives_three_594_by_296_fronts();
+        }
+
+        private static void Run_over_the_template_gives_three_594_by_296_fronts()
+        {
             AcadHost.Run("GARTATRO-CTRL-DRAWER\nw 1990,-10 2410,210\n\nP\n0,0\n600,900\n300,450\n\n");
 
             var fronts = DrawKit.Each<Polyline, (Extents3d e, string t)>(p => (p.GeometricExtents, DrawKit.DoorType(p)))
                 .Where(d => d.t == "FRAME_DRAWER").ToList();
             Assert.Equal(3, fronts.Count);
             Assert.All(fronts, f => Assert.Equal((594, 296), (Math.Round(f.e.MaxPoint.X - f.e.MinPoint.X, 6), Math.Round(f.e.MaxPoint.Y - f.e.MinPoint.Y, 6))));
+        }
+
+        [Fact]
+        public void Drawer_command_stretches_a_template_with_only_a_horizontal_stretch_line_to_the_front_width()
+        {
+            DrawKit.Add(DrawKit.Rect(2000, 0, 2400, 200));
+            DrawKit.Add(new Line(new Point3d(2000, 100, 0), new Point3d(2400, 100, 0)), LayerConstants.LayerDoorStretchLine);
+
+            Run_over_the_template_gives_three_594_by_296_fronts();
         }
 
         [Fact]

@@ -190,5 +190,23 @@ namespace Suite.Tests.Ks
             Assert.Contains("自动跳过了锁定图层: " + LayerConstants.LayerPanels, log);
             Assert.Equal(new[] { (0.0, 0.0, 600.0, 720.0), (0, 0, 700, 720) }, Boxes().OrderBy(b => b.w).ToArray());
         }
+
+        [Fact]
+        public void The_module_start_keeps_the_stretch_and_grip_values_saved_before()
+        {
+            KsParams.Instance.TargetW = 1500;
+            GraphicGripsParams.Instance.GripSize = 8;
+            try
+            {
+                new GARTATRO.Module.Ks.KsPlugin().Initialize();
+                Assert.Equal(1500, KsParams.Instance.TargetW);
+                Assert.Equal(8, GraphicGripsParams.Instance.GripSize);
+            }
+            finally
+            {
+                KsParams.Instance.ResetToDefault();
+                GraphicGripsParams.Instance.ResetToDefault();
+            }
+        }
     }
 }

@@ -314,7 +314,11 @@ Friend Module go_RhCAM
          Dim setupTrafo As Rhino.Geometry.Transform = Rhino.Geometry.Transform.PlaneToPlane(ivSetupPlane,
                                                                                             Rhino.Geometry.Plane.WorldXY)
 
-         Dim bBox_Part_World As Rhino.Geometry.BoundingBox = ivStock.GetBoundingBox(accurate:=True)
+         '-- move stock to setup coordinates, as the curves below
+         Dim stock As Rhino.Geometry.Brep = ivStock.DuplicateBrep()
+         If Not stock.Transform(setupTrafo) Then GoTo Error_Handler
+
+         Dim bBox_Part_World As Rhino.Geometry.BoundingBox = stock.GetBoundingBox(accurate:=True)
 
          Dim rhCrvs As New List(Of Rhino.Geometry.Curve)
 
@@ -349,7 +353,7 @@ Friend Module go_RhCAM
                Dim intersectPoints As Rhino.Geometry.Point3d() = Nothing
                ' A failed intersection aborts the whole result, but an empty intersection just
                ' adds nothing.
-               If Not Rhino.Geometry.Intersect.Intersection.BrepSurface(ivStock,
+               If Not Rhino.Geometry.Intersect.Intersection.BrepSurface(stock,
                                                                         extrudedSurf,
                                                                         Declares.MyPlugin.ToleranceMillimeters(),
                                                                         intersectCurves,
