@@ -183,7 +183,7 @@ namespace GARTATRO.Module.Ks.Drawings {
                     }
 
                     // EvaluateHatch is called only if at least one loop survives. Curve loops with
-                    // no curves are skipped at line 110, so a hatch can end with zero loops.
+                    // no curves are skipped above, so a hatch can end with zero loops.
                     if (hatch.NumberOfLoops > 0) {
                         hatch.EvaluateHatch(true);
                     }
